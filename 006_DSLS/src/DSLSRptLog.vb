@@ -262,6 +262,7 @@ Public Class DSLSRptLog
                                         End If
                                     End If
                                 Case "DENY"
+                                    Status = StateFound
 
                                     '	LICENSESERV SHELL64BIT(1.00) not granted by license server on request from user=... Host=... Product=PWDMOA process_id=4388 handle=...
 
@@ -299,9 +300,10 @@ Public Class DSLSRptLog
                                     row_D("DateAndTime") = DateAndTime
                                     Table_Denials.Rows.Add(row_D)
                             End Select
-                            ' Every matched line adds a row here, DENY included. Fields not set in
-                            ' this pass keep the values of the previous matched line. Table_M is
-                            ' used only for pairing and the emptiness check and is not returned.
+                            ' Every matched line adds a row here, DENY included (State DENY, so it
+                            ' makes no session). Fields not set in this pass keep the values of the
+                            ' previous matched line. Table_M is used only for pairing and the
+                            ' emptiness check and is not returned.
                             Dim row_M As DataRow
                             row_M = Table_M.NewRow
                             row_M("Server") = Nr.Trim
