@@ -531,11 +531,11 @@ Public Class RLMForm
                                     Try
                                         DebugLog(Now() & " RLM rows for number of denials found: " & dsLog.Tables("Denials").Rows.Count.ToString)
                                         ' Every denial row gets the same end time of 1 Jan
-                                        ' 2001. The MDB calls take the start time from the
-                                        ' row's DateAndTime, while the SQL Server calls pass
-                                        ' denyStartTim.
+                                        ' 2001. First and last denial time are the row's
+                                        ' DateAndTime, in the MDB and SQL Server calls alike.
                                         Dim denyEndTim As DateTime = DateSerial(2001, 1, 1)
                                         For Each drFeature As DataRow In dsLog.Tables("Denials").Rows
+                                            denyStartTim = CDate(drFeature("DateAndTime")) : denyLogTim = denyStartTim
                                             If bFeatureVersion Then
                                                 If Not IsNothing(cnn1) Then
                                                     MDB_AddDeniedUserLog(cnn1, drFeature("User").ToString, drFeature("Host").ToString, drFeature("Product").ToString & " " & drFeature("Version").ToString, CDate(drFeature("DateAndTime")), denyLogTim, denyEndTim, CInt(drFeature("Count")))

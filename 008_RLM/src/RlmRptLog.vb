@@ -29,7 +29,7 @@ Public Class RlmRptLog
     ''' strRLMLastRowString are in/out. On success they receive the number and text of the last line
     ''' read, so the next call can resume after it.
     ''' </summary>
-    Public Function ProcessRLM(ByVal strFullpath As String, ByVal bRLMCompleteLog As Boolean, ByRef RLMLastRowID As Long, ByRef strRLMLastRowString As String) As DataSet
+    Public Function ReadRptLogFile(ByVal strFullpath As String, ByVal bRLMCompleteLog As Boolean, ByRef RLMLastRowID As Long, ByRef strRLMLastRowString As String) As DataSet
         debugIndex = 0
         debugTime = Microsoft.VisualBasic.DateAndTime.Timer
         log = "-------------------------------"
