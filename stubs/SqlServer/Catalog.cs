@@ -7,15 +7,16 @@ namespace SqlServerStandIn;
 
 sealed partial class SqlSession
 {
-    const string UserObjects = "name NOT LIKE 'sqlite\\_%' ESCAPE '\\' AND name NOT LIKE '\\_\\_rebuild%' ESCAPE '\\'";
+    static string UserObjects(string prefix = "") => $"{prefix}name NOT LIKE 'sqlite\\_%' ESCAPE '\\' AND {prefix}name NOT LIKE '\\_\\_rebuild%' ESCAPE '\\'";
 
-    /// <summary>The name of a temporary view (or table) standing for a catalog view of a database.</summary>
-    string CatalogView(string db, string view)
+    /// <summary>What stands for a catalog view of a database: a subquery over SQLite's schema (or, for
+    /// sys.databases, a temporary table filled from the data folder).</summary>
+    List<Tok> CatalogView(string db, string view)
     {
         string schema = db == null ? "main" : SchemaOf(db);
         string dbName = schema == "main" ? Database : schema;
         string key = view.ToLowerInvariant();
-        string name = (schema == "main" ? "" : schema + ".") + view.ToUpperInvariant();
+        string name = view;
         string s = Id(schema);
         if (key == "sys.databases")
         {
@@ -30,12 +31,12 @@ sealed partial class SqlSession
                 string created = (f != null ? File.GetCreationTime(f) : DateTime.Now).ToString(TdsTypes.DateFormat);
                 Exec($"INSERT INTO temp.{Id(name)} VALUES ({Lit(db1)}, {(db1.Equals("master", StringComparison.OrdinalIgnoreCase) ? 1 : 4 + id++)}, {Lit(created)}, 0, 'ONLINE', 160, 'SQL_Latin1_General_CP1_CI_AS', 'SIMPLE', 'MULTI_USER', 0)");
             }
-            return name;
+            return new() { Tok.W("temp"), Tok.O("."), Tok.Q(name) };
         }
         string body = key switch
         {
             "tables" => $"SELECT {Lit(dbName)} AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, name COLLATE NOCASE AS TABLE_NAME, " +
-                        $"CASE type WHEN 'view' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM {s}.sqlite_master WHERE type IN ('table','view') AND {UserObjects}",
+                        $"CASE type WHEN 'view' THEN 'VIEW' ELSE 'BASE TABLE' END AS TABLE_TYPE FROM {s}.sqlite_master WHERE type IN ('table','view') AND {UserObjects()}",
             "columns" => $"SELECT {Lit(dbName)} AS TABLE_CATALOG, 'dbo' AS TABLE_SCHEMA, m.name COLLATE NOCASE AS TABLE_NAME, p.name COLLATE NOCASE AS COLUMN_NAME, " +
                          "p.cid + 1 AS ORDINAL_POSITION, p.dflt_value AS COLUMN_DEFAULT, CASE WHEN p.\"notnull\" OR p.pk THEN 'NO' ELSE 'YES' END AS IS_NULLABLE, " +
                          "CASE WHEN lower(p.type) = 'integer' THEN 'int' ELSE lower(trim(CASE WHEN instr(p.type,'(') > 0 THEN substr(p.type, 1, instr(p.type,'(') - 1) ELSE p.type END)) END AS DATA_TYPE, " +
@@ -43,21 +44,22 @@ sealed partial class SqlSession
                          "CASE WHEN instr(p.type,'(') > 0 THEN CAST(substr(p.type, instr(p.type,'(') + 1) AS INTEGER) ELSE -1 END END AS CHARACTER_MAXIMUM_LENGTH, " +
                          "CASE WHEN lower(p.type) IN ('int','integer') THEN 10 WHEN lower(p.type) = 'bigint' THEN 19 WHEN lower(p.type) = 'float' THEN 53 END AS NUMERIC_PRECISION, " +
                          "CASE WHEN lower(p.type) LIKE '%char%' OR lower(p.type) LIKE '%text%' THEN 'SQL_Latin1_General_CP1_CI_AS' END AS COLLATION_NAME " +
-                         $"FROM {s}.sqlite_master m JOIN pragma_table_info(m.name, {Lit(schema)}) p WHERE m.type IN ('table','view') AND m.{UserObjects}",
-            "sys.tables" => $"SELECT name COLLATE NOCASE AS name, rootpage AS object_id, 1 AS schema_id, 'U' AS type, 'USER_TABLE' AS type_desc FROM {s}.sqlite_master WHERE type = 'table' AND {UserObjects}",
+                         $"FROM {s}.sqlite_master m JOIN pragma_table_info(m.name, {Lit(schema)}) p WHERE m.type IN ('table','view') AND {UserObjects("m.")}",
+            "sys.tables" => $"SELECT name COLLATE NOCASE AS name, rootpage AS object_id, 1 AS schema_id, 'U' AS type, 'USER_TABLE' AS type_desc FROM {s}.sqlite_master WHERE type = 'table' AND {UserObjects()}",
             "sys.views" => $"SELECT name COLLATE NOCASE AS name, rootpage AS object_id, 1 AS schema_id, 'V' AS type, 'VIEW' AS type_desc FROM {s}.sqlite_master WHERE type = 'view'",
             "sys.objects" or "sys.all_objects" => $"SELECT name COLLATE NOCASE AS name, rootpage AS object_id, 1 AS schema_id, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS type, " +
-                             $"CASE type WHEN 'table' THEN 'USER_TABLE' WHEN 'view' THEN 'VIEW' ELSE 'SQL_TRIGGER' END AS type_desc FROM {s}.sqlite_master WHERE type IN ('table','view','trigger') AND {UserObjects}",
+                             $"CASE type WHEN 'table' THEN 'USER_TABLE' WHEN 'view' THEN 'VIEW' ELSE 'SQL_TRIGGER' END AS type_desc FROM {s}.sqlite_master WHERE type IN ('table','view','trigger') AND {UserObjects()}",
             "sysobjects" => $"SELECT name COLLATE NOCASE AS name, rootpage AS id, CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS xtype, " +
-                            $"CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS type FROM {s}.sqlite_master WHERE type IN ('table','view','trigger') AND {UserObjects}",
+                            $"CASE type WHEN 'table' THEN 'U' WHEN 'view' THEN 'V' ELSE 'TR' END AS type FROM {s}.sqlite_master WHERE type IN ('table','view','trigger') AND {UserObjects()}",
             "sys.columns" => $"SELECT m.rootpage AS object_id, p.name COLLATE NOCASE AS name, p.cid + 1 AS column_id, CASE WHEN p.\"notnull\" THEN 0 ELSE 1 END AS is_nullable, " +
-                             $"CASE WHEN p.pk AND lower(p.type) = 'integer' THEN 1 ELSE 0 END AS is_identity FROM {s}.sqlite_master m JOIN pragma_table_info(m.name, {Lit(schema)}) p WHERE m.type IN ('table','view') AND m.{UserObjects}",
+                             $"CASE WHEN p.pk AND lower(p.type) = 'integer' THEN 1 ELSE 0 END AS is_identity FROM {s}.sqlite_master m JOIN pragma_table_info(m.name, {Lit(schema)}) p WHERE m.type IN ('table','view') AND {UserObjects("m.")}",
             "sys.indexes" => $"SELECT t.rootpage AS object_id, i.name COLLATE NOCASE AS name, 2 AS type, 'NONCLUSTERED' AS type_desc FROM {s}.sqlite_master i JOIN {s}.sqlite_master t ON t.name = i.tbl_name AND t.type = 'table' WHERE i.type = 'index'",
             "sys.schemas" => "SELECT 'dbo' AS name, 1 AS schema_id",
+            "sys.database_files" => $"SELECT 1 AS file_id, {Lit(dbName)} AS name, 0 AS type, 'ROWS' AS type_desc, {Lit(FileOf(dbName) ?? "")} AS physical_name, " +
+                                    $"(SELECT page_count FROM pragma_page_count({Lit(schema)})) * (SELECT page_size FROM pragma_page_size({Lit(schema)})) / 8192 AS size",
             _ => throw new TSqlError(208, $"Invalid object name '{view}'."),
         };
-        Exec($"CREATE TEMP VIEW IF NOT EXISTS {Id(name)} AS {body}");
-        return name;
+        return Lexer.Tokens("(" + body + ")");
     }
 
     static bool IsTableConstraint(List<Tok> d) => d.Count > 0 && (d[0].Is("CONSTRAINT") && d.Count > 2 && !d[2].Is("DEFAULT") || d[0].Is("PRIMARY") || d[0].Is("UNIQUE") || d[0].Is("FOREIGN") || d[0].Is("CHECK"));

@@ -11,6 +11,9 @@ sealed partial class SqlSession
     static readonly HashSet<string> StringFunctions = new(StringComparer.OrdinalIgnoreCase) {
         "UPPER", "LOWER", "LTRIM", "RTRIM", "TRIM", "SUBSTR", "REPLACE", "strftime", "group_concat", "printf", "IFNULL", "char", "hex" };
 
+    static readonly HashSet<string> NotAlias = new(StringComparer.OrdinalIgnoreCase) {
+        "WHERE", "JOIN", "INNER", "LEFT", "RIGHT", "FULL", "CROSS", "OUTER", "ON", "ORDER", "GROUP", "UNION", "HAVING", "LIMIT", "WITH", "EXCEPT", "INTERSECT", "SET", "OPTION" };
+
     static List<Tok> Now(bool utc = false) => Lexer.Tokens("strftime('%Y-%m-%d %H:%M:%f','now'" + (utc ? ")" : ",'localtime')"));
 
     List<Tok> Rw(List<Tok> input, Ctx ctx)
@@ -46,6 +49,10 @@ sealed partial class SqlSession
                         break;
                     case "TEXTIMAGE_ON": case "FILESTREAM_ON": i++; continue;
                     case "CURRENT_TIMESTAMP": o.AddRange(Now()); continue;
+                    case "SYSOBJECTS": case "SYSDATABASES":
+                        o.AddRange(CatalogView(null, x.U == "SYSOBJECTS" ? "sysobjects" : "sys.databases"));
+                        if (o[^1].IsOp(")") && !(Next().Is("AS") || Next().Kind == K.QId || Next().Kind == K.Word && !NotAlias.Contains(Next().Text))) { o.Add(Tok.W("AS")); o.Add(Tok.Q(x.Text)); }
+                        continue;
                     case "COLLATE":
                         o.Add(x);
                         o.Add(Tok.W(Regex.IsMatch(Next().Text, "_CS_|BIN", RegexOptions.IgnoreCase) ? "BINARY" : "NOCASE"));
@@ -91,10 +98,21 @@ sealed partial class SqlSession
         bool IsPart(int k, string s) => k < parts.Count && parts[k] != null && parts[k].IsName && parts[k].Text.Equals(s, StringComparison.OrdinalIgnoreCase);
         string db = null;
         List<Tok> rest;
-        if (IsPart(0, "INFORMATION_SCHEMA") && parts.Count == 2) { o.Add(Tok.Q(CatalogView(null, parts[1].Text))); return j; }
-        if (IsPart(1, "INFORMATION_SCHEMA") && parts.Count == 3) { o.Add(Tok.Q(CatalogView(parts[0].Text, parts[2].Text))); return j; }
-        if (IsPart(0, "sys") && parts.Count == 2) { o.Add(Tok.Q(CatalogView(null, "sys." + parts[1].Text))); return j; }
-        if (IsPart(1, "sys") && parts.Count == 3) { o.Add(Tok.Q(CatalogView(parts[0].Text, "sys." + parts[2].Text))); return j; }
+        List<Tok> view = null;
+        if (IsPart(0, "INFORMATION_SCHEMA") && parts.Count == 2) view = CatalogView(null, parts[1].Text);
+        else if (IsPart(1, "INFORMATION_SCHEMA") && parts.Count == 3) view = CatalogView(parts[0].Text, parts[2].Text);
+        else if (IsPart(0, "sys") && parts.Count == 2) view = CatalogView(null, "sys." + parts[1].Text);
+        else if (IsPart(1, "sys") && parts.Count == 3) view = CatalogView(parts[0].Text, "sys." + parts[2].Text);
+        else if (IsPart(0, "dbo") && IsPart(1, "sysobjects") && parts.Count == 2) view = CatalogView(null, "sysobjects");
+        if (view != null)
+        {
+            o.AddRange(view);
+            // the subquery takes the view's name unless the statement gives it an alias
+            var n = j < t.Count ? t[j] : null;
+            bool alias = n != null && (n.Is("AS") || n.Kind == K.QId || n.Kind == K.Word && !NotAlias.Contains(n.Text));
+            if (!alias && view[0].IsOp("(")) { o.Add(Tok.W("AS")); o.Add(Tok.Q(parts[^1].Text)); }
+            return j;
+        }
         if (IsPart(0, "dbo")) rest = parts.Skip(1).ToList();
         else if (parts.Count >= 3 && parts[0] != null) { db = parts[0].Text; rest = parts.Skip(2).ToList(); }
         else rest = parts;
@@ -355,7 +373,7 @@ sealed partial class SqlSession
         int? scale = type.Count >= 6 && type[3].IsOp(",") && type[4].Kind == K.Num ? int.Parse(type[4].Text, CultureInfo.InvariantCulture) : null;
         switch (tn)
         {
-            case "date": return Cat(L("date("), e, L(")"));
+            case "date": return Cat(L("strftime('%Y-%m-%d 00:00:00.000',"), e, L(")"));
             case "datetime": case "datetime2": case "smalldatetime": case "datetimeoffset":
                 if (style is 103 or 3 or 104 or 4 or 105 or 5)
                     return Cat(L("strftime('%Y-%m-%d %H:%M:%f', substr("), e, L(", 7, 4) || '-' || substr("), e, L(", 4, 2) || '-' || substr("), e, L(", 1, 2) || substr("), e, L(", 11))"));

@@ -31,7 +31,12 @@ sealed partial class SqlSession : IDisposable
     long tranId;
     byte[] tranDesc = new byte[8];
     bool nocount;
+    readonly HashSet<string> identityInsert = new(StringComparer.OrdinalIgnoreCase);
+    readonly Dictionary<string, int> attachedGen = new(StringComparer.OrdinalIgnoreCase);
+    // Sessions using a database as their current one, and a count bumped when a database file is
+    // dropped, renamed or restored (other sessions then detach their stale copy).
     static readonly Dictionary<string, int> inUse = new(StringComparer.OrdinalIgnoreCase);
+    static readonly Dictionary<string, int> generation = new(StringComparer.OrdinalIgnoreCase);
 
     public SqlSession(string dataDir) { dir = dataDir; }
 
@@ -89,10 +94,33 @@ sealed partial class SqlSession : IDisposable
 
     static int UsersOf(string file) { lock (inUse) return inUse.TryGetValue(file, out int n) ? n : 0; }
 
+    static int Generation(string name) { lock (generation) return generation.TryGetValue(name, out int g) ? g : 0; }
+
+    static void Bump(string name) { lock (generation) generation[name] = Generation(name) + 1; }
+
+    /// <summary>Detaches databases that were dropped, renamed or restored since they were attached.</summary>
+    void DetachStale()
+    {
+        if (tranDepth > 0 || conn == null) return;
+        foreach (var a in attached.ToList())
+            if (Generation(a) != attachedGen[a] || FileOf(a) == null) Detach(a);
+    }
+
+    /// <summary>After a pooled connection's reset: the login's database, default options, no temp
+    /// tables (the connection is opened again). True when the current database changed.</summary>
+    public bool Reset(string loginDatabase)
+    {
+        nocount = false;
+        identityInsert.Clear();
+        if (tranDepth > 0) { tranDepth = 0; try { Exec("ROLLBACK"); } catch (SqliteException) { } }
+        string old = Database;
+        OpenDatabase(loginDatabase);
+        return !old.Equals(Database, StringComparison.OrdinalIgnoreCase);
+    }
+
     void CloseConnection()
     {
         if (conn == null) return;
-        foreach (var a in attached) { var f = FileOf(a); if (f != null) Use(f, -1); }
         attached.Clear();
         var main = FileOf(Database);
         if (main != null) Use(main, -1);
@@ -129,7 +157,7 @@ sealed partial class SqlSession : IDisposable
         Exec($"ATTACH DATABASE {Lit(file)} AS {Id(NameOf(file))}");
         Exec($"PRAGMA {Id(NameOf(file))}.journal_mode=WAL");
         attached.Add(NameOf(file));
-        Use(file, +1);
+        attachedGen[NameOf(file)] = Generation(NameOf(file));
         return NameOf(file);
     }
 
@@ -138,7 +166,6 @@ sealed partial class SqlSession : IDisposable
         if (!attached.Contains(db)) return;
         Exec($"DETACH DATABASE {Id(db)}");
         attached.Remove(db);
-        var f = FileOf(db); if (f != null) Use(f, -1);
     }
 
     public static string Id(string s) => "\"" + s.Replace("\"", "\"\"") + "\"";
@@ -192,6 +219,7 @@ sealed partial class SqlSession : IDisposable
     public void Execute(string sql, Dictionary<string, object> parameters, TdsWriter w, bool inProc)
     {
         var ctx = new Ctx { W = w, DoneToken = inProc ? 0xFF : 0xFD };
+        DetachStale();
         if (parameters != null) foreach (var kv in parameters) ctx.Vars[kv.Key] = kv.Value;
         List<Stmt> stmts;
         try { stmts = new Parser(Lexer.Tokens(sql ?? "")).All(); }
@@ -350,6 +378,20 @@ sealed partial class SqlSession : IDisposable
                 for (int i = 0; i < n && i < raw.sqlite3_column_count(stmt); i++)
                     r[i] = raw.sqlite3_column_decltype(stmt, i).utf8_to_string();
         }
+        return r;
+    }
+
+    /// <summary>Name, declared type and origin (schema, table, column) of each result column.</summary>
+    List<(string name, string decl, string db, string table, string origin)> ColumnInfo(string sql)
+    {
+        var r = new List<(string, string, string, string, string)>();
+        int rc = raw.sqlite3_prepare_v2(conn.Handle, sql, out sqlite3_stmt stmt);
+        if (rc != 0) throw new SqliteException(raw.sqlite3_errmsg(conn.Handle).utf8_to_string(), rc);
+        using (stmt)
+            for (int i = 0; i < raw.sqlite3_column_count(stmt); i++)
+                r.Add((raw.sqlite3_column_name(stmt, i).utf8_to_string(), raw.sqlite3_column_decltype(stmt, i).utf8_to_string(),
+                       raw.sqlite3_column_database_name(stmt, i).utf8_to_string(), raw.sqlite3_column_table_name(stmt, i).utf8_to_string(),
+                       raw.sqlite3_column_origin_name(stmt, i).utf8_to_string()));
         return r;
     }
 

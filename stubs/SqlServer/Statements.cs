@@ -28,7 +28,7 @@ sealed partial class SqlSession
                     Query(Rw(t, ctx), ctx, 0xC1);
                     return;
                 }
-            case "INSERT": Query(Rw(t, ctx), ctx, 0xC3); return;
+            case "INSERT": Query(Rw(Insert(t), ctx), ctx, 0xC3); return;
             case "UPDATE": Query(Rw(t, ctx), ctx, 0xC5); return;
             case "DELETE": Query(Rw(t, ctx), ctx, 0xC4); return;
             case "WITH": Query(Rw(t, ctx), ctx, t.Any(x => x.Is("INSERT")) ? 0xC3 : t.Any(x => x.Is("UPDATE")) ? 0xC5 : t.Any(x => x.Is("DELETE")) ? 0xC4 : 0xC1); return;
@@ -202,6 +202,11 @@ sealed partial class SqlSession
             return;
         }
         if (t.Count > 2 && t[1].Is("NOCOUNT")) nocount = t[2].Is("ON");
+        if (t.Count > 2 && t[1].Is("IDENTITY_INSERT"))
+        {
+            var (_, table, next) = ObjectName(t, 2);
+            if (next < t.Count && t[next].Is("ON")) identityInsert.Add(table); else identityInsert.Remove(table);
+        }
         // SET LANGUAGE, DATEFORMAT, ANSI_*, QUOTED_IDENTIFIER, XACT_ABORT, TRANSACTION ISOLATION LEVEL, ...: accepted.
     }
 
@@ -311,6 +316,54 @@ sealed partial class SqlSession
         Done(ctx, false, 0, 0);
     }
 
+    /// <summary>The identity column of a table (its INTEGER PRIMARY KEY AUTOINCREMENT), or null.</summary>
+    string IdentityColumn(string schema, string table)
+    {
+        if (Scalar($"SELECT sql FROM {Id(schema)}.sqlite_master WHERE type = 'table' AND name = {Lit(table)} COLLATE NOCASE") is not string sql) return null;
+        var toks = Lexer.Tokens(sql);
+        int open = toks.FindIndex(x => x.IsOp("("));
+        return SplitCommas(toks.GetRange(open + 1, Close(toks, open) - open - 1)).FirstOrDefault(d => d.Any(x => x.Is("AUTOINCREMENT")))?[0].Text;
+    }
+
+    /// <summary>INSERT without a column list leaves the identity column out; an explicit value for it
+    /// needs IDENTITY_INSERT ON.</summary>
+    List<Tok> Insert(List<Tok> t)
+    {
+        int i = 1;
+        if (i < t.Count && t[i].Is("INTO")) i++;
+        if (i >= t.Count || !t[i].IsName) return t;
+        var (db, table, next) = ObjectName(t, i);
+        string schema = table.StartsWith('#') ? "temp" : db == null ? "main" : SchemaOf(db);
+        string identity = IdentityColumn(schema, table);
+        if (identity == null) return t;
+        if (next < t.Count && t[next].IsOp("("))
+        {
+            var cols = t.GetRange(next + 1, Close(t, next) - next - 1);
+            if (cols.Any(c => c.IsName && c.Text.Equals(identity, StringComparison.OrdinalIgnoreCase)) && !identityInsert.Contains(table))
+                throw new TSqlError(544, $"Cannot insert explicit value for identity column in table '{table}' when IDENTITY_INSERT is set to OFF.");
+            return t;
+        }
+        if (next >= t.Count || !(t[next].Is("VALUES") || t[next].Is("SELECT") || t[next].Is("WITH"))) return t;
+        if (identityInsert.Contains(table))
+            throw new TSqlError(8101, $"An explicit value for the identity column in table '{table}' can only be specified when a column list is used and IDENTITY_INSERT is ON.");
+        var list = new List<Tok> { Tok.O("(") };
+        using (var cmd = conn.CreateCommand())
+        {
+            cmd.CommandText = $"SELECT name FROM pragma_table_info({Lit(table)}, {Lit(schema)}) ORDER BY cid";
+            using var rd = cmd.ExecuteReader();
+            while (rd.Read())
+            {
+                if (rd.GetString(0).Equals(identity, StringComparison.OrdinalIgnoreCase)) continue;
+                if (list.Count > 1) list.Add(Tok.O(","));
+                list.Add(Tok.Q(rd.GetString(0)));
+            }
+        }
+        list.Add(Tok.O(")"));
+        var r = new List<Tok>(t);
+        r.InsertRange(next, list);
+        return r;
+    }
+
     // ---- databases ----
 
     void CreateDatabase(List<Tok> t, Ctx ctx)
@@ -341,7 +394,7 @@ sealed partial class SqlSession
                 throw new TSqlError(3702, $"Cannot drop database \"{name}\" because it is currently in use.");
             Detach(NameOf(file));
             if (UsersOf(file) > 0) throw new TSqlError(3702, $"Cannot drop database \"{name}\" because it is currently in use.");
-            SqliteConnection.ClearAllPools();
+            Bump(NameOf(file));
             foreach (var f in new[] { file, file + "-wal", file + "-shm" }) if (File.Exists(f)) File.Delete(f);
         }
         Done(ctx, false, 0, 0);
@@ -358,6 +411,7 @@ sealed partial class SqlSession
             string newName = t[6].Text;
             Detach(NameOf(file));
             if (UsersOf(file) > 0) throw new TSqlError(5030, "The database could not be exclusively locked to perform the operation.");
+            Bump(NameOf(file));
             foreach (var ext in new[] { "", "-wal", "-shm" })
                 if (File.Exists(file + ext)) File.Move(file + ext, Path.Combine(dir, newName + ".db" + ext));
         }
@@ -371,7 +425,7 @@ sealed partial class SqlSession
         string name = t[2].Kind == K.Var ? Convert.ToString(ctx.Vars[t[2].Text.Substring(1)]) : t[2].Text;
         int disk = t.FindIndex(x => x.Is("DISK"));
         if (disk < 0 || disk + 2 >= t.Count) throw new TSqlError(102, "Incorrect syntax near BACKUP.");
-        string path = Convert.ToString(Eval(new List<Tok> { t[disk + 2] }, ctx), CultureInfo.InvariantCulture);
+        string path = Convert.ToString(Eval(new List<Tok> { t[disk + 2] }, ctx), CultureInfo.InvariantCulture).Replace('\\', '/');
         if (tranDepth > 0) throw new TSqlError(3021, "Cannot perform a backup or restore operation within a transaction.");
         var schema = SchemaOf(name);
         var folder = Path.GetDirectoryName(Path.GetFullPath(path));
@@ -388,12 +442,13 @@ sealed partial class SqlSession
         if (!t[1].Is("DATABASE")) throw new TSqlError(3013, "Only RESTORE DATABASE is supported here.");
         string name = t[2].Text;
         int disk = t.FindIndex(x => x.Is("DISK"));
-        string path = Convert.ToString(Eval(new List<Tok> { t[disk + 2] }, ctx), CultureInfo.InvariantCulture);
+        string path = Convert.ToString(Eval(new List<Tok> { t[disk + 2] }, ctx), CultureInfo.InvariantCulture).Replace('\\', '/');
         if (!File.Exists(path)) throw new TSqlError(3201, $"Cannot open backup device '{path}'.");
         var file = FileOf(name) ?? Path.Combine(dir, name + ".db");
         if (name.Equals(Database, StringComparison.OrdinalIgnoreCase)) throw new TSqlError(3102, $"RESTORE cannot process database '{name}' because it is in use by this session.");
         Detach(name);
         if (UsersOf(file) > 0) throw new TSqlError(3101, "Exclusive access could not be obtained because the database is in use.");
+        Bump(name);
         foreach (var ext in new[] { "-wal", "-shm" }) if (File.Exists(file + ext)) File.Delete(file + ext);
         File.Copy(path, file, true);
         Done(ctx, false, 0, 0);
@@ -409,16 +464,15 @@ sealed partial class SqlSession
         var q = Rw(select, ctx);
         string target = name.StartsWith('#') ? "temp." + Id(name) : Qualified(db, name);
         var cols = new List<string>();
-        using (var cmd = Command(q, ctx))
-        using (var rd = cmd.ExecuteReader())
+        string sql = Lexer.Render(q);
+        var info = ColumnInfo(sql);
+        var identities = info.Where(c => c.table != null && c.origin != null && c.origin.Equals(IdentityColumn(c.db, c.table), StringComparison.OrdinalIgnoreCase)).ToList();
+        foreach (var c in info)
         {
-            var decls = DeclTypes(cmd.CommandText, rd.FieldCount);
-            for (int i = 0; i < rd.FieldCount; i++)
-            {
-                string decl = decls[i] ?? "";
-                if (decl.Equals("INTEGER", StringComparison.OrdinalIgnoreCase)) decl = "int";
-                cols.Add(Id(rd.GetName(i)) + " " + decl + (CharTypes.Contains(decl.Split('(')[0].Trim()) ? " COLLATE NOCASE" : ""));
-            }
+            string decl = c.decl ?? "";
+            if (identities.Count == 1 && identities[0] == c) decl = "INTEGER PRIMARY KEY AUTOINCREMENT";
+            else if (decl.Equals("INTEGER", StringComparison.OrdinalIgnoreCase)) decl = "int";
+            cols.Add(Id(c.name) + " " + decl + (CharTypes.Contains(decl.Split('(')[0].Trim()) ? " COLLATE NOCASE" : ""));
         }
         Exec($"CREATE TABLE {target} ({string.Join(", ", cols)})");
         var ins = Lexer.Tokens($"INSERT INTO {target}");
@@ -471,6 +525,7 @@ sealed partial class SqlSession
         var type = new List<Tok>();
         if (i < d.Count && d[i].IsName && !IsConstraintWord(d[i]))
         {
+            if (!Types.Contains(d[i].Text)) throw new TSqlError(2715, $"Column, parameter, or variable #1: Cannot find data type {d[i].Text}.");
             type.Add(Tok.W(d[i++].Text));
             if (i < d.Count && d[i].IsOp("(")) { int c = Close(d, i); type.AddRange(d.GetRange(i, c - i + 1)); i = c + 1; }
         }
@@ -514,34 +569,39 @@ sealed partial class SqlSession
         return r;
     }
 
+    static readonly HashSet<string> Types = new(StringComparer.OrdinalIgnoreCase) {
+        "bigint", "binary", "bit", "char", "character", "date", "datetime", "datetime2", "datetimeoffset", "dec", "decimal", "double", "float", "image",
+        "int", "integer", "money", "nchar", "ntext", "numeric", "nvarchar", "real", "rowversion", "smalldatetime", "smallint", "smallmoney", "sql_variant",
+        "sysname", "text", "time", "timestamp", "tinyint", "uniqueidentifier", "varbinary", "varchar", "xml", "national" };
+
     static bool IsConstraintWord(Tok t) => t.Is("NOT") || t.Is("NULL") || t.Is("PRIMARY") || t.Is("UNIQUE") || t.Is("DEFAULT")
         || t.Is("CONSTRAINT") || t.Is("REFERENCES") || t.Is("CHECK") || t.Is("IDENTITY") || t.Is("COLLATE");
 
+    /// <summary>CREATE [UNIQUE] [[NON]CLUSTERED] INDEX name ON table (columns) [INCLUDE (...)] [WHERE ...] [WITH (...)] [ON ...]</summary>
     void CreateIndex(List<Tok> t, Ctx ctx)
     {
-        var r = t.Where(x => !x.Is("CLUSTERED") && !x.Is("NONCLUSTERED")).ToList();
-        int inc = IndexAtDepth0(r, "INCLUDE");
-        if (inc > 0 && inc + 1 < r.Count && r[inc + 1].IsOp("(")) r.RemoveRange(inc, Close(r, inc + 1) - inc + 1);
-        int idx = r.FindIndex(x => x.Is("INDEX"));
-        int on = IndexAtDepth0(r, "ON", idx);
-        var (db, table, _) = ObjectName(r, on + 1);
-        string name = r[idx + 1].Text;
-        string schema = db == null ? "main" : SchemaOf(db);
-        // Index names are per table in SQL Server, per database in SQLite.
-        var owner = Scalar($"SELECT tbl_name FROM {Id(schema)}.sqlite_master WHERE type='index' AND name={Lit(name)} COLLATE NOCASE");
-        if (owner is string o && !o.Equals(table, StringComparison.OrdinalIgnoreCase)) r[idx + 1] = Tok.Q(table + "." + name);
-        if (db != null) r[idx + 1] = Tok.Q(r[idx + 1].Text);
-        var rw = Rw(r, ctx);
-        if (db != null)
+        int idx = t.FindIndex(x => x.Is("INDEX"));
+        bool unique = t.Take(idx).Any(x => x.Is("UNIQUE"));
+        string name = t[idx + 1].Text;
+        int on = IndexAtDepth0(t, "ON", idx);
+        if (on < 0) throw new TSqlError(102, "Incorrect syntax near INDEX.");
+        var (db, table, next) = ObjectName(t, on + 1);
+        if (next >= t.Count || !t[next].IsOp("(")) throw new TSqlError(102, $"Incorrect syntax near '{table}'.");
+        int close = Close(t, next);
+        var cols = Rw(t.GetRange(next, close - next + 1), ctx);
+        int where = IndexAtDepth0(t, "WHERE", close);
+        var filter = new List<Tok>();
+        if (where > 0)
         {
-            // CREATE INDEX schema.name ON table: SQLite puts the schema on the index name.
-            rw = Rw(r, ctx);
-            int ri = rw.FindIndex(x => x.Is("INDEX"));
-            int ron = rw.FindIndex(ri, x => x.Is("ON"));
-            int dot = rw.FindIndex(ron, x => x.IsOp("."));
-            if (dot > 0) { rw.RemoveRange(ron + 1, dot - ron); rw.InsertRange(ri + 1, new[] { Tok.Q(schema), Tok.O(".") }); }
+            int end = t.Count;
+            foreach (var stop in new[] { "WITH", "ON" }) { int k = IndexAtDepth0(t, stop, where); if (k > 0 && k < end) end = k; }
+            filter = Rw(t.GetRange(where, end - where), ctx);
         }
-        Exec(Lexer.Render(rw));
+        string schema = table.StartsWith('#') ? "temp" : db == null ? "main" : SchemaOf(db);
+        // Index names belong to a table in SQL Server, to the database in SQLite.
+        var owner = Scalar($"SELECT tbl_name FROM {Id(schema)}.sqlite_master WHERE type = 'index' AND name = {Lit(name)} COLLATE NOCASE");
+        if (owner is string o && !o.Equals(table, StringComparison.OrdinalIgnoreCase)) name = table + "." + name;
+        Exec($"CREATE {(unique ? "UNIQUE " : "")}INDEX {Id(schema)}.{Id(name)} ON {Id(table)} {Lexer.Render(cols)} {Lexer.Render(filter)}");
         Done(ctx, false, 0, 0);
     }
 

@@ -108,13 +108,14 @@ sealed class TdsReader
 /// <summary>One client connection: packet framing (plain or MARS/SMP) and request dispatch.</summary>
 sealed class TdsConnection
 {
-    sealed class Mux { public int Sid = -1; public uint SeqOut; public uint LastIn; public MemoryStream Buf = new(); public int Type = -1; }
+    sealed class Mux { public int Sid = -1; public uint SeqOut; public uint LastIn; public MemoryStream Buf = new(); public int Type = -1; public bool Reset; }
 
     readonly NetworkStream net;
     readonly SqlSession sql;
     readonly Dictionary<int, Mux> muxes = new();
     readonly Mux plain = new();
     int packetSize = 4096;
+    string loginDatabase;
     byte packetId;
 
     public TdsConnection(TcpClient client, string dataDir)
@@ -180,7 +181,7 @@ sealed class TdsConnection
     void OnPacket(Mux m, byte[] pkt)
     {
         int type = pkt[0], status = pkt[1];
-        if (m.Type < 0) m.Type = type;
+        if (m.Type < 0) { m.Type = type; m.Reset = (status & 0x18) != 0; }
         m.Buf.Write(pkt, 8, pkt.Length - 8);
         if ((status & 1) == 0)
         {
@@ -191,6 +192,12 @@ sealed class TdsConnection
         int msgType = m.Type;
         m.Buf.SetLength(0); m.Type = -1;
         var w = new TdsWriter();
+        if (m.Reset && loginDatabase != null)
+        {
+            string old = sql.Database;
+            if (sql.Reset(loginDatabase)) w.EnvChange(1, sql.Database, old);
+            w.EnvChangeBytes(18, Array.Empty<byte>(), Array.Empty<byte>());
+        }
         switch (msgType)
         {
             case 0x12: PreLogin(msg, w); Send(m, w.Ms.ToArray()); return;
@@ -255,6 +262,7 @@ sealed class TdsConnection
             w.Done(0xFD, TdsWriter.DoneError, 0, 0);
             return;
         }
+        loginDatabase = sql.Database;
         w.EnvChange(1, sql.Database, "master");
         w.Message(0xAB, 5701, 2, 0, $"Changed database context to '{sql.Database}'.");
         w.EnvChangeBytes(7, new byte[] { 0x09, 0x04, 0xD0, 0x00, 0x34 }, Array.Empty<byte>());

@@ -149,7 +149,7 @@ static class TdsTypes
 
     // ---- result sets ----
 
-    static readonly Regex DateLike = new(@"^\d{4}-\d{2}-\d{2}([ T]\d{2}:\d{2}(:\d{2}(\.\d+)?)?)?$", RegexOptions.Compiled);
+    static readonly Regex DateLike = new(@"^\d{4}-\d{2}-\d{2}[ T]\d{2}:\d{2}(:\d{2}(\.\d+)?)?$", RegexOptions.Compiled);
 
     /// <summary>The SQL Server type of a result column: from its declared type, else from its values.</summary>
     public static (ST type, int scale) ColumnType(string decl, List<object[]> rows, int col)
