@@ -175,11 +175,10 @@ Public Class DORRORIAForm
                 DebugLog(Now & " Debug log (ProcessDORRORIA exe) sPort: " & sPort)
 
                 DebugLog(Now & " Debug log (ProcessDORRORIA exe) arguments(1): " & argsDORRORIA(1))
-                ' Only SERVICE starts processing here. Any mode other than IMPORT or SERVICE ends
-                ' the process at once.
+                ' IMPORT and SERVICE start processing here. Any other mode ends the process at
+                ' once.
                 If argsDORRORIA(1).ToUpper = "IMPORT" Then
-
-
+                    DORRORIA("IMPORT")
                 ElseIf argsDORRORIA(1).ToUpper = "SERVICE" Then
                     DORRORIA("SERVICE")
                 Else
@@ -437,6 +436,8 @@ Public Class DORRORIAForm
                         Dim sDORRORIAPortServerS As String
                         Dim sDORRORIAServer As String
                         Dim sLSTCport As String
+                        ' No log read yet for this entry.
+                        ds = Nothing
 
                         If arg = "SERVICE" Then
                             aSplit = LSTClicenses(i).Split(vbTab)
@@ -687,7 +688,8 @@ Public Class DORRORIAForm
                         End If ' If Not bIgnore Then
 
 
-                        If arg = "SERVICE" Then
+                        ' An entry whose log was missing or ignored keeps its position.
+                        If arg = "SERVICE" AndAlso ds IsNot Nothing Then
                             LSTClicenses(i) = sDORRORIAPortServerS & vbTab & sDORRORIAServer &
                                 vbTab & sLSTCport & vbTab & DORRORIAFullPath & vbTab &
                                 aSplit(4) & vbTab &
@@ -751,9 +753,9 @@ Public Class DORRORIAForm
                             dtDetailedLogTableTmp.Rows(i)("UserHost").ToString = dtDetailedLogTableAppend.Rows(j)("UserHost").ToString And _
                             dtDetailedLogTableTmp.Rows(i)("LicHandle").ToString = dtDetailedLogTableAppend.Rows(j)("LicHandle").ToString) Then
 
-                            ' Both values were cut to whole minutes before storage, so their
-                            ' string forms compare equal when they fall in the same minute.
-                            If dtDetailedLogTableTmp.Rows(i)("CheckedOutDate").ToString = dtDetailedLogTableAppend.Rows(j)("SnapShotDate").ToString Then
+                            ' The check-in pairs a stored checkout that began no later (both cut
+                            ' to whole minutes); it once had to fall in the checkout's minute.
+                            If CDate(dtDetailedLogTableTmp.Rows(i)("CheckedOutDate")) <= CDate(dtDetailedLogTableAppend.Rows(j)("SnapShotDate")) Then
                                 dtRowtmp = dtDetailedLogTable.NewRow
                                 dtRowtmp("PortAtServer") = dtDetailedLogTableTmp.Rows(i)("PortAtServer")
                                 dtRowtmp("Port") = dtDetailedLogTableTmp.Rows(i)("Port")

@@ -160,6 +160,8 @@ Public Class DORRORIA_LogReader
                                 ' A line with too few words, or a second word without "@", throws
                                 ' in the parser and is skipped.
                                 Try
+                                    ' A line without a count has 0 licenses.
+                                    licenses = 0
                                     'parse text and add actions
                                     parseUserHostFeatureTexts(tempText, strFeature, strUsername, strHostname, strpID, licenses, iAction)
                                     clsActions.Add(strpID, strUsername, strHostname, strFeature, iAction, TempDate, "", licenses)
@@ -232,7 +234,7 @@ Public Class DORRORIA_LogReader
         'We can assume that the actiontype is the last word, It may have the comma attached to it.
         readerAction = appendAry.Last().ToLower()
 
-        ' licenses keeps the caller's previous value when the fourth word holds no "=number".
+        ' licenses keeps the value the caller set when the fourth word holds no "=number".
         Try
             Dim ary = appendAry(3)
             licenses = CInt(ary.Split("=")(1))
