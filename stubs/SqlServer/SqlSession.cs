@@ -38,7 +38,16 @@ sealed partial class SqlSession : IDisposable
     static readonly Dictionary<string, int> inUse = new(StringComparer.OrdinalIgnoreCase);
     static readonly Dictionary<string, int> generation = new(StringComparer.OrdinalIgnoreCase);
 
+    public volatile bool Cancelled;
+
     public SqlSession(string dataDir) { dir = dataDir; }
+
+    /// <summary>Attention: stops the running statement (called from the connection's reading thread).</summary>
+    public void Interrupt()
+    {
+        Cancelled = true;
+        try { var c = conn; if (c != null) raw.sqlite3_interrupt(c.Handle); } catch (Exception) { }
+    }
 
     // ---- databases ----
 
@@ -224,7 +233,7 @@ sealed partial class SqlSession : IDisposable
         List<Stmt> stmts;
         try { stmts = new Parser(Lexer.Tokens(sql ?? "")).All(); }
         catch (Exception e) { Error(ctx, 102, "Incorrect syntax: " + e.Message); return; }
-        foreach (var s in stmts) { Run(s, ctx); if (ctx.Stop) break; }
+        foreach (var s in stmts) { Run(s, ctx); if (ctx.Stop || Cancelled) break; }
     }
 
     /// <summary>RPC of a procedure other than sp_executesql.</summary>
@@ -268,7 +277,7 @@ sealed partial class SqlSession : IDisposable
         {
             case null: return;
             case BlockStmt b:
-                foreach (var x in b.Body) { Run(x, ctx); if (ctx.Stop) return; }
+                foreach (var x in b.Body) { Run(x, ctx); if (ctx.Stop || Cancelled) return; }
                 return;
             case IfStmt f:
                 for (int guard = 0; guard < 1000000; guard++)
@@ -280,7 +289,7 @@ sealed partial class SqlSession : IDisposable
                     if (!f.While) { Run(cond ? f.Then : f.Else, ctx); return; }
                     if (!cond) return;
                     Run(f.Then, ctx);
-                    if (ctx.Stop) return;
+                    if (ctx.Stop || Cancelled) return;
                 }
                 return;
             case TryStmt t:

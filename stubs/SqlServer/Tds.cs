@@ -125,8 +125,31 @@ sealed class TdsConnection
         sql = new SqlSession(dataDir);
     }
 
+    sealed record Request(Mux Mux, int Type, byte[] Msg, bool Reset);
+    readonly System.Collections.Concurrent.BlockingCollection<Request> requests = new();
+    volatile Mux busy;
+
+    /// <summary>Reads packets; complete requests are run one after another on a second thread, so an
+    /// attention (cancel) can interrupt the statement running for its session.</summary>
     public void Run()
     {
+        var worker = new Thread(() =>
+        {
+            try
+            {
+                foreach (var r in requests.GetConsumingEnumerable())
+                {
+                    busy = r.Mux;
+                    try { Process(r); }
+                    finally { busy = null; }
+                }
+            }
+            catch (IOException) { }
+            catch (ObjectDisposedException) { }
+            catch (Exception e) { Console.Error.WriteLine(e); }
+            finally { sql.Dispose(); net.Dispose(); }
+        }) { IsBackground = true };
+        worker.Start();
         try
         {
             while (true)
@@ -162,7 +185,7 @@ sealed class TdsConnection
         catch (IOException) { }
         catch (ObjectDisposedException) { }
         catch (Exception e) { Console.Error.WriteLine(e); }
-        finally { sql.Dispose(); net.Dispose(); }
+        finally { requests.CompleteAdding(); }
     }
 
     byte[] ReadExact(int n)
@@ -185,14 +208,21 @@ sealed class TdsConnection
         m.Buf.Write(pkt, 8, pkt.Length - 8);
         if ((status & 1) == 0)
         {
-            if (m.Sid >= 0) SendSmp(m, 0x02, Array.Empty<byte>());
+            if (m.Sid >= 0) lock (net) SendSmp(m, 0x02, Array.Empty<byte>());
             return;
         }
-        var msg = m.Buf.ToArray();
-        int msgType = m.Type;
+        var req = new Request(m, m.Type, m.Buf.ToArray(), m.Reset);
         m.Buf.SetLength(0); m.Type = -1;
+        if (req.Type == 0x06 && busy == m) sql.Interrupt();
+        requests.Add(req);
+    }
+
+    void Process(Request req)
+    {
+        var (m, msgType, msg, reset) = req;
         var w = new TdsWriter();
-        if (m.Reset && loginDatabase != null)
+        if (msgType == 0x06) sql.Cancelled = false;
+        if (reset && loginDatabase != null)
         {
             string old = sql.Database;
             if (sql.Reset(loginDatabase)) w.EnvChange(1, sql.Database, old);
@@ -333,6 +363,11 @@ sealed class TdsConnection
     }
 
     void Send(Mux m, byte[] data)
+    {
+        lock (net) SendPackets(m, data);
+    }
+
+    void SendPackets(Mux m, byte[] data)
     {
         int max = packetSize - 8;
         int pos = 0;
