@@ -265,10 +265,11 @@ Module modDatabase
         Return value
     End Function
 
-    ' The checkout time the open session had when it was first stored.
+    ' The checkout time the open session had when it was first stored; NULL when the row carries
+    ' none (008 adds a stored checkout to the sessions only when this differs from its checkout time).
     Private Function CheckedOutDateOrg(ByVal row As System.Data.DataRow) As Object
         If row.Table.Columns.Contains("CheckedOutDateOrg") AndAlso Not IsDBNull(row("CheckedOutDateOrg")) Then Return row("CheckedOutDateOrg")
-        Return DbValue(row("CheckedOutDate"))
+        Return DBNull.Value
     End Function
 
     Private Function LicenseSystems(ByVal dt As System.Data.DataTable) As System.Collections.Generic.List(Of String)
