@@ -61,28 +61,37 @@ static class Server
         return ok;
     }
 
-    /// <summary>SQL Server Resolution Protocol: answers CLNT_BCAST_EX / CLNT_UCAST_EX / CLNT_UCAST_INST.</summary>
+    /// <summary>SQL Server Resolution Protocol: answers CLNT_BCAST_EX / CLNT_UCAST_EX / CLNT_UCAST_INST on
+    /// UDP 1434 (loopback). While another instance holds the port, tries again now and then.</summary>
     static void StartBrowser(int port)
     {
-        UdpClient udp;
-        try { udp = new UdpClient(new IPEndPoint(IPAddress.Loopback, 1434)); }
-        catch (SocketException) { Console.Error.WriteLine("UDP 1434 is taken: no browser answers from this instance"); return; }
         new Thread(() =>
         {
+            UdpClient udp = null;
+            bool told = false;
+            while (udp == null)
+            {
+                try { udp = new UdpClient(new IPEndPoint(IPAddress.Loopback, 1434)); }
+                catch (SocketException)
+                {
+                    if (!told) Console.Error.WriteLine("UDP 1434 is taken: no browser answers from this instance while it is");
+                    told = true;
+                    Thread.Sleep(5000);
+                }
+            }
+            string text = $"ServerName;{Name};InstanceName;MSSQLSERVER;IsClustered;No;Version;16.0.1000.6;tcp;{port};;";
+            var body = Encoding.ASCII.GetBytes(text);
+            var resp = new byte[3 + body.Length];
+            resp[0] = 0x05;
+            BitConverter.GetBytes((ushort)body.Length).CopyTo(resp, 1);
+            body.CopyTo(resp, 3);
             while (true)
             {
                 try
                 {
                     var from = new IPEndPoint(IPAddress.Any, 0);
                     var req = udp.Receive(ref from);
-                    if (req.Length == 0 || req[0] is not (2 or 3 or 4)) continue;
-                    string text = $"ServerName;{Name};InstanceName;MSSQLSERVER;IsClustered;No;Version;16.0.1000.6;tcp;{port};;";
-                    var body = Encoding.ASCII.GetBytes(text);
-                    var resp = new byte[3 + body.Length];
-                    resp[0] = 0x05;
-                    BitConverter.GetBytes((ushort)body.Length).CopyTo(resp, 1);
-                    body.CopyTo(resp, 3);
-                    udp.Send(resp, resp.Length, from);
+                    if (req.Length > 0 && req[0] is 2 or 3 or 4) udp.Send(resp, resp.Length, from);
                 }
                 catch (Exception e) { Console.Error.WriteLine(e.Message); }
             }

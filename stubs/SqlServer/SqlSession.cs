@@ -331,9 +331,11 @@ sealed partial class SqlSession : IDisposable
 
     SqliteCommand Command(List<Tok> toks, Ctx ctx)
     {
+        // T-SQL variable names ignore case, SQLite parameter names don't.
+        toks = toks.Select(t => t.Kind == K.Var ? new Tok(K.Var, t.Text.ToLowerInvariant()) : t).ToList();
         var cmd = conn.CreateCommand();
         cmd.CommandText = Lexer.Render(toks);
-        foreach (var t in toks.Where(t => t.Kind == K.Var).Select(t => t.Text).Distinct(StringComparer.OrdinalIgnoreCase))
+        foreach (var t in toks.Where(t => t.Kind == K.Var).Select(t => t.Text).Distinct())
         {
             if (!ctx.Vars.TryGetValue(t.Substring(1), out var v))
                 throw new TSqlError(137, $"Must declare the scalar variable \"{t}\".");
