@@ -554,9 +554,10 @@ Public Class beta_lm_Form
 
                                 DebugLog(Now() & " Debug log (Process BETALM) tempPath=" & tempPath)
 
-                                ' After this call, lShift_LastRowID and strShift_LastRowString
-                                ' hold the values that are written back to the registry below, and
-                                ' the next service run resumes from them.
+                                ' The reader returns the new position in its Output3 table; it
+                                ' is read back below and written to the registry, and the next
+                                ' service run resumes from it. dtIn holds this entry only.
+                                dtIn.Clear()
                                 dtIn = X.fillDataTable(bReRead, tempPath, 0, lShift_LastRowID, strShift_LastRowString, 0, "", dtIn)
 
                                 ' This marker string resets the position to the start of the log.
@@ -576,6 +577,7 @@ Public Class beta_lm_Form
                                 DS = Nothing
 
                                 DS = X.RunLogReader(dtIn)
+                                If DS.Tables.Contains("Output3") Then DR = DS.Tables("Output3").Rows(dtIn.Rows.Count - 1) : lShift_LastRowID = DR("LastRowId") : strShift_LastRowString = DR("LastRowString")
 
                                 If Not DS Is Nothing Then
                                     If DS.Tables.Count > 0 Then
