@@ -31,6 +31,7 @@ sealed partial class SqlSession : IDisposable
     long tranId;
     byte[] tranDesc = new byte[8];
     bool nocount;
+    readonly HashSet<string> savepoints = new(StringComparer.OrdinalIgnoreCase);
     readonly HashSet<string> identityInsert = new(StringComparer.OrdinalIgnoreCase);
     readonly Dictionary<string, int> attachedGen = new(StringComparer.OrdinalIgnoreCase);
     // Sessions using a database as their current one, and a count bumped when a database file is
@@ -202,6 +203,7 @@ sealed partial class SqlSession : IDisposable
     {
         if (tranDepth == 0) throw new TSqlError(3902, "The COMMIT TRANSACTION request has no corresponding BEGIN TRANSACTION.");
         if (--tranDepth > 0) return;
+        savepoints.Clear();
         Exec("COMMIT");
         w.EnvChangeBytes(9, Array.Empty<byte>(), tranDesc);
     }
@@ -211,29 +213,36 @@ sealed partial class SqlSession : IDisposable
         if (tranDepth == 0) throw new TSqlError(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.");
         if (savepoint != null) { Exec("ROLLBACK TO " + Id(savepoint)); return; }
         tranDepth = 0;
+        savepoints.Clear();
         try { Exec("ROLLBACK"); } catch (SqliteException) { }
         w.EnvChangeBytes(10, Array.Empty<byte>(), tranDesc);
     }
+
+    public bool IsSavepoint(string name) => savepoints.Contains(name);
 
     public void SaveTran(string name)
     {
         if (tranDepth == 0) throw new TSqlError(628, "Cannot issue SAVE TRANSACTION when there is no active transaction.");
         Exec("SAVEPOINT " + Id(name));
+        savepoints.Add(name);
     }
 
     // ---- batches ----
 
     public void Batch(string sql, TdsWriter w) => Execute(sql, null, w, false);
 
-    public void Execute(string sql, Dictionary<string, object> parameters, TdsWriter w, bool inProc)
+
+    /// <summary>Runs a batch; returns its variables (for output parameters).</summary>
+    public Dictionary<string, object> Execute(string sql, Dictionary<string, object> parameters, TdsWriter w, bool inProc)
     {
         var ctx = new Ctx { W = w, DoneToken = inProc ? 0xFF : 0xFD };
         DetachStale();
         if (parameters != null) foreach (var kv in parameters) ctx.Vars[kv.Key] = kv.Value;
         List<Stmt> stmts;
         try { stmts = new Parser(Lexer.Tokens(sql ?? "")).All(); }
-        catch (Exception e) { Error(ctx, 102, "Incorrect syntax: " + e.Message); return; }
+        catch (Exception e) { Error(ctx, 102, "Incorrect syntax: " + e.Message); return ctx.Vars; }
         foreach (var s in stmts) { Run(s, ctx); if (ctx.Stop || Cancelled) break; }
+        return ctx.Vars;
     }
 
     /// <summary>RPC of a procedure other than sp_executesql.</summary>

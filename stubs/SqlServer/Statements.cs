@@ -45,8 +45,9 @@ sealed partial class SqlSession
             case "COMMIT": CommitTran(ctx.W); Done(ctx, false, 0, 0); return;
             case "ROLLBACK":
                 {
-                    string sp = t.Count > 2 && At(1).Is("TRAN") || At(1).Is("TRANSACTION") ? (t.Count > 2 ? (At(2).Kind == K.Var ? Convert.ToString(ctx.Vars[At(2).Text.Substring(1)]) : At(2).Text) : null) : null;
-                    RollbackTran(ctx.W, sp);
+                    // ROLLBACK TRAN name goes back to a savepoint of that name, else rolls the whole transaction back
+                    string name = t.Count > 2 && (At(1).Is("TRAN") || At(1).Is("TRANSACTION")) ? (At(2).Kind == K.Var ? Convert.ToString(ctx.Vars[At(2).Text.Substring(1)]) : At(2).Text) : null;
+                    RollbackTran(ctx.W, name != null && savepoints.Contains(name) ? name : null);
                     Done(ctx, false, 0, 0);
                     return;
                 }

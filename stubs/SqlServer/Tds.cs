@@ -319,25 +319,34 @@ sealed class TdsConnection
             else proc = r.UStr(nameLen);
             r.U16(); // option flags
             var pars = new List<(string name, object value)>();
+            var outputs = new List<(int ordinal, string name, ST type, int scale)>();
             while (!r.End)
             {
                 byte peek = msg[r.Pos];
                 if (peek == 0x80 || peek == 0xFF) { r.B(); break; }
                 string name = r.BVarChar();
-                r.B(); // status flags
-                pars.Add((name, TdsTypes.ReadParamValue(r)));
+                int status = r.B();
+                pars.Add((name, TdsTypes.ReadParamValue(r, out var st, out int scale)));
+                if ((status & 1) != 0) outputs.Add((pars.Count - 1, name, st, scale));
             }
+            Dictionary<string, object> vars = null;
             if (proc.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) && pars.Count > 0)
             {
                 var values = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
                 for (int i = 2; i < pars.Count; i++) values[pars[i].name.TrimStart('@')] = pars[i].value;
-                sql.Execute(Convert.ToString(pars[0].value), values, w, true);
+                vars = sql.Execute(Convert.ToString(pars[0].value), values, w, true);
             }
             else
             {
                 sql.ExecProc(proc, pars, w);
             }
             w.B(0x79); w.I32(0);
+            foreach (var (ordinal, name, type, scale) in outputs)
+            {
+                object v = vars != null && vars.TryGetValue(name.TrimStart('@'), out var x) ? x : pars[ordinal].value;
+                try { TdsTypes.WriteReturnValue(w, ordinal, name, type, scale, v); }
+                catch (Exception) { TdsTypes.WriteReturnValue(w, ordinal, name, type, scale, DBNull.Value); }
+            }
             w.Done(0xFE, 0, 0xE0, 0);
         }
     }
@@ -353,8 +362,9 @@ sealed class TdsConnection
             {
                 case 5: sql.BeginTran(w); break;
                 case 7: sql.CommitTran(w); break;
-                case 8: sql.RollbackTran(w, null); break;
-                case 9: r.B(); sql.SaveTran(r.BVarChar()); break;
+                // the savepoint name's length is given in bytes here
+                case 8: { string name = r.End ? "" : r.UStr(r.B() / 2); sql.RollbackTran(w, name == "" || !sql.IsSavepoint(name) ? null : name); break; }
+                case 9: sql.SaveTran(r.UStr(r.B() / 2)); break;
                 default: w.Message(0xAA, 40000, 1, 16, "Distributed transactions are not supported."); break;
             }
         }

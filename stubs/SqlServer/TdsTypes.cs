@@ -17,7 +17,37 @@ static class TdsTypes
 
     // ---- parameters ----
 
-    public static object ReadParamValue(TdsReader r)
+    /// <summary>A parameter's value; st and scale tell its declared type, for an output parameter's answer.</summary>
+    public static object ReadParamValue(TdsReader r, out ST st, out int scale)
+    {
+        int start = r.Pos;
+        var v = ReadParamValue(r);
+        int end = r.Pos;
+        r.Pos = start;
+        int type = r.B();
+        int len = type is 0x26 or 0x68 or 0x6D or 0x6E or 0x6F or 0x24 or 0x6A or 0x6C ? r.B() : 0;
+        int max = type is 0xE7 or 0xA5 or 0xEF or 0xA7 or 0xAF or 0xAD ? r.U16() : 0;
+        scale = type is 0x6A or 0x6C ? r.Bytes(2)[1] : type is 0x3C or 0x7A or 0x6E ? 4 : 0;
+        if (type == 0x26) type = len switch { 8 => 0x7F, 2 => 0x34, 1 => 0x30, _ => 0x38 };
+        if (type == 0x6D) type = len == 4 ? 0x3B : 0x3E;
+        st = type switch
+        {
+            0x38 => ST.Int, 0x7F => ST.BigInt, 0x34 => ST.SmallInt, 0x30 => ST.TinyInt,
+            0x32 or 0x68 => ST.Bit,
+            0x3E => ST.Float, 0x3B => ST.Real,
+            0x3D or 0x3A or 0x6F or 0x28 or 0x2A or 0x2B => ST.DateTime,
+            0x6A or 0x6C or 0x3C or 0x7A or 0x6E => ST.Decimal,
+            0x24 => ST.Guid,
+            0xA5 or 0xAD => max == 0xFFFF ? ST.VarBinaryMax : ST.VarBinary,
+            0x22 => ST.VarBinaryMax,
+            0x63 or 0x23 or 0xF1 => ST.NVarCharMax,
+            _ => max == 0xFFFF ? ST.NVarCharMax : ST.NVarChar,
+        };
+        r.Pos = end;
+        return v;
+    }
+
+    static object ReadParamValue(TdsReader r)
     {
         int type = r.B();
         switch (type)
@@ -241,6 +271,25 @@ static class TdsTypes
         foreach (var (name, type, scale) in cols)
         {
             w.I32(0); w.U16(0x09);
+            WriteTypeInfo(w, type, scale);
+            w.BVarChar(name.Length > 128 ? name.Substring(0, 128) : name);
+        }
+    }
+
+    /// <summary>RETURNVALUE: an output parameter's value after the call.</summary>
+    public static void WriteReturnValue(TdsWriter w, int ordinal, string name, ST type, int scale, object value)
+    {
+        w.B(0xAC); w.U16(ordinal); w.BVarChar(name); w.B(1); w.I32(0); w.U16(0x09);
+        WriteTypeInfo(w, type, scale);
+        var cols = new List<(string, ST, int)> { (name, type, scale) };
+        var row = new TdsWriter();
+        WriteRow(row, cols, new[] { ToSqlite(value) });
+        w.Bytes(row.Ms.ToArray().AsSpan(1).ToArray());
+    }
+
+    static void WriteTypeInfo(TdsWriter w, ST type, int scale)
+    {
+        {
             switch (type)
             {
                 case ST.Int: w.B(0x26); w.B(4); break;
@@ -258,7 +307,6 @@ static class TdsTypes
                 case ST.VarBinary: w.B(0xA5); w.U16(8000); break;
                 case ST.VarBinaryMax: w.B(0xA5); w.U16(0xFFFF); break;
             }
-            w.BVarChar(name.Length > 128 ? name.Substring(0, 128) : name);
         }
     }
 
