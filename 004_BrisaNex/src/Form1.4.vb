@@ -309,7 +309,7 @@ Partial Public Class Form1
         Return True
     End Function
 
-    Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SelectAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectAllToolStripMenuItem.Click
         Dim intLstIndex As Integer
         ' With an empty list the loop body never runs.
         For intLstIndex = 0 To CheckedListBoxApplications.Items.Count - 1
@@ -317,14 +317,14 @@ Partial Public Class Form1
         Next
     End Sub
 
-    Private Sub DeseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DeseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DeseToolStripMenuItem.Click
         Dim intLstIndex As Integer
         For intLstIndex = 0 To CheckedListBoxApplications.Items.Count - 1
             CheckedListBoxApplications.SetItemChecked(intLstIndex, False)
         Next
     End Sub
 
-    Private Sub TextBoxMain_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub TextBoxMain_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxMain.TextChanged
         Dim appRegKey As String
         ' Writing under HKEY_LOCAL_MACHINE needs write access to this key; without it SetValue
         ' throws, and nothing here catches it.
@@ -335,7 +335,7 @@ Partial Public Class Form1
         My.Computer.Registry.SetValue(appRegKey, "MDBDBA", TextBoxMain.Text)
     End Sub
 
-    Private Sub rbtnDBSQL_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub rbtnDBSQL_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbtnDBSQL.CheckedChanged
         ' Reads both buttons instead of the sender because the event fires for the button being
         ' unchecked as well. This keeps exactly one group enabled; if neither is checked, nothing
         ' changes.

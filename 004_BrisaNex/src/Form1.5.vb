@@ -426,8 +426,8 @@ Partial Public Class Form1
             End Try
 
             Try
-                ' Explicit definition with AppName as the primary key. The insert step uses SELECT
-                ' *, so the source must have these ten columns in this order.
+                ' Explicit definition with AppName as the primary key. The insert step names these
+                ' ten columns, so the source's identity AppID is left out.
                 SQLwC.CommandText = "CREATE TABLE " & NewDbName & "..[tblAppName]([AppName] [nvarchar](100) NOT NULL PRIMARY KEY, [Description] [nvarchar](255) NULL,[NoLog] [bit] NULL,[EmailNotificationPercentageLevel] [int] NULL, [EmailNotificationLicensesLeft] [int] NULL,[EmailNotificationLicensesMax] [int] NULL, [EmailNotificationDenials] [bit] NULL,	[MaxLic] [int] NULL,[PriceFactorPerHour] [real] NULL, [DisplayAsUser] [bit] NULL)"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
@@ -549,7 +549,7 @@ Partial Public Class Form1
             End Try
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblAppName] SELECT * FROM [tblAppName]"
+                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblAppName] SELECT AppName,[Description],NoLog,EmailNotificationPercentageLevel,EmailNotificationLicensesLeft,EmailNotificationLicensesMax,EmailNotificationDenials,MaxLic,PriceFactorPerHour,DisplayAsUser FROM [tblAppName]"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -577,7 +577,7 @@ Partial Public Class Form1
 
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblHostDetails] SELECT * FROM [tblHostDetails]"
+                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblHostDetails] SELECT HostName,HostDescription1,HostDescription2,HostIPv4,HostIPv6 FROM [tblHostDetails]"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -679,14 +679,14 @@ Partial Public Class Form1
 
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserDetails] SELECT * FROM [tblUserDetails]"
+                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserDetails] SELECT UserName,UserDescription1,UserDescription2,UserDescription3 FROM [tblUserDetails]"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
             End Try
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserNameGroup] SELECT * FROM [tblUserNameGroup]"
+                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserNameGroup] SELECT UserName,GroupId FROM [tblUserNameGroup]"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -694,7 +694,7 @@ Partial Public Class Form1
 
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserNameHostGroup] SELECT * FROM [tblUserNameHostGroup]"
+                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserNameHostGroup] SELECT HostName,HostGroupId FROM [tblUserNameHostGroup]"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())

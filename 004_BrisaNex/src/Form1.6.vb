@@ -1,7 +1,8 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub btnSQLBkpLoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnSQLBkpLoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSQLBkpLoc.Click
         Dim bckPath As New FolderBrowserDialog()
 
         If bckPath.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -10,7 +11,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub txtSQLBkpLoc_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtSQLBkpLoc_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtSQLBkpLoc.TextChanged
         My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "MDFDBA", txtSQLBkpLoc.Text)
         My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "DBType", "MSSQL")
         My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLServerName", txtServerName.Text.Trim)
@@ -627,6 +628,51 @@ Partial Public Class Form1
         Me.PerformLayout()
 
     End Sub
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
     Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents ButtonExit As System.Windows.Forms.Button
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Button4 As System.Windows.Forms.Button
+    Friend WithEvents TextBoxBackup As System.Windows.Forms.TextBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents LabelFileSize1 As System.Windows.Forms.Label
+    Friend WithEvents LabelLogData As System.Windows.Forms.Label
+    Friend WithEvents LabelDetailedLogData As System.Windows.Forms.Label
+    Friend WithEvents DateTimePicker1 As System.Windows.Forms.DateTimePicker
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents DateTimePicker2 As System.Windows.Forms.DateTimePicker
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents ContextMenuStrip1 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents SelectAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents CheckBoxDelete As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox2 As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Friend WithEvents ButtonMove As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents CheckBoxDelete0 As System.Windows.Forms.CheckBox
+    Friend WithEvents rbtnSrvrAuth As System.Windows.Forms.RadioButton
+    Friend WithEvents rbtnWinAuth As System.Windows.Forms.RadioButton
+    Friend WithEvents btnSQLBkpLoc As System.Windows.Forms.Button
+    Friend WithEvents txtSQLBkpLoc As System.Windows.Forms.TextBox
+    Friend WithEvents lblSQLBkpLoc As System.Windows.Forms.Label
+    Friend WithEvents txtBackupDBName As System.Windows.Forms.TextBox
+    Friend WithEvents lblBackupDBName As System.Windows.Forms.Label
+    Friend WithEvents txtUsrPwd As System.Windows.Forms.TextBox
+    Friend WithEvents lblPassword As System.Windows.Forms.Label
+    Friend WithEvents txtUsrId As System.Windows.Forms.TextBox
+    Friend WithEvents txtDBName As System.Windows.Forms.TextBox
+    Friend WithEvents txtServerName As System.Windows.Forms.TextBox
+    Friend WithEvents lblUserId As System.Windows.Forms.Label
+    Friend WithEvents lblDBName As System.Windows.Forms.Label
+    Friend WithEvents lblServerName As System.Windows.Forms.Label
+    Friend WithEvents gpxBoxDBSelection As System.Windows.Forms.GroupBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
 
 End Class

@@ -4,7 +4,7 @@ Imports System.Data.OleDb
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Private Sub ButtonMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtonMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMove.Click
         Dim sender1 As Button = CType(sender, Button)
         Dim strMove As String = "Move"
         Dim strDelete As String = "Delete"
