@@ -38,9 +38,13 @@ namespace MiroTo
                             AzureClientSecret = string.IsNullOrEmpty(subKey.GetValue("ClientSecret") as string) ? string.Empty : Decrypt(subKey.GetValue("ClientSecret") as string);
 
 
-                            var clientSecretCredential = new ClientSecretCredential(tenantId, clientId, AzureClientSecret);
+                            // AuthorityHost and GraphBaseUrl (plain values) point sign-in and Graph at another host; unset, the
+                            // SDK's defaults. Set, no instance discovery at Microsoft, the token goes to that Graph host, and a plain
+                            // HttpClient stands in for the SDK's WinHTTP handler (none under Mono).
+                            string authorityHost = subKey.GetValue("AuthorityHost") as string, graphBaseUrl = subKey.GetValue("GraphBaseUrl") as string;
+                            var clientSecretCredential = new ClientSecretCredential(tenantId, clientId, AzureClientSecret, new ClientSecretCredentialOptions { AuthorityHost = authorityHost == null ? null : new Uri(authorityHost), DisableInstanceDiscovery = authorityHost != null });
 
-                            graphClient = new GraphServiceClient(clientSecretCredential);
+                            graphClient = graphBaseUrl == null ? new GraphServiceClient(clientSecretCredential) : new GraphServiceClient(new System.Net.Http.HttpClient(), new Microsoft.Graph.Authentication.AzureIdentityAuthenticationProvider(clientSecretCredential, new[] { new Uri(graphBaseUrl).Host }, isCaeEnabled: true), graphBaseUrl);
                         }
                     }
                 }

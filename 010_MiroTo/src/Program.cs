@@ -447,11 +447,11 @@ namespace MiroTo
         }
         public static async Task DeleteUserMap(int userID)
         {
-            await DeleteCommonFunction(@"delete FROM tblUserNameGroup where UserID = @ParameterValue", userID);
+            await DeleteCommonFunction(@"delete FROM tblUserNameGroup where UserName = @ParameterValue", userID);
         }
         public static async Task DeleteHostMap(int hostID)
         {
-            await DeleteCommonFunction(@"delete FROM tblUserNameHostGroup where HostID= @ParameterValue", hostID);
+            await DeleteCommonFunction(@"delete FROM tblUserNameHostGroup where HostName= @ParameterValue", hostID);
         }
 
         public static async Task DeletePropertie(string PropertiesName)
