@@ -127,16 +127,14 @@ namespace Xceed.Grid
         private void Rebuild()
         {
             DataGridView view = grid.View;
-            int index = view.Columns.IndexOf(ViewColumn);
-            List<object> values = new List<object>();
-            foreach (DataGridViewRow row in view.Rows) values.Add(row.Cells[index].Value);
             DataGridViewColumn old = ViewColumn;
             ViewColumn = MakeViewColumn();
-            view.Columns.RemoveAt(index);
-            view.Columns.Insert(index, ViewColumn);
+            // The new column goes in before the old one leaves: a grid left with no column loses its rows.
+            view.Columns.Insert(old.Index, ViewColumn);
+            foreach (DataGridViewRow row in view.Rows)
+                if (!row.IsNewRow) row.Cells[ViewColumn.Index].Value = row.Cells[old.Index].Value;
+            view.Columns.Remove(old);
             old.Dispose();
-            for (int i = 0; i < values.Count && i < view.Rows.Count; i++)
-                if (!view.Rows[i].IsNewRow) view.Rows[i].Cells[index].Value = values[i];
         }
     }
 }

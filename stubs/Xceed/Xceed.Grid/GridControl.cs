@@ -50,6 +50,7 @@ namespace Xceed.Grid
             View.AllowUserToAddRows = false;
             View.AllowUserToDeleteRows = false;
             View.ColumnHeadersVisible = false;
+            View.RowHeadersWidth = 24;
             View.SelectionMode = DataGridViewSelectionMode.FullRowSelect;
             View.MultiSelect = false;
             View.EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2;
@@ -208,12 +209,16 @@ namespace Xceed.Grid
             row.OnCellValueChanged(row.Cells[e.ColumnIndex]);
         }
 
-        /// <summary>The user began a row in the new-row line: it becomes a data row.</summary>
+        /// <summary>The user began a row in the new-row line: it becomes a data row, and the values
+        /// typed while it was the new-row line are reported as its changes.</summary>
         private void View_UserAddedRow(object sender, DataGridViewRowEventArgs e)
         {
             int index = e.Row.Index - 1;
             if (index < 0) return;
-            OnInitializingNewDataRow(RowFor(View.Rows[index]));
+            DataRow row = RowFor(View.Rows[index]);
+            OnInitializingNewDataRow(row);
+            foreach (Cell cell in row.Cells)
+                if (cell.Value != null) row.OnCellValueChanged(cell);
         }
     }
 

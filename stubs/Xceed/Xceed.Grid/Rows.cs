@@ -95,7 +95,11 @@ namespace Xceed.Grid
 
         internal override void SetValue(Column column, object value)
         {
-            ViewRow.Cells[column.Index].Value = value;
+            // A cell the view is editing would later write its editor's older text back.
+            DataGridViewCell cell = ViewRow.Cells[column.Index];
+            if (ViewRow.DataGridView != null && ViewRow.DataGridView.IsCurrentCellInEditMode && ViewRow.DataGridView.CurrentCell == cell)
+                ViewRow.DataGridView.EndEdit();
+            cell.Value = value;
         }
 
         internal override bool IsReadOnly(Column column)
