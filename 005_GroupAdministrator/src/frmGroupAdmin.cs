@@ -833,6 +833,7 @@ namespace Group_Administrator
                 }
                 if (rows.Count == 0)
                 {
+                    isEdited = false;
                     MessageBox.Show(this, "There are no changes to save.", strTitle, MessageBoxButtons.OK, MessageBoxIcon.Information);
                     return;
                 }
