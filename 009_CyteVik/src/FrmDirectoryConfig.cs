@@ -361,10 +361,10 @@ namespace CyteVik
                             var clientSecretCredential = new Azure.Identity.ClientSecretCredential(
                            txtAzureTenantID.Text.Trim(),
                            txtAzureClientID.Text.Trim(),
-                           txtAzureClientSecret.Text.Trim()
+                           txtAzureClientSecret.Text.Trim(), AzureOptions()
                            );
 
-                            var graphClient = new GraphServiceClient(clientSecretCredential, null, null);
+                            var graphClient = AzureGraphClient(clientSecretCredential);
                             // Fetching users is only a credential check. The result is not used,
                             // and any failure reaches the user as the exception message below.
                             var users = await graphClient.Users.GetAsync();
@@ -550,10 +550,10 @@ namespace CyteVik
                             var clientSecretCredential = new Azure.Identity.ClientSecretCredential(
                                 txtAzureTenantID.Text.Trim(),
                                 txtAzureClientID.Text.Trim(),
-                                txtAzureClientSecret.Text.Trim()
+                                txtAzureClientSecret.Text.Trim(), AzureOptions()
                             );
 
-                            var graphClient = new GraphServiceClient(clientSecretCredential, null, null);
+                            var graphClient = AzureGraphClient(clientSecretCredential);
                             var users = await graphClient.Users.GetAsync();
 
                             // Azure values are written only after the Graph call succeeds; on
@@ -1060,13 +1060,33 @@ namespace CyteVik
             }
         }
 
+        // AuthorityHost and GraphBaseUrl under the AzureAD key point sign-in and Graph elsewhere, as
+        // for the sync program (GraphHelper); unset, the SDK's defaults.
+        private static string AzureSetting(string name)
+        {
+            using (RegistryKey hk = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64))
+            using (RegistryKey key = hk.OpenSubKey(@"SOFTWARE\WOW6432Node\FENROTOR World\FENROTOR FlexReport Core\LDAP\AzureAD\"))
+                return key == null ? null : key.GetValue(name) as string;
+        }
+
+        private static Azure.Identity.ClientSecretCredentialOptions AzureOptions()
+        {
+            return new Azure.Identity.ClientSecretCredentialOptions { AuthorityHost = AzureSetting("AuthorityHost") == null ? null : new Uri(AzureSetting("AuthorityHost")) };
+        }
+
+        private static GraphServiceClient AzureGraphClient(Azure.Core.TokenCredential credential)
+        {
+            string baseUrl = AzureSetting("GraphBaseUrl");
+            return baseUrl == null ? new GraphServiceClient(credential, null, null) : new GraphServiceClient(new System.Net.Http.HttpClient(), new Microsoft.Graph.Authentication.AzureIdentityAuthenticationProvider(credential, new[] { new Uri(baseUrl).Host }, isCaeEnabled: true), baseUrl);
+        }
+
         private void ExecuteADService(object sender, ElapsedEventArgs e)
         {
             try
             {
                 // The sync program must sit in the same folder as this assembly, and it runs with
                 // that folder as its working directory.
-                string filePath = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) + "\\FENROTOR Directory Sync.exe";
+                string filePath = Path.Combine(Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location), "FENROTOR Directory Sync.exe");
                 if (File.Exists(filePath))
                 {
                     ProcessStartInfo startInfo = new ProcessStartInfo

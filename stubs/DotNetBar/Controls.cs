@@ -55,7 +55,7 @@ namespace DevComponents.DotNetBar
 namespace DevComponents.DotNetBar.Controls
 {
     /// <summary>A panel with a title band showing its Text above its content.</summary>
-    public class GroupPanel : Panel
+    public partial class GroupPanel : Panel
     {
         private const int TitleHeight = 20;
 

@@ -4,7 +4,7 @@ namespace DevComponents.DotNetBar
 {
     public enum eCornerType { Inherit, Square, Rounded }
     public enum eButtonStyle { Default, ImageAndText }
-    public enum eButtonColor { Orange, OrangeWithBackground }
+    public enum eButtonColor { Orange, OrangeWithBackground, Magenta, BlueWithBackground }
     public enum eColorSchemePart
     {
         None, BarBackground, ItemCheckedBackground, ItemPressedBackground2, ItemText,
