@@ -5,6 +5,7 @@
 // SelectedTabChanging with the tab left and the tab chosen, and unless the handler cancels, selects
 // the tab and shows the control attached to it (the panels fill the rest of the control).
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
@@ -51,6 +52,7 @@ namespace DevComponents.DotNetBar
     {
         private const int StripHeight = 22;
         private readonly FlowLayoutPanel strip = new FlowLayoutPanel();
+        private readonly Dictionary<SuperTabItem, Button> buttons = new Dictionary<SuperTabItem, Button>();
         private SuperTabItem selected;
         private int selectedIndex = -1;
         private bool initializing;
@@ -137,26 +139,31 @@ namespace DevComponents.DotNetBar
         }
 
         /// <summary>One button per visible tab, the selected one in the selected font; only the
-        /// selected tab's attached control is shown.</summary>
+        /// selected tab's attached control is shown. The buttons live as long as their tabs, so a
+        /// click's handler may select another tab.</summary>
         private void ShowTabs()
         {
-            foreach (Control c in strip.Controls) c.Dispose();
-            strip.Controls.Clear();
             foreach (BaseItem item in Tabs)
             {
                 SuperTabItem tab = item as SuperTabItem;
-                if (tab == null || !tab.Visible) continue;
-                Button b = new Button();
+                if (tab == null) continue;
+                Button b;
+                if (!buttons.TryGetValue(tab, out b))
+                {
+                    b = new Button();
+                    b.FlatStyle = FlatStyle.Flat;
+                    b.AutoSize = true;
+                    b.Margin = new Padding(1, 0, 1, 0);
+                    b.Height = StripHeight;
+                    b.Click += (s, e) => Select(tab);
+                    buttons.Add(tab, b);
+                    strip.Controls.Add(b);
+                }
                 b.Text = tab.Text;
-                b.FlatStyle = FlatStyle.Flat;
+                b.Visible = tab.Visible;
                 b.FlatAppearance.BorderSize = tab == selected ? 1 : 0;
                 b.BackColor = tab == selected ? SystemColors.Window : SystemColors.Control;
                 b.Font = tab == selected ? SelectedTabFont : TabFont;
-                b.AutoSize = true;
-                b.Margin = new Padding(1, 0, 1, 0);
-                b.Height = StripHeight;
-                b.Click += (s, e) => Select(tab);
-                strip.Controls.Add(b);
             }
             foreach (BaseItem item in Tabs)
             {
