@@ -122,7 +122,7 @@ Public Class FlexHTMLGen
             Dim rootTarget As String = mFolder & "\"
             Dim rootlink As String = My.Computer.FileSystem.GetParentPath(rootTarget) & "\"
 
-            minicontent = My.Computer.FileSystem.ReadAllText(htmpath).Split(vbCrLf)
+            minicontent = My.Computer.FileSystem.ReadAllText(htmpath).Split({vbCrLf}, StringSplitOptions.None)
             If minicontent.Length > 0 Then
                 For Each tline In minicontent
 
@@ -163,7 +163,8 @@ Public Class FlexHTMLGen
                         ' undoes the path mapping done in Save.
                         tImg = Replace(tImg, "../", rootlink)
                         tImg = Replace(tImg, "./", rootTarget)
-                        tImg = Replace(tImg, "/", "\").Trim ' try to fin "..\" or ".\"
+                        ' The platform's separator: Mono can't load an image from a "\" path.
+                        tImg = Replace(tImg, "/", IO.Path.DirectorySeparatorChar).Trim ' try to fin "..\" or ".\"
                     ElseIf tline Like "*<span class=""caption""><p>*</p></span>*" Then
                         tline = Replace(tline, "<span class=""caption""><p>", "")
                         tDesc = Replace(tline, "</p></span>", "")
@@ -223,6 +224,8 @@ Public Class FlexHTMLGen
                 .FileName = tFile,
                 .UseShellExecute = True
             }
+            ' Mono's shell execute finds xdg-open but never runs it: there the page goes to xdg-open.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then pi = New ProcessStartInfo("xdg-open", """" & tFile.Replace("\", "/") & """")
             Process.Start(pi)
         End If
     End Sub
@@ -321,9 +324,10 @@ Public Class FlexHTMLGen
             tlink = My.Application.Info.DirectoryPath & "\" & "StyleSheet.css"
             ttarget = mFolder & "\" & "StyleSheet.css"
             ' Skipped when the page folder is the program folder, where the file would be copied
-            ' onto itself. AllDialogs lets the shell ask before overwriting.
+            ' onto itself. AllDialogs lets the shell ask before overwriting. FileIO.FileSystem is
+            ' called directly: Mono's My.Computer.FileSystem.CopyFile with a UIOption copies a folder.
             If tlink <> ttarget Then
-                My.Computer.FileSystem.CopyFile(tlink, ttarget, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs)
+                Microsoft.VisualBasic.FileIO.FileSystem.CopyFile(tlink, ttarget, Microsoft.VisualBasic.FileIO.UIOption.AllDialogs)
             End If
         Catch ex As Exception
             Err.Clear()
@@ -381,9 +385,10 @@ Public Class FlexHTMLGen
     Public Function GetImageSize(imagepath As String) As Size
         Dim mPicBox As New PictureBox
         mPicBox.Load(imagepath)
-        ' With AutoSize the box takes the image's own size. Load throws for a missing or
+        ' With AutoSize the box takes the image's own size, but Mono leaves a box without a parent
+        ' at its default size, so the image's size is returned. Load throws for a missing or
         ' unreadable file, and Save catches that.
         mPicBox.SizeMode = PictureBoxSizeMode.AutoSize
-        Return mPicBox.Size
+        Return mPicBox.Image.Size
     End Function
 End Class
