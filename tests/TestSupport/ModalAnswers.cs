@@ -29,6 +29,8 @@ namespace TestSupport
                 {
                     if (!f.Modal || answered.Contains(f) || this.answers.Count == 0) continue;
                     answered.Add(f);
+                    // A file dialog shown again reuses its window: once hidden it is answered anew.
+                    f.VisibleChanged += (o, a) => { if (!f.Visible) answered.Remove(f); };
                     FieldInfo text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
                     Seen.Add(text != null ? (string)text.GetValue(f) : f.Text);
                     this.answers.Dequeue()(f);
@@ -46,6 +48,9 @@ namespace TestSupport
         /// <summary>Types the files into a file dialog's name box and presses Open (or Save).</summary>
         public static Action<Form> ChooseFiles(params string[] paths)
         {
+            // Mono's file dialog opens in its remembered last folder or, that one gone, in the
+            // Desktop folder, and with that missing it refuses every name with a message box.
+            System.IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop, Environment.SpecialFolderOption.DoNotVerify));
             return f =>
             {
                 List<Control> controls = f.Controls.Cast<Control>().ToList();
