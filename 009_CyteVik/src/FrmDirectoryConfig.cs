@@ -361,10 +361,10 @@ namespace CyteVik
                             var clientSecretCredential = new Azure.Identity.ClientSecretCredential(
                            txtAzureTenantID.Text.Trim(),
                            txtAzureClientID.Text.Trim(),
-                           txtAzureClientSecret.Text.Trim(), AzureOptions()
+                           txtAzureClientSecret.Text.Trim(), GraphHelper.CredentialOptions(AzureSetting("AuthorityHost"))
                            );
 
-                            var graphClient = AzureGraphClient(clientSecretCredential);
+                            var graphClient = GraphHelper.CreateGraphClient(clientSecretCredential, AzureSetting("GraphBaseUrl"));
                             // Fetching users is only a credential check. The result is not used,
                             // and any failure reaches the user as the exception message below.
                             var users = await graphClient.Users.GetAsync();
@@ -550,10 +550,10 @@ namespace CyteVik
                             var clientSecretCredential = new Azure.Identity.ClientSecretCredential(
                                 txtAzureTenantID.Text.Trim(),
                                 txtAzureClientID.Text.Trim(),
-                                txtAzureClientSecret.Text.Trim(), AzureOptions()
+                                txtAzureClientSecret.Text.Trim(), GraphHelper.CredentialOptions(AzureSetting("AuthorityHost"))
                             );
 
-                            var graphClient = AzureGraphClient(clientSecretCredential);
+                            var graphClient = GraphHelper.CreateGraphClient(clientSecretCredential, AzureSetting("GraphBaseUrl"));
                             var users = await graphClient.Users.GetAsync();
 
                             // Azure values are written only after the Graph call succeeds; on
@@ -1061,23 +1061,12 @@ namespace CyteVik
         }
 
         // AuthorityHost and GraphBaseUrl under the AzureAD key point sign-in and Graph elsewhere, as
-        // for the sync program (GraphHelper); unset, the SDK's defaults.
+        // for the sync program (GraphHelper.CreateGraphClient); unset, the SDK's defaults.
         private static string AzureSetting(string name)
         {
             using (RegistryKey hk = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64))
             using (RegistryKey key = hk.OpenSubKey(@"SOFTWARE\WOW6432Node\FENROTOR World\FENROTOR FlexReport Core\LDAP\AzureAD\"))
                 return key == null ? null : key.GetValue(name) as string;
-        }
-
-        private static Azure.Identity.ClientSecretCredentialOptions AzureOptions()
-        {
-            return new Azure.Identity.ClientSecretCredentialOptions { AuthorityHost = AzureSetting("AuthorityHost") == null ? null : new Uri(AzureSetting("AuthorityHost")) };
-        }
-
-        private static GraphServiceClient AzureGraphClient(Azure.Core.TokenCredential credential)
-        {
-            string baseUrl = AzureSetting("GraphBaseUrl");
-            return baseUrl == null ? new GraphServiceClient(credential, null, null) : new GraphServiceClient(new System.Net.Http.HttpClient(), new Microsoft.Graph.Authentication.AzureIdentityAuthenticationProvider(credential, new[] { new Uri(baseUrl).Host }, isCaeEnabled: true), baseUrl);
         }
 
         private void ExecuteADService(object sender, ElapsedEventArgs e)

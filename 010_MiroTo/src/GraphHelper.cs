@@ -38,13 +38,9 @@ namespace MiroTo
                             AzureClientSecret = string.IsNullOrEmpty(subKey.GetValue("ClientSecret") as string) ? string.Empty : Decrypt(subKey.GetValue("ClientSecret") as string);
 
 
-                            // AuthorityHost and GraphBaseUrl (plain values) point sign-in and Graph at another host; unset, the
-                            // SDK's defaults. Set, no instance discovery at Microsoft, the token goes to that Graph host, and a plain
-                            // HttpClient stands in for the SDK's WinHTTP handler (none under Mono).
-                            string authorityHost = subKey.GetValue("AuthorityHost") as string, graphBaseUrl = subKey.GetValue("GraphBaseUrl") as string;
-                            var clientSecretCredential = new ClientSecretCredential(tenantId, clientId, AzureClientSecret, new ClientSecretCredentialOptions { AuthorityHost = authorityHost == null ? null : new Uri(authorityHost), DisableInstanceDiscovery = authorityHost != null });
+                            var clientSecretCredential = new ClientSecretCredential(tenantId, clientId, AzureClientSecret, CredentialOptions(subKey.GetValue("AuthorityHost") as string));
 
-                            graphClient = graphBaseUrl == null ? new GraphServiceClient(clientSecretCredential) : new GraphServiceClient(new System.Net.Http.HttpClient(), new Microsoft.Graph.Authentication.AzureIdentityAuthenticationProvider(clientSecretCredential, new[] { new Uri(graphBaseUrl).Host }, isCaeEnabled: true), graphBaseUrl);
+                            graphClient = CreateGraphClient(clientSecretCredential, subKey.GetValue("GraphBaseUrl") as string);
                         }
                     }
                 }
@@ -57,6 +53,19 @@ namespace MiroTo
             }
 
         }
+        // AuthorityHost and GraphBaseUrl (plain values beside TenantId) point sign-in and Graph at another host; unset, the
+        // SDK's defaults. Set, no instance discovery at Microsoft, the token goes to that Graph host, and a plain
+        // HttpClient stands in for the SDK's WinHTTP handler (none under Mono). 009 signs in the same way.
+        public static ClientSecretCredentialOptions CredentialOptions(string authorityHost)
+        {
+            return new ClientSecretCredentialOptions { AuthorityHost = authorityHost == null ? null : new Uri(authorityHost), DisableInstanceDiscovery = authorityHost != null };
+        }
+
+        public static GraphServiceClient CreateGraphClient(Azure.Core.TokenCredential credential, string graphBaseUrl)
+        {
+            return graphBaseUrl == null ? new GraphServiceClient(credential) : new GraphServiceClient(new System.Net.Http.HttpClient(), new Microsoft.Graph.Authentication.AzureIdentityAuthenticationProvider(credential, new[] { new Uri(graphBaseUrl).Host }, isCaeEnabled: true), graphBaseUrl);
+        }
+
         public static async Task<bool> GetUsersMapGroupsAsync()
         {
             bool bReturn = false;
