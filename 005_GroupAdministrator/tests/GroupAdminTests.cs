@@ -152,15 +152,7 @@ namespace Group_Administrator.Tests
 
         private static string[] Db(string query)
         {
-            using (SqlConnection c = new SqlConnection(ConfigurationManager.ConnectionStrings["ConnectionStringServer"].ConnectionString))
-            {
-                c.Open();
-                List<string> rows = new List<string>();
-                using (SqlDataReader r = new SqlCommand(query, c).ExecuteReader())
-                    while (r.Read())
-                        rows.Add(string.Join("|", Enumerable.Range(0, r.FieldCount).Select(i => Convert.ToString(r.GetValue(i)))));
-                return rows.ToArray();
-            }
+            return SqlServerFixture.Rows(ConfigurationManager.ConnectionStrings["ConnectionStringServer"].ConnectionString, query, "|");
         }
 
         private const string AppLinks = "SELECT g.AppGroupName, a.AppName FROM tblAppGroupsJunction g JOIN tblAppName a ON a.AppID = g.AppName WHERE a.AppName LIKE 'f%' ORDER BY a.AppName";

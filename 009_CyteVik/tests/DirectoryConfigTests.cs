@@ -214,15 +214,7 @@ namespace CyteVik.Tests
 
         private static string[] Db(string query)
         {
-            using (SqlConnection c = new SqlConnection(ConfigurationManager.ConnectionStrings["Connectionstring"].ConnectionString))
-            {
-                c.Open();
-                List<string> rows = new List<string>();
-                using (SqlDataReader r = new SqlCommand(query, c).ExecuteReader())
-                    while (r.Read())
-                        rows.Add(string.Join("|", Enumerable.Range(0, r.FieldCount).Select(i => Convert.ToString(r.GetValue(i)))));
-                return rows.ToArray();
-            }
+            return SqlServerFixture.Rows(ConfigurationManager.ConnectionStrings["Connectionstring"].ConnectionString, query, "|");
         }
 
         private const string Properties = "SELECT PropertiesName, PropertiesType FROM tblPropertiesList ORDER BY PropertiesType, PropertiesName";

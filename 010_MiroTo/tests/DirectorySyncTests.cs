@@ -103,14 +103,6 @@ public class DirectorySyncTests
 
     static string[] Rows(SqlServerStandIn sql, string query)
     {
-        var rows = new List<string>();
-        using (var conn = new SqlConnection(sql.ConnectionString()))
-        using (var cmd = new SqlCommand(query, conn))
-        {
-            conn.Open();
-            using (var r = cmd.ExecuteReader())
-                while (r.Read()) rows.Add(r[0] + ":" + r[1]);
-        }
-        return rows.ToArray();
+        return SqlServerFixture.Rows(sql.ConnectionString(), query, ":");
     }
 }

@@ -49,17 +49,7 @@ Public Class OBVATIATests
 
     ''' <summary>Each row's columns joined by spaces; times as HH:mm.</summary>
     Private Shared Function Rows(sql As SqlServerStandIn, query As String) As String()
-        Dim result As New List(Of String)
-        Using conn As New SqlConnection(sql.ConnectionString())
-            conn.Open()
-            Using reader = New SqlCommand(query, conn).ExecuteReader()
-                While reader.Read()
-                    result.Add(String.Join(" ", Enumerable.Range(0, reader.FieldCount).Select(
-                        Function(i) If(TypeOf reader(i) Is Date, CDate(reader(i)).ToString("HH:mm"), reader(i).ToString()))))
-                End While
-            End Using
-        End Using
-        Return result.ToArray()
+        Return SqlServerFixture.Rows(sql.ConnectionString(), query, " ", "HH:mm")
     End Function
 
     ''' <summary>LSTClicenses as the program left it (Mono keeps the registry in values.xml).</summary>

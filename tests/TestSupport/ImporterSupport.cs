@@ -13,10 +13,13 @@ namespace TestSupport
         public readonly SqlServerStandIn Sql = new SqlServerStandIn();
 
         /// <summary>Each row's columns joined by spaces; dates as "MM-dd HH:mm".</summary>
-        public string[] Rows(string query)
+        public string[] Rows(string query) => Rows(Sql.ConnectionString(), query);
+
+        /// <summary>Each row of the query's result, its columns joined by separator; dates in dateFormat.</summary>
+        public static string[] Rows(string connectionString, string query, string separator = " ", string dateFormat = "MM-dd HH:mm")
         {
             var rows = new List<string>();
-            using (var c = new SqlConnection(Sql.ConnectionString()))
+            using (var c = new SqlConnection(connectionString))
             using (var cmd = new SqlCommand(query, c))
             {
                 c.Open();
@@ -25,8 +28,8 @@ namespace TestSupport
                     {
                         var cells = new string[r.FieldCount];
                         for (int i = 0; i < cells.Length; i++)
-                            cells[i] = r[i] is DateTime d ? d.ToString("MM-dd HH:mm") : r[i].ToString();
-                        rows.Add(string.Join(" ", cells));
+                            cells[i] = r[i] is DateTime d ? d.ToString(dateFormat) : r[i].ToString();
+                        rows.Add(string.Join(separator, cells));
                     }
             }
             return rows.ToArray();
