@@ -8,8 +8,9 @@ Namespace RanorexReader
     '''   time;event;feature;user;host;session id;leased count
     '''   2026-03-02 08:15:00;Lease;Ranorex Studio;anna;pc-anna;1001;1
     '''   2026-03-02 11:40:12;Release;Ranorex Studio;anna;pc-anna;1001;1
-    ''' A Lease opens the session with that id, a Release closes it. A session begun before the file
-    ''' has only DateAndTimeOut, one still open at its end only DateAndTimeIn (the other is DBNull).
+    ''' A Lease opens the session with that id (DateAndTimeOut, the checkout), a Release closes it
+    ''' (DateAndTimeIn, the check-in). A session begun before the file has only DateAndTimeIn, one
+    ''' still open at its end only DateAndTimeOut (the other is DBNull).
     ''' Lines with any other event, such as a header, are skipped.
     ''' </summary>
     Public Class RanorexReader
@@ -55,10 +56,10 @@ Namespace RanorexReader
                     Table_D.Rows.Add(dr)
                 End If
                 If sEvent = "LEASE" Then
-                    dr("DateAndTimeIn") = DateAndTime
+                    dr("DateAndTimeOut") = DateAndTime
                     openRows(sSession) = dr
                 Else
-                    dr("DateAndTimeOut") = DateAndTime
+                    dr("DateAndTimeIn") = DateAndTime
                     openRows.Remove(sSession)
                 End If
             Next

@@ -32,8 +32,8 @@ Public Class JalvaToTests
 
             Assert.Equal(0, prog.Run("JalvaTo.exe", logPath, "RNX01"))
 
-            Assert.Equal({"RNX01 anna pc-anna Ranorex Studio 03-02 08:15 03-02 11:40 1001 1",
-                          "RNX01 bert pc-bert Ranorex Runtime 03-02 09:00 03-02 12:05 1002 2"},
+            Assert.Equal({"RNX01 anna pc-anna Ranorex Studio 03-02 11:40 03-02 08:15 1001 1",
+                          "RNX01 bert pc-bert Ranorex Runtime 03-02 12:05 03-02 09:00 1002 2"},
                          db.Rows("SELECT ServerName, UserName, UserHost, AppName, DateField, CheckedOutDate, LicHandle, Licenses FROM tblUserDetailedLog ORDER BY UserName"))
         End Using
     End Sub
@@ -45,10 +45,10 @@ Public Class JalvaToTests
 
         Dim table As DataTable = New RanorexReader.RanorexReader().ReadData(logPath, True, 0, "").Tables("Detailed")
 
-        Assert.Equal({"erik Ranorex Studio pc-erik 999 1  03-02 07:50",
-                      "anna Ranorex Studio pc-anna 1001 1 03-02 08:15 03-02 11:40",
-                      "bert Ranorex Runtime pc-bert 1002 2 03-02 09:00 03-02 12:05",
-                      "carl Ranorex Studio pc-carl 1003 1 03-02 10:00 "},
+        Assert.Equal({"erik Ranorex Studio pc-erik 999 1 03-02 07:50 ",
+                      "anna Ranorex Studio pc-anna 1001 1 03-02 11:40 03-02 08:15",
+                      "bert Ranorex Runtime pc-bert 1002 2 03-02 12:05 03-02 09:00",
+                      "carl Ranorex Studio pc-carl 1003 1  03-02 10:00"},
                      table.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r("UserName"), r("Feature"), r("HostName"), r("SessionId"), r("LeasedCount"),
                          If(IsDBNull(r("DateAndTimeIn")), "", CDate(r("DateAndTimeIn")).ToString("MM-dd HH:mm")),
                          If(IsDBNull(r("DateAndTimeOut")), "", CDate(r("DateAndTimeOut")).ToString("MM-dd HH:mm")))).ToArray())

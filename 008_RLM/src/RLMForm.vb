@@ -1100,7 +1100,7 @@ Public Class RLMForm
         DebugLog(Now() & " RLM AppendTo DB 2c")
         Try
             ' When this run found open checkouts they are handed to the store. When it found
-            ' none, the stored set is cleared, so next run's matching starts empty.
+            ' none, the stored RLM rows are cleared, so next run's matching starts empty.
             ' prevTransaction is always Nothing here.
             If Not dtDetailedLogTablePrev Is Nothing AndAlso dtDetailedLogTablePrev.Rows.Count > 0 Then
                 DebugLog(Now() & " RLM PutLogTablePrev append count: " & dtDetailedLogTablePrev.Rows.Count.ToString)
@@ -1114,11 +1114,11 @@ Public Class RLMForm
 
             Else
                 If Not MDBstring = String.Empty Then
-                    MDBClearLogTablePrev(cnn1)
+                    MDBClearLogTablePrev(cnn1, "RLM")
                 ElseIf Not dbstring = String.Empty Then
-                    SQLServer_ClearLogTablePrev(sqlConn)
+                    SQLServer_ClearLogTablePrev(sqlConn, "RLM")
                 ElseIf Not serverstring = String.Empty Then
-                    SQLServer_ClearLogTablePrev(sqlConn)
+                    SQLServer_ClearLogTablePrev(sqlConn, "RLM")
                 End If
             End If
         Catch ex As Exception

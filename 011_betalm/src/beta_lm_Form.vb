@@ -790,14 +790,14 @@ Public Class beta_lm_Form
                     SQLServer_PutLogTablePrev(sqlConn, sqltran, dtDetailedLogTableTmp)
                 End If
             Else
-                ' With nothing to keep, the stored previous scan is cleared. Otherwise the next
-                ' run would compare against stale rows.
+                ' With nothing to keep, the stored BETALM rows of the previous scan are cleared.
+                ' Otherwise the next run would compare against stale rows.
                 If sMDBpath <> String.Empty Then
-                    MDBClearLogTablePrev(cnn1)
+                    MDBClearLogTablePrev(cnn1, "BETALM")
                 ElseIf sSQLServer <> String.Empty Then
-                    SQLServer_ClearLogTablePrev(sqlConn)
+                    SQLServer_ClearLogTablePrev(sqlConn, "BETALM")
                 ElseIf sSQLServer2 <> String.Empty Then
-                    SQLServer_ClearLogTablePrev(sqlConn)
+                    SQLServer_ClearLogTablePrev(sqlConn, "BETALM")
                 End If
             End If
         Catch ex As Exception

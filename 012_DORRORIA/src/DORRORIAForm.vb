@@ -793,7 +793,7 @@ Public Class DORRORIAForm
         Try
 
             ' When open checkouts were found they are stored for the next run. When none were
-            ' found the stored table is cleared, so earlier open entries are not paired again.
+            ' found the stored DORRORIA rows are cleared, so earlier open entries are not paired again.
             If Not dtDetailedLogTablePrev Is Nothing AndAlso dtDetailedLogTablePrev.Rows.Count > 0 Then
                 DebugLog(Now & " DORRORIA PutLogTablePrev append count: " & dtDetailedLogTablePrev.Rows.Count.ToString)
                 If spath <> String.Empty Then
@@ -812,11 +812,11 @@ Public Class DORRORIAForm
 
             Else
                 If spath <> String.Empty Then
-                    MDBClearLogTablePrev(cnn1)
+                    MDBClearLogTablePrev(cnn1, "DORRORIA")
                 ElseIf connectStringServer <> String.Empty Then
-                    SQLServer_ClearLogTablePrev(sqlConn)
+                    SQLServer_ClearLogTablePrev(sqlConn, "DORRORIA")
                 ElseIf connectStringServerWithoutPasword <> String.Empty Then
-                    SQLServer_ClearLogTablePrev(sqlConn)
+                    SQLServer_ClearLogTablePrev(sqlConn, "DORRORIA")
                 End If
 
             End If

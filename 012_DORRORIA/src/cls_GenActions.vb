@@ -172,6 +172,11 @@ Public Class cls_GenActions
                 NewActionType = 0
             End If
             If NewActionType = ActionType.fDenied Then
+                ' Denials for the same user, host and feature that are no more than 60 seconds
+                ' apart are merged into one summary row; a later denial starts a new row.
+                If usrHostFeature.currentRow IsNot Nothing AndAlso SubtractDates(CDate(usrHostFeature.currentRow.Item("LastDenial")), Time) > 60 Then
+                    usrHostFeature.currentRow = Nothing
+                End If
                 If usrHostFeature.currentRow Is Nothing Then
                     usrHostFeature.currentRow = DSummaryActions.NewRow
                     usrHostFeature.currentRow(0) = usrHostFeature
@@ -180,15 +185,9 @@ Public Class cls_GenActions
                     usrHostFeature.currentRow.Item("Denials") = 1
                     DSummaryActions.Rows.Add(usrHostFeature.currentRow)
                 Else
-                    ' Denials for the same user, host and feature that are no more than 60 seconds
-                    ' apart are merged into one summary row.
-                    If SubtractDates(CDate(usrHostFeature.currentRow.Item("LastDenial")), Time) <= 60 Then
-                        usrHostFeature.currentRow.Item("LastDenial") = Time
-                        usrHostFeature.currentRow.Item("Denials") = 1 + usrHostFeature.currentRow.Item("Denials")
-                        usrHostFeature.currentRow.Item("Licenses") = Licenses
-                    Else
-                        usrHostFeature.currentRow = Nothing
-                    End If
+                    usrHostFeature.currentRow.Item("LastDenial") = Time
+                    usrHostFeature.currentRow.Item("Denials") = 1 + usrHostFeature.currentRow.Item("Denials")
+                    usrHostFeature.currentRow.Item("Licenses") = Licenses
                 End If
             Else
                 'Is end of last group?

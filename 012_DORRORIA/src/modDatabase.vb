@@ -112,8 +112,10 @@ Module modDatabase
         End Try
     End Sub
 
-    Public Sub MDBClearLogTablePrev(ByVal cnn As OleDbConnection)
-        Dim cmd As New OleDbCommand("DELETE FROM tblUserDetailedLogPrev", cnn)
+    ''' <summary>Deletes the stored open checkouts of one license system.</summary>
+    Public Sub MDBClearLogTablePrev(ByVal cnn As OleDbConnection, ByVal sLicenseSystem As String)
+        Dim cmd As New OleDbCommand("DELETE FROM tblUserDetailedLogPrev WHERE LicenseSystem = ?", cnn)
+        cmd.Parameters.Add("@LicenseSystem", OleDbType.VarWChar).Value = sLicenseSystem
         cmd.ExecuteNonQuery()
     End Sub
 
@@ -249,8 +251,10 @@ Module modDatabase
         End Try
     End Sub
 
-    Public Sub SQLServer_ClearLogTablePrev(ByVal conn As SqlConnection)
-        Dim cmd As New SqlCommand("DELETE FROM tblUserDetailedLogPrev", conn)
+    ''' <summary>Deletes the stored open checkouts of one license system.</summary>
+    Public Sub SQLServer_ClearLogTablePrev(ByVal conn As SqlConnection, ByVal sLicenseSystem As String)
+        Dim cmd As New SqlCommand("DELETE FROM tblUserDetailedLogPrev WHERE LicenseSystem = @LicenseSystem", conn)
+        cmd.Parameters.Add("@LicenseSystem", SqlDbType.NVarChar, 100).Value = sLicenseSystem
         cmd.ExecuteNonQuery()
     End Sub
 

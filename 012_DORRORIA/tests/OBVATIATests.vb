@@ -66,18 +66,22 @@ Public Class OBVATIATests
     <Fact>
     Public Sub ImportWritesSessionsDenialAndOpenCheckout()
         Using sql As New SqlServerStandIn(), prog = Start(sql, New ProgramFolder("OBVATIA.exe"))
-            Assert.Equal(0, prog.Run("OBVATIA.exe", "IMPORT", WriteLog(prog, "lstc.log", Log1)))
+            ' frank's denials: two within 60 s of each other, two later ones a row each.
+            Dim denials As String = Lic("14:00:00", "frank 6006@ws06 solver queued") & Lic("14:00:30", "frank 6006@ws06 solver queued") &
+                Lic("14:05:00", "frank 6006@ws06 solver queued") & Lic("14:20:00", "frank 6006@ws06 solver queued")
+            Assert.Equal(0, prog.Run("OBVATIA.exe", "IMPORT", WriteLog(prog, "lstc.log", Log1 & denials)))
 
             ' bob's line has no count: 0 licenses (it once took alice's 2 from the line before).
             Assert.Equal({"ALICE WS01 SOLVER 10:00 11:30 1001 2", "BOB WS02 SOLVER 10:05 12:15 2002 0"}, Rows(sql, Sessions))
-            Assert.Equal({"CAROL WS03 SOLVER 10:06 10:06 1"}, Rows(sql, "SELECT UserName, HostName, AppName, FirstDenial, LastDenial, Denials FROM tblDeniedUserLog"))
+            Assert.Equal({"CAROL WS03 SOLVER 10:06 10:06 1", "FRANK WS06 SOLVER 14:00 14:00 2", "FRANK WS06 SOLVER 14:05 14:05 1", "FRANK WS06 SOLVER 14:20 14:20 1"},
+                         Rows(sql, "SELECT UserName, HostName, AppName, FirstDenial, LastDenial, Denials FROM tblDeniedUserLog ORDER BY UserName, FirstDenial"))
             Assert.Equal({" DAVE WS04 MESHER 13:00 4004 1 DORRORIA"}, Rows(sql, OpenCheckouts))
         End Using
     End Sub
 
     <Fact>
     Public Sub ServiceResumesEachEntryAndPairsTheOpenCheckoutLater()
-        Using sql As New SqlServerStandIn(), prog As New ProgramFolder("OBVATIA.exe")
+        Using sql As New SqlServerStandIn(), prog As New ProgramFolder("OBVATIA.exe", "GaldaNia.exe")
             Dim log1Path As String = WriteLog(prog, "lic1.log", Log1)
             Start(sql, prog, Entry("lic1", "31010", log1Path), Entry("lic2", "31011", WriteLog(prog, "lic2.log", Log2)))
 
@@ -87,12 +91,17 @@ Public Class OBVATIATests
             Assert.Equal({"ALICE WS01 SOLVER 10:00 11:30 1001 2", "BOB WS02 SOLVER 10:05 12:15 2002 0", "ERIN WS05 CAD 09:30 10:45 5005 1"}, Rows(sql, Sessions))
             Assert.Equal({"lic1 DAVE WS04 MESHER 13:00 4004 1 DORRORIA"}, Rows(sql, OpenCheckouts))
 
+            ' Another importer's run with no open checkout of its own leaves dave's stored one.
+            Assert.Equal(0, prog.Run("GaldaNia.exe", "IMPORT", WriteLog(prog, "beta.log", "FEATURE | USER NAME@HOST | PID | START | END" & vbLf &
+                "cad | gina@ws07(tty) | 700 | Mon Jan 15 14:00:00 2024 | Mon Jan 15 14:30:00 2024" & vbLf)))
+            Assert.Equal({"lic1 DAVE WS04 MESHER 13:00 4004 1 DORRORIA"}, Rows(sql, OpenCheckouts))
+
             File.AppendAllText(log1Path, Lic("15:45:00", "dave 4004@ws04 mesher released"))
             Assert.Equal(0, prog.Run("OBVATIA.exe", "SERVICE"))
 
             ' Only the new line is read: no session twice; dave's check-in closes his stored checkout.
             Assert.Equal({"ALICE WS01 SOLVER 10:00 11:30 1001 2", "BOB WS02 SOLVER 10:05 12:15 2002 0",
-                          "DAVE WS04 MESHER 13:00 15:45 4004 1", "ERIN WS05 CAD 09:30 10:45 5005 1"}, Rows(sql, Sessions))
+                          "DAVE WS04 MESHER 13:00 15:45 4004 1", "ERIN WS05 CAD 09:30 10:45 5005 1", "GINA WS07 CAD 14:00 14:30 0 0"}, Rows(sql, Sessions))
             Assert.Empty(Rows(sql, OpenCheckouts))
             Assert.StartsWith("8 | ", Positions()(0))
         End Using
