@@ -119,8 +119,8 @@ Public Class FlexHTMLGen
             minitFile = My.Computer.FileSystem.GetName(htmpath)
             txFile.Text = minitFile.Split(".")(0)
             txPath.Text = My.Computer.FileSystem.GetParentPath(htmpath)
-            Dim rootTarget As String = mFolder & "\"
-            Dim rootlink As String = My.Computer.FileSystem.GetParentPath(rootTarget) & "\"
+            Dim rootTarget As String = mFolder & IO.Path.DirectorySeparatorChar
+            Dim rootlink As String = My.Computer.FileSystem.GetParentPath(rootTarget) & IO.Path.DirectorySeparatorChar
 
             minicontent = My.Computer.FileSystem.ReadAllText(htmpath).Split({vbCrLf}, StringSplitOptions.None)
             If minicontent.Length > 0 Then
@@ -242,8 +242,8 @@ Public Class FlexHTMLGen
         Dim imgDest As String
         Dim tImg As String = ""
         Dim imgFile As String = mFolder & "\" & txFile.Text & ".htm"
-        Dim rootTarget As String = mFolder & "\"
-        Dim rootlink As String = My.Computer.FileSystem.GetParentPath(rootTarget) & "\"
+        Dim rootTarget As String = mFolder & IO.Path.DirectorySeparatorChar
+        Dim rootlink As String = My.Computer.FileSystem.GetParentPath(rootTarget) & IO.Path.DirectorySeparatorChar
 
         Dim rColumns As Integer
         Dim lsize As Integer
@@ -366,6 +366,7 @@ Public Class FlexHTMLGen
             If mChanged Then
                 Select Case MsgBox("Do you want to save changes?", MsgBoxStyle.YesNoCancel)
                     Case MsgBoxResult.Yes
+                        mFolder = txPath.Text 'update the path variables before saving
                         If Not Save() Then Exit Sub 'there was an error saving
                     Case MsgBoxResult.Cancel
                         Exit Sub

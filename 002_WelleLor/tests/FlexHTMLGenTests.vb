@@ -1,5 +1,6 @@
 Public Class FlexHTMLGenTests
     Private ReadOnly Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "flexhtml-" & Guid.NewGuid().ToString("N"))).FullName
+    Private ReadOnly PageFolder As String = Directory.CreateDirectory(Path.Combine(Folder, "page")).FullName
 
     ' Save shows the page through xdg-open: here a script on the PATH that notes what it was given.
     Public Sub New()
@@ -40,11 +41,12 @@ Public Class FlexHTMLGenTests
         Return file
     End Function
 
-    ' A page made from the program's start: two images added through the dialog, one caption edited, Save.
+    ' A page made from the program's start: two images added through the dialog (one in the page's
+    ' folder, one in the folder above), one caption edited, Save.
     Private Function SavedPage() As String
-        Dim a As String = DrawPng("a.png", 200, 100, Color.Red), b As String = DrawPng("b.png", 100, 100, Color.Blue)
+        Dim a As String = DrawPng("page/a.png", 200, 100, Color.Red), b As String = DrawPng("b.png", 100, 100, Color.Blue)
         RunProgram(Sub(f)
-                       f.txPath.Text = Folder
+                       f.txPath.Text = PageFolder
                        f.txFile.Text = "usage"
                        f.txHeader.Text = "Week 1"
                        f.txDescription.Text = "Seats & <peaks>"
@@ -54,37 +56,50 @@ Public Class FlexHTMLGenTests
                        f.dgImages.Rows(1).Cells(1).Value = "Blue one"
                        f.cmdOK.PerformClick()
                    End Sub)
-        Return File.ReadAllText(Path.Combine(Folder, "usage.htm"))
+        Return File.ReadAllText(Path.Combine(PageFolder, "usage.htm"))
     End Function
 
     <Fact>
     Public Sub SaveWritesPageWithImagesAndStyleSheet()
         Dim page As String = SavedPage()
-        Assert.Contains("a.png"" width=""350"" height=""175""", page)
-        Assert.Contains("b.png"" width=""350"" height=""350""", page)
+        Assert.Contains("src=""./a.png"" width=""350"" height=""175""", page)
+        Assert.Contains("src=""../b.png"" width=""350"" height=""350""", page)
         Assert.Contains("<span class=""caption""><p>a</p></span>", page)
         Assert.Contains("<span class=""caption""><p>Blue one</p></span>", page)
         Assert.Contains("<p class=""description"">Seats &amp; &lt;peaks&gt;</p>", page)
-        Assert.True(File.Exists(Path.Combine(Folder, "StyleSheet.css")))
+        Assert.True(File.Exists(Path.Combine(PageFolder, "StyleSheet.css")))
         For i As Integer = 1 To 50
             If Not File.Exists(Path.Combine(Folder, "shown")) Then Threading.Thread.Sleep(100)
         Next
-        Assert.Equal(Path.Combine(Folder, "usage.htm"), File.ReadAllText(Path.Combine(Folder, "shown")).Trim())
+        Assert.Equal(Path.Combine(PageFolder, "usage.htm"), File.ReadAllText(Path.Combine(Folder, "shown")).Trim())
     End Sub
 
     <Fact>
     Public Sub OpenReadsPageBackAndSavesItUnchanged()
         Dim page As String = SavedPage()
         RunProgram(Sub(f)
-                       Using New ModalAnswers(ModalAnswers.ChooseFiles(Path.Combine(Folder, "usage.htm")))
+                       Using New ModalAnswers(ModalAnswers.ChooseFiles(Path.Combine(PageFolder, "usage.htm")))
                            f.cmdOpen.PerformClick()
                        End Using
-                       Assert.Equal({"usage", Folder, "FENROTOR FlexReport", "Week 1", "Seats & <peaks>", "2", "15"},
+                       Assert.Equal({"usage", PageFolder, "FENROTOR FlexReport", "Week 1", "Seats & <peaks>", "2", "15"},
                                     {f.txFile.Text, f.txPath.Text, f.txTitle.Text, f.txHeader.Text, f.txDescription.Text, f.txColumns.Text, f.txTime.Text})
                        Assert.Equal({"a.png", "a", "b.png", "Blue one"}, f.dgImages.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) {CStr(r.Cells(0).Value), CStr(r.Cells(1).Value)}).ToArray())
                        f.cmdOK.PerformClick()
                    End Sub)
-        Assert.Equal(page, File.ReadAllText(Path.Combine(Folder, "usage.htm")))
+        Assert.Equal(page, File.ReadAllText(Path.Combine(PageFolder, "usage.htm")))
+    End Sub
+
+    <Fact>
+    Public Sub OpenSavesUnsavedChangesIntoTheFolderShown()
+        RunProgram(Sub(f)
+                       f.txPath.Text = PageFolder
+                       f.txFile.Text = "draft"
+                       Using New ModalAnswers(ModalAnswers.Press(DialogResult.Yes), Sub(d) d.DialogResult = DialogResult.Cancel)
+                           f.cmdOpen.PerformClick()
+                       End Using
+                   End Sub)
+        Assert.True(File.Exists(Path.Combine(PageFolder, "draft.htm")))
+        Assert.True(File.Exists(Path.Combine(PageFolder, "StyleSheet.css")))
     End Sub
 
     <Fact>

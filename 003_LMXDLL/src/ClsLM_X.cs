@@ -200,8 +200,12 @@ namespace LM_X_DLL
             finally
             {
                 // After the correction step, FilePath holds the temporary copy's path, so this
-                // removes the repaired copy rather than the report that was passed in.
-                File.Delete(FilePath);
+                // removes the repaired copy rather than the report that was passed in. A blank
+                // path read no file and made no copy.
+                if (!FilePath.Trim().Equals(string.Empty))
+                {
+                    File.Delete(FilePath);
+                }
             }
         }
 
@@ -383,7 +387,7 @@ namespace LM_X_DLL
 
                         if (!bCheck)
                         {
-                            if (sLstLine.StartsWith("</"))
+                            if (sLine.StartsWith("</"))
                             {
                                 sLstLine = sLine;
                             }

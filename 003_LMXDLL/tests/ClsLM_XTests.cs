@@ -34,4 +34,26 @@ public class ClsLM_XTests
         Assert.Equal("2026-01-01 10:01", users.Rows[2]["Checkout Time"]);
         Assert.False(File.Exists(path + ".tmp"));
     }
+
+    [Fact]
+    public void GetDataRepairsAnUnclosedUserLine()
+    {
+        string path = Path.GetTempFileName();
+        File.WriteAllText(path,
+            "<?xml version=\"1.0\"?>\n<LICSTAT>\n<LM-X>\n<LICENSE_PATH HOST=\"lmx1\">\n" +
+            "<FEATURE NAME=\"Solver\" USED_LICENSES=\"2\" TOTAL_LICENSES=\"5\">\n" +
+            "<USER NAME=\"anna\" HOST=\"pc1\" USED_LICENSES=\"1\">\n" +
+            "<USER NAME=\"bert\" HOST=\"pc2\" USED_LICENSES=\"1\" />\n" +
+            "</FEATURE>\n</LICENSE_PATH>\n</LM-X>\n</LICSTAT>\n");
+
+        DataTable users = new ClsLM_X().GetData(path).Tables[1];
+
+        Assert.Equal(new[] { "anna", "bert" }, new[] { users.Rows[0]["User Name"], users.Rows[1]["User Name"] });
+    }
+
+    [Fact]
+    public void GetDataWithABlankPathReadsNothing()
+    {
+        Assert.Empty(new ClsLM_X().GetData("").Tables);
+    }
 }
