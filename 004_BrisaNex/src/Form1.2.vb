@@ -13,6 +13,29 @@ Partial Public Class Form1
 
     
 
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim appRegKey As String
+        appRegKey = "HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core"
+        Dim sDBType As String = My.Computer.Registry.GetValue(appRegKey, "DBType", "")
+        Dim sMDB As String = My.Computer.Registry.GetValue(appRegKey, "MDBDBA", "")
+        Dim sBkpLoc As String = My.Computer.Registry.GetValue(appRegKey, "MDFDBA", "")
+        ' The SQL Server fields come first: the TextChanged handlers of TextBoxMain and
+        ' txtSQLBkpLoc save them and DBType again, so DBType is written back as it was read.
+        txtServerName.Text = My.Computer.Registry.GetValue(appRegKey, "SQLServerName", "")
+        txtDBName.Text = My.Computer.Registry.GetValue(appRegKey, "SQLDBName", "")
+        txtUsrId.Text = My.Computer.Registry.GetValue(appRegKey, "SQLDBUserId", "")
+        txtUsrPwd.Text = My.Computer.Registry.GetValue(appRegKey, "SQLDBPwd", "")
+        TextBoxMain.Text = sMDB
+        txtSQLBkpLoc.Text = sBkpLoc
+        If sDBType = "MSSQL" Then
+            rbtnDBSQL.Checked = True
+        Else
+            rbtnDBAccess.Checked = True
+        End If
+        If sDBType <> "" Then My.Computer.Registry.SetValue(appRegKey, "DBType", sDBType)
+        refreshinfo(True)
+    End Sub
+
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
         refreshinfo(False)

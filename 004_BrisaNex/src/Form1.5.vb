@@ -130,27 +130,6 @@ Partial Public Class Form1
             End Try
 
 
-            Try
-                SQLwC.CommandText = "CREATE NONCLUSTERED INDEX [IX_tblUserDetailedLog_DateField] ON " & NewDbName & "..[tblUserDetailedLog] ([DateField] ASC) INCLUDE( [CheckedOutDate]) WITH(SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF) ON[PRIMARY]"
-                SQLwC.ExecuteNonQuery()
-            Catch ex As Exception
-                MsgBox(ex.ToString())
-            End Try
-
-            Try
-                SQLwC.CommandText = "CREATE NONCLUSTERED INDEX [IX_tblUserDetailedLogprev_Datefield] ON " & NewDbName & "..[tblUserDetailedLogprev] ([DateField] ASC) INCLUDE( [CheckedOutDate]) WITH(SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF) ON[PRIMARY]"
-                SQLwC.ExecuteNonQuery()
-            Catch ex As Exception
-                MsgBox(ex.ToString())
-            End Try
-
-
-            Try
-                SQLwC.CommandText = "CREATE NONCLUSTERED INDEX _IX_tblUserDetailedLog_AppName_DateField ON " & NewDbName & "..[tblUserDetailedLog]([AppName], [DateField]) INCLUDE([LicHandle])"
-                SQLwC.ExecuteNonQuery()
-            Catch ex As Exception
-                MsgBox(ex.ToString())
-            End Try
 
             Try
                 SQLwC.CommandText = "ALTER TABLE tblTempHostName Drop COLUMN HostName, HostGroupName"
@@ -246,6 +225,28 @@ Partial Public Class Form1
 
             Catch ex As Exception
                 ClsLogError.Save("Unable to CREATE tblUserDetailedLog Index", ex.ToString)
+                MsgBox(ex.ToString())
+            End Try
+
+            Try
+                SQLwC.CommandText = "CREATE NONCLUSTERED INDEX [IX_tblUserDetailedLog_DateField] ON " & NewDbName & "..[tblUserDetailedLog] ([DateField] ASC) INCLUDE( [CheckedOutDate]) WITH(SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF) ON[PRIMARY]"
+                SQLwC.ExecuteNonQuery()
+            Catch ex As Exception
+                MsgBox(ex.ToString())
+            End Try
+
+            Try
+                SQLwC.CommandText = "CREATE NONCLUSTERED INDEX [IX_tblUserDetailedLogprev_Datefield] ON " & NewDbName & "..[tblUserDetailedLogprev] ([DateField] ASC) INCLUDE( [CheckedOutDate]) WITH(SORT_IN_TEMPDB = OFF, IGNORE_DUP_KEY = OFF, DROP_EXISTING = OFF, ONLINE = OFF) ON[PRIMARY]"
+                SQLwC.ExecuteNonQuery()
+            Catch ex As Exception
+                MsgBox(ex.ToString())
+            End Try
+
+
+            Try
+                SQLwC.CommandText = "CREATE NONCLUSTERED INDEX _IX_tblUserDetailedLog_AppName_DateField ON " & NewDbName & "..[tblUserDetailedLog]([AppName], [DateField]) INCLUDE([LicHandle])"
+                SQLwC.ExecuteNonQuery()
+            Catch ex As Exception
                 MsgBox(ex.ToString())
             End Try
 

@@ -114,9 +114,10 @@ Public Class Form1Tests
             Ctl(Of DateTimePicker)(f, "DateTimePicker2").Value = New Date(2024, 3, 16)
             Using answers As New ModalAnswers(OKs(60))
                 Ctl(Of Button)(f, "ButtonMove").PerformClick()
-                Assert.Equal("Ready.!", answers.Seen.Last())
+                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "Ready.!"}, answers.Seen)
             End Using
             Dim bak As String = db.ConnectionString("FlexReportBak")
+            Assert.Equal(3, Scalar(bak, "SELECT COUNT(*) FROM sys.indexes WHERE name IN ('IX_tblUserDetailedLog_DateField', 'IX_tblUserDetailedLogprev_Datefield', '_IX_tblUserDetailedLog_AppName_DateField')"))
             For Each table As String In {"tblAppName", "tblServerNames", "tblUserDetails", "tblHostDetails", "tblGroups", "tblHostGroups", "tblAppGroups", "tblServerGroups", "tblProjects", "tblWildcard",
                                            "tblUserNameGroup", "tblUserNameHostGroup", "tblAppGroupsJunction", "tblServerGroupsJunction"}
                 Assert.Equal(Scalar(db.ConnectionString(), "SELECT COUNT(*) FROM " & table), Scalar(bak, "SELECT COUNT(*) FROM " & table))
@@ -125,6 +126,18 @@ Public Class Form1Tests
             Assert.Equal(6, Scalar(bak, "SELECT COUNT(*) FROM log"))
             Assert.Equal(3, Scalar(bak, "SELECT COUNT(*) FROM tblUserDetailedLog"))
             Assert.Equal(10, Scalar(db.ConnectionString(), "SELECT COUNT(*) FROM log"))
+
+            ' A second Move to the same name replaces that database (the test's own pooled
+            ' connections to it are closed first, as SINGLE_USER would close them on SQL Server).
+            SqlConnection.ClearAllPools()
+            Ctl(Of DateTimePicker)(f, "DateTimePicker1").Value = New Date(2024, 3, 18)
+            Ctl(Of DateTimePicker)(f, "DateTimePicker2").Value = New Date(2024, 3, 21)
+            Using answers As New ModalAnswers(OKs(60))
+                Ctl(Of Button)(f, "ButtonMove").PerformClick()
+                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "Ready.!"}, answers.Seen)
+            End Using
+            Assert.Equal(2, Scalar(bak, "SELECT COUNT(*) FROM log"))
+            Assert.Equal(1, Scalar(bak, "SELECT COUNT(*) FROM tblUserDetailedLog"))
         End Using
     End Sub
 
@@ -196,6 +209,36 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    ' The fields saved by one window are read back by the next, which shows the database's
+    ' information; an Access path to a missing file is read back without a message.
+    <Fact>
+    Public Sub SavedSettingsComeBackInANewWindow()
+        Using db As New SqlServerStandIn()
+            Seed(db.ConnectionString())
+            Using f = SqlForm(db)
+                Ctl(Of TextBox)(f, "txtSQLBkpLoc").Text = db.DataFolder
+            End Using
+            Dim mdb As String = Path.Combine(db.DataFolder, "Missing.mdb")
+            Using answers As New ModalAnswers(OKs(5)), f As New BrisaNex.Form1()
+                f.Show()
+                Assert.Empty(answers.Seen)
+                Assert.True(Ctl(Of RadioButton)(f, "rbtnDBSQL").Checked)
+                Assert.Equal({db.Server, SqlServerStandIn.Database, "sa", "sa", db.DataFolder},
+                             {"txtServerName", "txtDBName", "txtUsrId", "txtUsrPwd", "txtSQLBkpLoc"}.Select(Function(n) Ctl(Of TextBox)(f, n).Text))
+                Assert.Equal("Log data from: " & New Date(2024, 3, 1).ToShortDateString() & " to " & New Date(2024, 3, 20).ToShortDateString(), Ctl(Of Label)(f, "LabelLogData").Text)
+                Assert.Matches("^File Size: \d+[.,]\d\d MB$", Ctl(Of Label)(f, "LabelFileSize1").Text)
+                Ctl(Of RadioButton)(f, "rbtnDBAccess").Checked = True
+                Ctl(Of TextBox)(f, "TextBoxMain").Text = mdb
+            End Using
+            Using answers As New ModalAnswers(OKs(5)), f As New BrisaNex.Form1()
+                f.Show()
+                Assert.Empty(answers.Seen)
+                Assert.True(Ctl(Of RadioButton)(f, "rbtnDBAccess").Checked)
+                Assert.Equal({mdb, db.Server, db.DataFolder}, {"TextBoxMain", "txtServerName", "txtSQLBkpLoc"}.Select(Function(n) Ctl(Of TextBox)(f, n).Text))
+            End Using
+        End Using
+    End Sub
+
     <Fact>
     Public Sub BrowseCheckAllSwitchTypeSaveSettingsAndExit()
         TestRegistry.Use()
@@ -207,6 +250,7 @@ Public Class Form1Tests
         Try
             Using f As New BrisaNex.Form1()
                 f.Show()
+                Ctl(Of RadioButton)(f, "rbtnDBAccess").Checked = True
                 Using answers As New ModalAnswers(ModalAnswers.ChooseFiles(mdb), ModalAnswers.ChooseFiles(bak))
                     Ctl(Of Button)(f, "Button3").PerformClick()
                     Ctl(Of Button)(f, "Button4").PerformClick()

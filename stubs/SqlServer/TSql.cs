@@ -278,6 +278,8 @@ sealed class Parser
                 return caseDepth == 0;
             case "EXEC": case "EXECUTE":
                 return head != "INSERT";
+            case "ROLLBACK":
+                return prev != "WITH";
             default:
                 return true;
         }
