@@ -98,11 +98,17 @@ Public Class ServiceConfiguratorTests
     End Sub
 
     <Fact>
-    Public Sub TestConnectionSucceedsAndReportsAServerThatIsNotThere()
+    Public Sub TestConnectionSucceedsAndReportsAWrongPasswordAndAServerThatIsNotThere()
         Dim d = f.StartForm()
         EnterSqlLogin(d, f.Sql.Server, "FlexReport")
         d.Click("btnConfigure_Click", "OK")
         Assert.Equal({"Database Connection Succeeded"}, d.Click("btnTestConnection_Click", "OK"))
+        d.SetValue("txtPswd", "Text", "wrong")
+        d.Click("btnConfigure_Click", "OK")
+        Dim refused = d.Click("btnTestConnection_Click", "OK")
+        Assert.Single(refused)
+        Assert.Contains("Login failed for user 'sa'.", refused(0))
+        d.SetValue("txtPswd", "Text", "sa")
         d.SetValue("cmbDataServer", "Text", "127.0.0.1," & SqlServerStandIn.FreePort())
         d.Click("btnConfigure_Click", "OK")
         Dim shown = d.Click("btnTestConnection_Click", "OK")

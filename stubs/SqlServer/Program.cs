@@ -1,7 +1,8 @@
 // Stand-in for SQL Server (for runs and tests on machines without one): listens for TDS on loopback
 // and keeps each database as a SQLite file DIR/NAME.db. Answers SQL Server Browser requests on UDP
-// 1434 with this instance's name and port.
-//   dotnet SqlServer.dll --port N --data DIR [--script FILE --database NAME]
+// 1434 with this instance's name and port. Accepts the SQL logins given with --login (sa with password
+// sa when none is given); any other user or password fails as on SQL Server (error 18456).
+//   dotnet SqlServer.dll --port N --data DIR [--script FILE --database NAME] [--login USER:PASSWORD ...]
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
@@ -11,6 +12,8 @@ namespace SqlServerStandIn;
 static class Server
 {
     public static readonly string Name = Environment.MachineName;
+    /// <summary>The SQL logins accepted: user name (any case) and password.</summary>
+    public static readonly Dictionary<string, string> Logins = new(StringComparer.OrdinalIgnoreCase);
 
     static int Main(string[] args)
     {
@@ -24,9 +27,14 @@ static class Server
                 case "--data": data = args[i + 1]; break;
                 case "--script": script = args[i + 1]; break;
                 case "--database": database = args[i + 1]; break;
-                default: Console.Error.WriteLine("usage: SqlServer --port N --data DIR [--script FILE --database NAME]"); return 2;
+                case "--login" when args[i + 1].Contains(':'):
+                    int colon = args[i + 1].IndexOf(':');
+                    Logins[args[i + 1][..colon]] = args[i + 1][(colon + 1)..];
+                    break;
+                default: Console.Error.WriteLine("usage: SqlServer --port N --data DIR [--script FILE --database NAME] [--login USER:PASSWORD ...]"); return 2;
             }
         }
+        if (Logins.Count == 0) Logins["sa"] = "sa";
         data = Path.GetFullPath(data);
         Directory.CreateDirectory(data);
         if (script != null) RunScript(data, script, database ?? "master");

@@ -285,6 +285,12 @@ sealed class TdsConnection
         string user = Field(40);
         string database = Field(68);
         if (database == "") database = "master";
+        if (!Server.Logins.TryGetValue(user, out var password) || password != Password(msg))
+        {
+            w.Message(0xAA, 18456, 1, 14, $"Login failed for user '{user}'.");
+            w.Done(0xFD, TdsWriter.DoneError, 0, 0);
+            return;
+        }
         if (!sql.OpenDatabase(database))
         {
             w.Message(0xAA, 4060, 1, 11, $"Cannot open database \"{database}\" requested by the login. The login failed.");
@@ -305,6 +311,20 @@ sealed class TdsConnection
         if (requested >= 512 && requested <= 32767) packetSize = requested;
         w.EnvChange(4, packetSize.ToString(), "4096");
         w.Done(0xFD, 0, 0, 0);
+    }
+
+    /// <summary>LOGIN7's password: UTF-16, each byte sent with its nibbles swapped and XORed with 0xA5.</summary>
+    static string Password(byte[] msg)
+    {
+        int off = BinaryPrimitives.ReadUInt16LittleEndian(msg.AsSpan(44));
+        int len = BinaryPrimitives.ReadUInt16LittleEndian(msg.AsSpan(46)) * 2;
+        var b = new byte[len];
+        for (int i = 0; i < len; i++)
+        {
+            int x = msg[off + i] ^ 0xA5;
+            b[i] = (byte)((x << 4 | x >> 4) & 0xFF);
+        }
+        return Encoding.Unicode.GetString(b);
     }
 
     void Rpc(byte[] msg, TdsWriter w)
