@@ -178,7 +178,8 @@ namespace CyteVik.Tests
                 SynchronizationContext.SetSynchronizationContext(new WindowsFormsSynchronizationContext());
                 TestRegistry.Use();
                 using (RegistryKey hklm = Hklm()) hklm.DeleteSubKeyTree(Ldap, false);
-                Db("DELETE FROM tblUserNameGroup; DELETE FROM tblGroups; DELETE FROM tblPropertiesList; DELETE FROM tblUserDetails");
+                Db("DELETE FROM tblUserNameGroup; DELETE FROM tblGroups; DELETE FROM tblPropertiesList; DELETE FROM tblUserDetails; " +
+                   "DELETE FROM tblUserNameHostGroup; DELETE FROM tblHostGroups; DELETE FROM tblHostDetails");
                 GetType().GetMethod(scenario, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(this, null);
             }
             catch (TargetInvocationException ex)
@@ -310,10 +311,15 @@ namespace CyteVik.Tests
         }
 
         // Job 7: deleting the selected properties removes them, and a property's groups with their
-        // members.
+        // members; on the Host tab, a property's host groups with their hosts.
         private void DeleteProperty()
         {
-            Db(@"INSERT INTO tblPropertiesList (PropertiesName, PropertiesType) VALUES ('Department', 'User');
+            Db(@"INSERT INTO tblPropertiesList (PropertiesName, PropertiesType) VALUES ('Manufacturer', 'Host');
+                INSERT INTO tblHostGroups (HostGroupName, PropertiesID) SELECT 'Dell', PropertiesID FROM tblPropertiesList WHERE PropertiesName = 'Manufacturer';
+                INSERT INTO tblHostGroups (HostGroupName) VALUES ('Lab');
+                INSERT INTO tblHostDetails (HostName) VALUES ('ws-01');
+                INSERT INTO tblUserNameHostGroup (HostName, HostGroupId) SELECT h.HostID, g.HostGroupId FROM tblHostDetails h, tblHostGroups g;
+                INSERT INTO tblPropertiesList (PropertiesName, PropertiesType) VALUES ('Department', 'User');
                 INSERT INTO tblPropertiesList (PropertiesName, PropertiesType) VALUES ('JobTitle', 'User');
                 INSERT INTO tblPropertiesList (PropertiesName, PropertiesType) VALUES ('City', 'User');
                 INSERT INTO tblGroups (GroupName, PropertiesID) SELECT 'Sales', PropertiesID FROM tblPropertiesList WHERE PropertiesName = 'Department';
@@ -327,8 +333,18 @@ namespace CyteVik.Tests
                     w.Click("btnDeleteGroup", Yes, Ok));
                 Assert.Equal(new[] { "City" }, w.Rows());
             }
-            Assert.Equal(new[] { "City|User" }, Db(Properties));
+            Assert.Equal(new[] { "Manufacturer|Host", "City|User" }, Db(Properties));
             Assert.Equal(new[] { "Manual|anna" }, Db("SELECT g.GroupName, u.UserName FROM tblGroups g LEFT JOIN tblUserNameGroup m ON m.GroupId = g.GroupId LEFT JOIN tblUserDetails u ON u.UserID = m.UserName"));
+
+            using (Window w = new Window())
+            {
+                w.Tab("stcGroup", "Host");
+                w.Grid.SelectedRows.Add(w.Grid.DataRows.Single());
+                Assert.Equal(new[] { "Do you want to delete the Properties? It will unmap all related groups", "Successfully Deleted." },
+                    w.Click("btnDeleteGroup", Yes, Ok));
+            }
+            Assert.Equal(new[] { "City|User" }, Db(Properties));
+            Assert.Equal(new[] { "Lab|ws-01" }, Db("SELECT g.HostGroupName, h.HostName FROM tblHostGroups g LEFT JOIN tblUserNameHostGroup m ON m.HostGroupId = g.HostGroupId LEFT JOIN tblHostDetails h ON h.HostID = m.HostName"));
         }
 
         // Job 8: leaving the User tab saves its properties; the Host tab shows the Host ones with

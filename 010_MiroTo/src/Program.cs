@@ -358,8 +358,8 @@ namespace MiroTo
         }
 
         /// <summary>
-        /// Returns the ids of the groups under the named property as a comma list, for example
-        /// "3,7,12", or "" when there are none or on any error.
+        /// Returns the ids of the groups and host groups under the named property as a comma list,
+        /// for example "3,7,12", or "" when there are none or on any error.
         /// </summary>
         public static string GetPropertiesGroupIDs(string PropertieName)
         {
@@ -379,7 +379,7 @@ namespace MiroTo
                         // Access has no STRING_AGG, so the rows are read one by one and joined in
                         // code instead.
                         string query = @"SELECT  GroupId
-                             FROM  tblGroups 
+                             FROM  (SELECT GroupId, PropertiesID FROM tblGroups UNION ALL SELECT HostGroupId, PropertiesID FROM tblHostGroups) AS g
                  where PropertiesID = (select top 1 PropertiesID from tblPropertiesList where PropertiesName = ?)";
                         List<int> groupIds = new List<int>();
                         using (OleDbCommand command = new OleDbCommand(query, conn as OleDbConnection))
@@ -400,7 +400,7 @@ namespace MiroTo
                         // STRING_AGG needs SQL Server 2017 or later; on older servers the query
                         // fails and the method returns "".
                         string query = @"SELECT  STRING_AGG(GroupId, ',') AS GroupIds
-                             FROM  tblGroups 
+                             FROM  (SELECT GroupId, PropertiesID FROM tblGroups UNION ALL SELECT HostGroupId, PropertiesID FROM tblHostGroups) AS g
                  where PropertiesID = (select top 1 PropertiesID from tblPropertiesList where [PropertiesName] = @ParameterValue)";
 
                         using (SqlCommand command = new SqlCommand(query, (SqlConnection)conn))
@@ -426,8 +426,9 @@ namespace MiroTo
 
         }
         /// <summary>
-        /// Order matters: memberships go first while their groups still exist to be found, then the
-        /// groups while the property row still exists for the subquery, and the property row last.
+        /// Order matters: for the user groups and then the host groups, memberships go first while
+        /// their groups still exist to be found, then the groups while the property row still exists
+        /// for the subquery, and the property row last.
         /// </summary>
         public static async Task DeleteGroups_Map(string PropertiesName)
         {
@@ -439,6 +440,15 @@ namespace MiroTo
 
 
             await DeleteCommonFunction(@"delete from tblGroups 
+                 where PropertiesID = (select top 1 PropertiesID from tblPropertiesList where PropertiesName = @ParameterValue)",
+                PropertiesName);
+
+            await DeleteCommonFunction(@"delete from tblUserNameHostGroup where HostGroupId in (SELECT  HostGroupId
+                             FROM  tblHostGroups
+                 where PropertiesID = (select top 1 PropertiesID from tblPropertiesList where PropertiesName = @ParameterValue))",
+                PropertiesName);
+
+            await DeleteCommonFunction(@"delete from tblHostGroups 
                  where PropertiesID = (select top 1 PropertiesID from tblPropertiesList where PropertiesName = @ParameterValue)",
                 PropertiesName);
 
