@@ -69,7 +69,7 @@ Public Class FlexHTMLGenTests
         Assert.Contains("<p class=""description"">Seats &amp; &lt;peaks&gt;</p>", page)
         Assert.True(File.Exists(Path.Combine(PageFolder, "StyleSheet.css")))
         For i As Integer = 1 To 50
-            If Not File.Exists(Path.Combine(Folder, "shown")) Then Threading.Thread.Sleep(100)
+            If Not File.Exists(Path.Combine(Folder, "shown")) OrElse File.ReadAllText(Path.Combine(Folder, "shown")) = "" Then Threading.Thread.Sleep(100)
         Next
         Assert.Equal(Path.Combine(PageFolder, "usage.htm"), File.ReadAllText(Path.Combine(Folder, "shown")).Trim())
     End Sub
