@@ -110,12 +110,16 @@ Public Class Form1Tests
         Using db As New SqlServerStandIn(), f = SqlForm(db)
             Seed(db.ConnectionString())
             Ctl(Of TextBox)(f, "txtBackupDBName").Text = "FlexReportBak"
-            Ctl(Of DateTimePicker)(f, "DateTimePicker1").Value = New Date(2024, 3, 4)
-            Ctl(Of DateTimePicker)(f, "DateTimePicker2").Value = New Date(2024, 3, 16)
-            Using answers As New ModalAnswers(OKs(60))
-                Ctl(Of Button)(f, "ButtonMove").PerformClick()
-                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "Ready.!"}, answers.Seen)
-            End Using
+            ' Move between the two days shows only its first and its last message.
+            Dim MoveRange = Sub(ByVal first As Date, ByVal last As Date)
+                                Ctl(Of DateTimePicker)(f, "DateTimePicker1").Value = first
+                                Ctl(Of DateTimePicker)(f, "DateTimePicker2").Value = last
+                                Using answers As New ModalAnswers(OKs(60))
+                                    Ctl(Of Button)(f, "ButtonMove").PerformClick()
+                                    Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "Ready.!"}, answers.Seen)
+                                End Using
+                            End Sub
+            MoveRange(New Date(2024, 3, 4), New Date(2024, 3, 16))
             Dim bak As String = db.ConnectionString("FlexReportBak")
             Assert.Equal(3, Scalar(bak, "SELECT COUNT(*) FROM sys.indexes WHERE name IN ('IX_tblUserDetailedLog_DateField', 'IX_tblUserDetailedLogprev_Datefield', '_IX_tblUserDetailedLog_AppName_DateField')"))
             For Each table As String In {"tblAppName", "tblServerNames", "tblUserDetails", "tblHostDetails", "tblGroups", "tblHostGroups", "tblAppGroups", "tblServerGroups", "tblProjects", "tblWildcard",
@@ -130,12 +134,7 @@ Public Class Form1Tests
             ' A second Move to the same name replaces that database (the test's own pooled
             ' connections to it are closed first, as SINGLE_USER would close them on SQL Server).
             SqlConnection.ClearAllPools()
-            Ctl(Of DateTimePicker)(f, "DateTimePicker1").Value = New Date(2024, 3, 18)
-            Ctl(Of DateTimePicker)(f, "DateTimePicker2").Value = New Date(2024, 3, 21)
-            Using answers As New ModalAnswers(OKs(60))
-                Ctl(Of Button)(f, "ButtonMove").PerformClick()
-                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "Ready.!"}, answers.Seen)
-            End Using
+            MoveRange(New Date(2024, 3, 18), New Date(2024, 3, 21))
             Assert.Equal(2, Scalar(bak, "SELECT COUNT(*) FROM log"))
             Assert.Equal(1, Scalar(bak, "SELECT COUNT(*) FROM tblUserDetailedLog"))
         End Using
