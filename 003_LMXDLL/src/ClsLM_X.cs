@@ -19,6 +19,7 @@ namespace LM_X_DLL
         /// </summary>
         public DataSet GetData(string FilePath)
         {
+            string ReportPath = FilePath;
             try
             {
                 ArrayList info = new ArrayList();
@@ -201,8 +202,9 @@ namespace LM_X_DLL
             {
                 // After the correction step, FilePath holds the temporary copy's path, so this
                 // removes the repaired copy rather than the report that was passed in. A blank
-                // path read no file and made no copy.
-                if (!FilePath.Trim().Equals(string.Empty))
+                // path, or a correction step that failed, leaves FilePath as passed in, and that
+                // file is kept.
+                if (FilePath != ReportPath)
                 {
                     File.Delete(FilePath);
                 }

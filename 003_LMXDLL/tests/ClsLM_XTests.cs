@@ -52,6 +52,17 @@ public class ClsLM_XTests
     }
 
     [Fact]
+    public void GetDataKeepsTheReportWhenItsRepairFails()
+    {
+        string path = Path.GetTempFileName();
+        File.WriteAllText(path, "<?xml version=\"1.0\"?>\n<LM-X>\n</LM-X>\n");
+        Directory.CreateDirectory(path + ".tmp");
+
+        Assert.ThrowsAny<System.Exception>(() => new ClsLM_X().GetData(path));
+        Assert.True(File.Exists(path));
+    }
+
+    [Fact]
     public void GetDataWithABlankPathReadsNothing()
     {
         Assert.Empty(new ClsLM_X().GetData("").Tables);
