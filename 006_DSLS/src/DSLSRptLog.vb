@@ -144,7 +144,7 @@ Public Class DSLSRptLog
                 ' rows 1 to 120 are skipped and parsing starts at row 121.
                 bLastRowActual = bLastFound AndAlso (bDSLSCompleteLog Or DSLSLastRowID < ActualRowNumber)
                 If l > 0 Then
-                    Dim FirstChar As Char = strActualRow(1)
+                    Dim FirstChar As Char = strActualRow(0)
                     'start line of the record find 
                     If bLastRowActual Then
                         ' IndexOf > 0 means a keyword at the very first character of the line is
@@ -351,7 +351,7 @@ Public Class DSLSRptLog
                     If row("State") = "IN" Or row("State") = "OUT" Then
                         ' Quotes are doubled so a product, user or host name containing an
                         ' apostrophe keeps the filter expression valid.
-                        Denial_Row = Table_M.Select("State='OUT' AND Product='" & row("Product").ToString.Replace("'", "''") & "' AND User='" & row("User").ToString.Replace("'", "''") & "' AND Host='" & row("Host").ToString.Replace("'", "''") & "' AND DateAndTime<='" & row("DateAndTime") & "'", "DateAndTime")
+                        Denial_Row = Table_M.Select("State='OUT' AND Product='" & row("Product").ToString.Replace("'", "''") & "' AND User='" & row("User").ToString.Replace("'", "''") & "' AND Host='" & row("Host").ToString.Replace("'", "''") & "' AND DateAndTime<='" & CDate(row("DateAndTime")).ToString("o") & "'", "DateAndTime")
                         ' And binds tighter than Or here. Every OUT makes a row, and an IN makes
                         ' one only when no earlier OUT matches it.
                         If row("State") = "IN" And Denial_Row.Length = 0 Or row("State") = "OUT" Then
@@ -369,7 +369,7 @@ Public Class DSLSRptLog
                                 ' The OUT takes the earliest IN at or after its own time. An IN is
                                 ' not marked as used, so two OUTs before the same IN both get its
                                 ' time. An OUT with no later IN leaves DateAndTimeIn empty.
-                                Denial_Row = Table_M.Select("State='IN' AND Product='" & row_D("Product").ToString.Replace("'", "''") & "' AND User='" & row_D("User").ToString.Replace("'", "''") & "' AND Host='" & row_D("Host").ToString.Replace("'", "''") & "' AND DateAndTime>='" & row("DateAndTime") & "'", "DateAndTime")
+                                Denial_Row = Table_M.Select("State='IN' AND Product='" & row_D("Product").ToString.Replace("'", "''") & "' AND User='" & row_D("User").ToString.Replace("'", "''") & "' AND Host='" & row_D("Host").ToString.Replace("'", "''") & "' AND DateAndTime>='" & CDate(row("DateAndTime")).ToString("o") & "'", "DateAndTime")
                                 If Denial_Row.Length > 0 Then
                                     row_D("DateAndTimeIn") = Denial_Row(0)("DateAndTime")
                                 End If

@@ -37,6 +37,14 @@ Public Class DSLSRptLogTests
     End Sub
 
     <Fact>
+    Public Sub OneCharacterLineIsRead()
+        Dim id As Long = 0, last As String = ""
+        Dim ds As DataSet = New DSLS.DSLSRptLog().LoadDSLSReportLog(WriteLog(OldStyle & "-" & vbCrLf & BangStyle), True, id, last)
+        Assert.Equal({"anna@pc1 CAT3DX 10:00-10:30", "bert@pc2 CAT3DX 11:00-11:45", "dora@pc4 MDX 13:00-14:00"}, Sessions(ds.Tables("Detailed")))
+        Assert.Equal(9, id)
+    End Sub
+
+    <Fact>
     Public Sub ResumeReadsOnlyAddedLinesOrAsksForReRead()
         Dim path As String = WriteLog(OldStyle)
         Dim id As Long = 0, last As String = ""
