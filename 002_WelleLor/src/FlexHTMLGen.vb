@@ -20,9 +20,10 @@ Public Class FlexHTMLGen
         ' Lets the user leave through Exit even with an invalid number in the box.
         If Me.ActiveControl Is Me.cmdCancel Then Exit Sub
         Dim tval As Integer = Val(sender.Text)
-        ' Val gives 0 for non-numeric text. Columns cannot be 0 because Save divides by it. A zero
-        ' refresh time is accepted and replaced with 15 on the next load.
-        If tval = 0 AndAlso sender Is txColumns Then
+        ' Val gives 0 for non-numeric text. Columns must leave Save's image width, rWidth / columns
+        ' - 50, above 0, and 0 would divide by zero. A zero refresh time is accepted and replaced
+        ' with 15 on the next load.
+        If (tval <= 0 OrElse CInt(rWidth / tval) <= 50) AndAlso sender Is txColumns Then
             MsgBox("Invalid number of images per rows.")
             txColumns.SelectAll()
             e.Cancel = True
@@ -130,10 +131,10 @@ Public Class FlexHTMLGen
                         tline = Replace(tline, "<META HTTP-EQUIV=""REFRESH""", "")
                         tline = Replace(tline, "CONTENT=""", "").Trim
                         itime = Val(tline)
-                    ElseIf tline Like "*#container*{ width: *px; margin: 0 auto;}*" Then
+                    ElseIf tline Like "*[#]container*{ width: *px; margin: 0 auto;}*" Then
                         tline = Replace(tline, "#container", "")
                         tline = Replace(tline, " ", "")
-                        tline = Replace(tline, "width:", "")
+                        tline = Replace(tline, "{width:", "")
                         rWidth = Val(tline)
                     ElseIf tline Like "*<p class=""description"">*" Then
                         tline = Replace(tline, "<p class=""description"">", "")
@@ -231,8 +232,8 @@ Public Class FlexHTMLGen
     End Sub
 
     ''' <summary>
-    ''' Writes the page and the stylesheet into mFolder. Returns False only when the user declines
-    ''' to overwrite. A failed write or copy shows a message and still returns True.
+    ''' Writes the page and the stylesheet into mFolder. Returns False when the user declines to
+    ''' overwrite or the page can't be written. A failed copy shows a message and still returns True.
     ''' </summary>
     Private Function Save() As Boolean
         Dim x As Integer = 0
@@ -316,6 +317,7 @@ Public Class FlexHTMLGen
         Catch ex As Exception
             Err.Clear()
             MsgBox("Error occurs when writing to file: " & vbCrLf & imgFile)
+            Return False
         End Try
         ' Copy style sheet if does not exist yet?
         Dim tlink As String
@@ -390,6 +392,8 @@ Public Class FlexHTMLGen
         ' at its default size, so the image's size is returned. Load throws for a missing or
         ' unreadable file, and Save catches that.
         mPicBox.SizeMode = PictureBoxSizeMode.AutoSize
-        Return mPicBox.Image.Size
+        GetImageSize = mPicBox.Image.Size
+        mPicBox.Image.Dispose()
+        mPicBox.Dispose()
     End Function
 End Class

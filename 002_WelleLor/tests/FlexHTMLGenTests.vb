@@ -75,6 +75,23 @@ Public Class FlexHTMLGenTests
     End Sub
 
     <Fact>
+    Public Sub SaveThatCannotWriteThePageShowsNoPage()
+        Directory.CreateDirectory(Path.Combine(PageFolder, "usage.htm"))
+        RunProgram(Sub(f)
+                       f.txPath.Text = PageFolder
+                       f.txFile.Text = "usage"
+                       Using answers As New ModalAnswers(ModalAnswers.Press(DialogResult.OK))
+                           f.cmdOK.PerformClick()
+                           Assert.StartsWith("Error occurs when writing to file:", answers.Seen.Single())
+                       End Using
+                   End Sub)
+        For i As Integer = 1 To 30
+            If Not File.Exists(Path.Combine(Folder, "shown")) Then Threading.Thread.Sleep(100)
+        Next
+        Assert.False(File.Exists(Path.Combine(Folder, "shown")))
+    End Sub
+
+    <Fact>
     Public Sub OpenReadsPageBackAndSavesItUnchanged()
         Dim page As String = SavedPage()
         RunProgram(Sub(f)
