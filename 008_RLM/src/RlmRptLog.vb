@@ -342,7 +342,7 @@ Public Class RlmRptLog
                     dtRow("Server") = strServer
                     dtRow("Name") = strName
                     dtRow("Version") = strVersion
-                    dtRow("PoolNr") = strVersion
+                    dtRow("PoolNr") = strPoolNr
                     dtRow("Count") = intCount
                     dtRow("NrReservations") = intNrReservations
                     dtRow("Soft_Limit") = intSoft_Limit
@@ -430,7 +430,7 @@ Public Class RlmRptLog
                                     strLast_Attempt = Nothing
                                     ' Format 1 gives only HH:mm. The date comes from the last
                                     ' timestamp line and the seconds are set to 00.
-                                    dtEventDateTime = Date.ParseExact(CDate(dtDateTime.Date) & " " & arrayString(9).ToString & ":00", "MM/dd/yyyy HH:mm:ss", culture)
+                                    dtEventDateTime = Date.ParseExact(dtDateTime.ToString("MM/dd/yyyy", culture) & " " & arrayString(9).ToString & ":00", "MM/dd/yyyy HH:mm:ss", culture)
                                 Case Else
                             End Select
                         Case "IN" 'Named User
@@ -474,7 +474,12 @@ Public Class RlmRptLog
                                     strOriginal_Product = Nothing
                                     strOriginal_Version = Nothing
                                     strLast_Attempt = Nothing
-                                    dtEventDateTime = Date.ParseExact(CDate(dtDateTime.Date) & " " & arrayString(4).ToString & ":00", "MM/dd/yyyy HH:mm:ss", culture)
+                                    dtEventDateTime = Date.ParseExact(dtDateTime.ToString("MM/dd/yyyy", culture) & " " & arrayString(4).ToString & ":00", "MM/dd/yyyy HH:mm:ss", culture)
+                                    ' A format 1 IN line names no product, version, user or host.
+                                    ' They are taken from the last OUT row with the same handle.
+                                    For Each dtrOutLine As DataRow In dtbOutput1.Select("State = 'OUT' AND Handle = '" & strHandle & "'")
+                                        strProduct = dtrOutLine("Product") : strVersion = dtrOutLine("Version") : strUser = dtrOutLine("User") : strHost = dtrOutLine("Host")
+                                    Next
 
                                 Case Else
                             End Select

@@ -107,6 +107,24 @@ Public Class RLMTests
     End Sub
 
     <Fact>
+    Public Sub Format1LogReadsOnAUsCulture()
+        ' Format 1 events take their date from the last timestamp line; the IN line names only its handle.
+        Dim logFile = WriteFile("rlm.log", "RLM Report Log Format 1, version 12.0, parameters: none" & vbLf & "START lic1 06/03/2024 08:00:00" & vbLf &
+            "PRODUCT cad 1.0 0 5 0 0 hid contract" & vbLf & "06/03/2024 09:00" & vbLf & "OUT cad 1.0 alice alicepc isv 1 1a 0 09:05" & vbLf &
+            "OUT cad 1.0 bob bobpc isv 1 2b 0 09:10" & vbLf & "IN inuse 1 1a 10:30" & vbLf & "DENY cad 1.0 carl carlpc isv 1 toomany 1 06/03 11:15" & vbLf)
+        Dim lang = Environment.GetEnvironmentVariable("LANG")
+        Environment.SetEnvironmentVariable("LANG", "en_US.UTF-8")
+        Try
+            Assert.Equal(0, prog.Run("BELVORIA.exe", "IMPORT", logFile))
+        Finally
+            Environment.SetEnvironmentVariable("LANG", lang)
+        End Try
+
+        Assert.Equal({"carl 06-03 11:15"}, db.Rows("SELECT UserName, FirstDenial FROM tblDeniedUserLog"))
+        Assert.Equal({"bob cad 1.0 06-03 09:10"}, db.Rows("SELECT UserName, AppName, CheckedOutDate FROM tblUserDetailedLogPrev"))
+    End Sub
+
+    <Fact>
     Public Sub ServiceRereadsALogThatNoLongerHoldsTheSavedRow()
         Dim a = WriteFile("a.log", Log("lic1", OutL("alice", "1a", "09:00:00"), InL("alice", "1a", "10:00:00")))
         CoreRegistry.Set(Sub(k) k.SetValue("RLMlicenses", {"5053@lic1" & vbTab & vbTab & vbTab & a & vbTab & "FALSE" & vbTab & "5" & vbTab & "gone"}, RegistryValueKind.MultiString))
