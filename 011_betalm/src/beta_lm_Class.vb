@@ -23,6 +23,7 @@ Public Class beta_lm_LogReader
   End Function
 
   Public Function RunLogReader(ByVal dtbInput As DataTable) As DataSet
+    Dim sr As System.IO.StreamReader = Nothing
     Try
       Dim iSwitch As Integer
 
@@ -102,7 +103,7 @@ Public Class beta_lm_LogReader
 
         ' ReadWrite sharing lets the log be read while the server still has it open for writing.
         Dim fs As New System.IO.FileStream(FullPath, IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
-        Dim sr As New System.IO.StreamReader(fs, System.Text.Encoding.Default)
+        sr = New System.IO.StreamReader(fs, System.Text.Encoding.Default)
 
         sr.BaseStream.Seek(0, IO.SeekOrigin.Current)
         Dim currentLine As String = sr.ReadLine
@@ -191,6 +192,7 @@ Public Class beta_lm_LogReader
           End If
           iSwitch = 1
         Loop
+        sr.Close()
 
 
         Dim dRowCounter As DataRow = dTable3.NewRow
@@ -223,6 +225,7 @@ Public Class beta_lm_LogReader
 
       Return AllDS
     Catch ex As Exception
+      If sr IsNot Nothing Then sr.Close()
       Dim ds As New DataSet
       Dim dt As DataTable = ds.Tables.Add("Error")
       dt.Columns.Add("ErrorText")

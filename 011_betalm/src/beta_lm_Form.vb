@@ -592,9 +592,9 @@ Public Class beta_lm_Form
                                                 CType(DR.Item(0), fAction).mUser.GetProperties(sUsername_D, sHostname_D, sFeature_F)
 
                                                 ' Rows with both In and Out are complete sessions
-                                                ' and go to the All table. Rows with In but no Out
+                                                ' and go to the All table. Rows with Out but no In
                                                 ' are still checked out and go to the Open table.
-                                                ' Rows without In are dropped.
+                                                ' Rows without Out are dropped.
                                                 If Not IsDBNull(DR.Item("In")) And Not IsDBNull(DR.Item("Out")) Then
                                                     Dim newRow_A As DataRow
                                                     newRow_A = dtDetailedLogTableAll.NewRow()
@@ -618,14 +618,14 @@ Public Class beta_lm_Form
                                                     newRow_A.Item("Licenses") = CInt(DR.Item("Licenses"))
                                                     newRow_A.Item("LicenseSystem") = "BETALM"
                                                     dtDetailedLogTableAll.Rows.Add(newRow_A)
-                                                ElseIf Not IsDBNull(DR.Item("In")) And IsDBNull(DR.Item("Out")) Then
+                                                ElseIf IsDBNull(DR.Item("In")) And Not IsDBNull(DR.Item("Out")) Then
                                                     Dim newRow_A As DataRow
                                                     newRow_A = dtDetailedLogTableOpen.NewRow()
                                                     newRow_A.Item("PortAtServer") = sPort & "@" & sServerAlias
                                                     newRow_A.Item("Port") = sPort
                                                     newRow_A.Item("Server") = sServerAlias
                                                     newRow_A.Item("Feature") = sFeature_F
-                                                    newRow_A.Item("SnapShotDate") = CDate(Format(DR.Item("In"), "yyyy-MM-dd HH:mm"))
+                                                    newRow_A.Item("CheckedOutDate") = CDate(Format(DR.Item("Out"), "yyyy-MM-dd HH:mm"))
                                                     newRow_A.Item("UserName") = sUsername_D
                                                     newRow_A.Item("UserHost") = sHostname_D
                                                     newRow_A.Item("Display") = ""
@@ -780,14 +780,14 @@ Public Class beta_lm_Form
         '--------------------------------
         'store self-filtered log table in database for the next time
         Try
-            If Not (dtDetailedLogTableTmp Is Nothing) AndAlso dtDetailedLogTableTmp.Rows.Count > 0 Then
-                DebugLog(Now() & " BETALM PutLogTablePrev append count: " & dtDetailedLogTableTmp.Rows.Count.ToString)
+            If Not (dtDetailedLogTableOpen Is Nothing) AndAlso dtDetailedLogTableOpen.Rows.Count > 0 Then
+                DebugLog(Now() & " BETALM PutLogTablePrev append count: " & dtDetailedLogTableOpen.Rows.Count.ToString)
                 If sMDBpath <> String.Empty Then
-                    MDBPutLogTablePrev(cnn1, dtDetailedLogTableTmp)
+                    MDBPutLogTablePrev(cnn1, dtDetailedLogTableOpen)
                 ElseIf sSQLServer <> String.Empty Then
-                    SQLServer_PutLogTablePrev(sqlConn, sqltran, dtDetailedLogTableTmp)
+                    SQLServer_PutLogTablePrev(sqlConn, sqltran, dtDetailedLogTableOpen)
                 ElseIf sSQLServer2 <> String.Empty Then
-                    SQLServer_PutLogTablePrev(sqlConn, sqltran, dtDetailedLogTableTmp)
+                    SQLServer_PutLogTablePrev(sqlConn, sqltran, dtDetailedLogTableOpen)
                 End If
             Else
                 ' With nothing to keep, the stored BETALM rows of the previous scan are cleared.
@@ -898,7 +898,7 @@ Public Class beta_lm_Form
             Next
 
             ' Feature-usage rows above are written outside this transaction. A failure in the
-            ' detailed loop rolls back only the detailed rows, and the inner Catch logs nothing.
+            ' detailed loop rolls back only the detailed rows.
             eTransaction = cnn1.BeginTransaction
             Try
                 For Each cv In dvDetailedLogTableTmp
@@ -923,7 +923,8 @@ Public Class beta_lm_Form
                     End If
                 Next
                 eTransaction.Commit()
-            Catch
+            Catch ex As Exception
+                ErrLog(Now() & " Error in BETALM AppendToMDB Rollback: " & ex.ToString)
                 eTransaction.Rollback()
             End Try
         Catch ex As Exception
@@ -1027,7 +1028,8 @@ Public Class beta_lm_Form
 
                 Next
                 sqlTran.Commit()
-            Catch
+            Catch ex As Exception
+                ErrLog(Now() & " Error in BETALM AppendToSQLServer Rollback: " & ex.ToString)
                 sqlTran.Rollback()
             End Try
 

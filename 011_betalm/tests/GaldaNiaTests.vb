@@ -12,6 +12,7 @@ Public Class GaldaNiaTests
         db = f
         prog.WriteFlexReportConfig(db.Sql.ConnectionString())
         db.Rows("DELETE FROM tblUserDetailedLog")
+        db.Rows("DELETE FROM tblUserDetailedLogPrev")
         CoreRegistry.Set(Sub(k)
                              k.SetValue("temp", prog.Folder)
                              k.DeleteValue("BETALMlicenses", False)
@@ -68,5 +69,29 @@ Public Class GaldaNiaTests
         Assert.Equal({"srvA ALICE PC1 CAD 06-03 09:00 06-03 10:00", "srvA BOB PC2 CAM 06-03 09:15 06-03 09:45",
                       "srvA DAVE PC4 CAD 06-03 11:00 06-03 11:20", "srvB CAROL PC3 CAD 06-04 08:00 06-04 08:30"}, Sessions())
         Assert.Equal("4", CoreRegistry.GetStrings("BETALMlicenses")(0).Split(CChar(vbTab))(5))
+    End Sub
+
+    <Fact>
+    Public Sub ImportKeepsASessionWithoutEndAsOpen()
+        Dim logFile = WriteFile("beta.log", Header, Row("cad", "alice@pc1", "100", "3", "09:00:10", "10:30:20"),
+                                "cam | bob@pc2(tty) | 200 | Mon Jun  3 11:00:00 2024 |")
+        Assert.Equal(0, prog.Run("GaldaNia.exe", "IMPORT", logFile))
+
+        Assert.Equal({"beta_lm ALICE PC1 CAD 06-03 09:00 06-03 10:30"}, Sessions())
+        Assert.Equal({"beta_lm BOB PC2 CAM 06-03 11:00 BETALM"}, db.Rows("SELECT ServerName, UserName, UserHost, AppName, CheckedOutDate, LicenseSystem FROM tblUserDetailedLogPrev"))
+    End Sub
+
+    <Fact>
+    Public Sub ReaderReleasesTheLog()
+        Dim logFile = WriteFile("beta.log", Header, Row("cad", "alice@pc1", "100", "3", "09:00:10", "10:30:20"))
+        Dim reader As Object = Activator.CreateInstance(Reflection.Assembly.LoadFrom(Path.Combine(prog.Folder, "GaldaNia.exe")).GetType("beta_lm.beta_lm_LogReader"))
+        Dim dtIn As New DataTable
+        For Each c In {"CompleteLog", "FullPath", "TimeZone", "LastRowId", "LastRowString", "FileSize", "FirstRowString"}
+            dtIn.Columns.Add(c)
+        Next
+        Dim ds As DataSet = reader.RunLogReader(reader.fillDataTable(True, logFile, 0, 0, "", 0, "", dtIn))
+        Assert.Equal(1, ds.Tables("Output1").Rows.Count)
+        ' Opening without sharing fails while the reader still holds the file.
+        File.Open(logFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
     End Sub
 End Class
