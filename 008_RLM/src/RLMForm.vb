@@ -1200,8 +1200,9 @@ Public Class RLMForm
                     server = drv1("PortAtServer").ToString.Split("@")(1).Split(",")(0)
                     ' The incoming dTimeStamp is replaced by each usage row's own time.
                     dTimeStamp = CDate(drv1("DateTime"))
+                    ' Format 1 logs give no used count: it is stored as 0.
                     If drv1("AvailableLicences").ToString <> "" Then
-                        MDB_AddToLog(cnn1, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(drv1("UsedLicences")), iCountLingerds)
+                        MDB_AddToLog(cnn1, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(Val(drv1("UsedLicences").ToString)), iCountLingerds)
                     Else
                         MDB_AddToLog(cnn1, server, dTimeStamp, drv1("Feature").ToString, 0, CInt(drv1("UsedLicences")), 0)
                     End If
@@ -1294,8 +1295,9 @@ Public Class RLMForm
                 End If
                 server = drv1("PortAtServer").ToString.Split("@")(1).Split(",")(0)
                 dTimeStamp = CDate(drv1("DateTime"))
+                ' Format 1 logs give no used count: it is stored as 0.
                 If drv1("AvailableLicences").ToString <> "" Then
-                    SQLServer_AddToLog(sqlConn, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(drv1("UsedLicences")), iCountLingerds)
+                    SQLServer_AddToLog(sqlConn, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(Val(drv1("UsedLicences").ToString)), iCountLingerds)
                 Else
                     SQLServer_AddToLog(sqlConn, server, dTimeStamp, drv1("Feature").ToString, 0, CInt(drv1("UsedLicences")), 0)
                 End If

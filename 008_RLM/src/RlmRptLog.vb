@@ -476,9 +476,12 @@ Public Class RlmRptLog
                                     strLast_Attempt = Nothing
                                     dtEventDateTime = Date.ParseExact(dtDateTime.ToString("MM/dd/yyyy", culture) & " " & arrayString(4).ToString & ":00", "MM/dd/yyyy HH:mm:ss", culture)
                                     ' A format 1 IN line names no product, version, user or host.
-                                    ' They are taken from the last OUT row with the same handle.
+                                    ' They are taken from the last OUT row with the same handle. An
+                                    ' IN whose OUT was not read in this call gives no row.
+                                    dtrOutput = Nothing
                                     For Each dtrOutLine As DataRow In dtbOutput1.Select("State = 'OUT' AND Handle = '" & strHandle & "'")
                                         strProduct = dtrOutLine("Product") : strVersion = dtrOutLine("Version") : strUser = dtrOutLine("User") : strHost = dtrOutLine("Host")
+                                        dtrOutput = dtbOutput1.NewRow()
                                     Next
 
                                 Case Else

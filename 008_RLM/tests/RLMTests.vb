@@ -106,12 +106,16 @@ Public Class RLMTests
         Assert.Equal(names.Split("|"c), db.Rows("SELECT DISTINCT AppName FROM log ORDER BY AppName"))
     End Sub
 
+    ' A format 1 log of lic1: its events take their date from the last timestamp line; an IN names only its handle.
+    Private Shared Function Log1(ParamArray lines() As String) As String
+        Return "RLM Report Log Format 1, version 12.0, parameters: none" & vbLf & "START lic1 06/03/2024 08:00:00" & vbLf &
+            "PRODUCT cad 1.0 0 5 0 0 hid contract" & vbLf & "06/03/2024 09:00" & vbLf & String.Join(vbLf, lines) & vbLf
+    End Function
+
     <Fact>
     Public Sub Format1LogReadsOnAUsCulture()
-        ' Format 1 events take their date from the last timestamp line; the IN line names only its handle.
-        Dim logFile = WriteFile("rlm.log", "RLM Report Log Format 1, version 12.0, parameters: none" & vbLf & "START lic1 06/03/2024 08:00:00" & vbLf &
-            "PRODUCT cad 1.0 0 5 0 0 hid contract" & vbLf & "06/03/2024 09:00" & vbLf & "OUT cad 1.0 alice alicepc isv 1 1a 0 09:05" & vbLf &
-            "OUT cad 1.0 bob bobpc isv 1 2b 0 09:10" & vbLf & "IN inuse 1 1a 10:30" & vbLf & "DENY cad 1.0 carl carlpc isv 1 toomany 1 06/03 11:15" & vbLf)
+        Dim logFile = WriteFile("rlm.log", Log1("OUT cad 1.0 alice alicepc isv 1 1a 0 09:05", "OUT cad 1.0 bob bobpc isv 1 2b 0 09:10",
+                                                "IN inuse 1 1a 10:30", "DENY cad 1.0 carl carlpc isv 1 toomany 1 06/03 11:15"))
         Dim lang = Environment.GetEnvironmentVariable("LANG")
         Environment.SetEnvironmentVariable("LANG", "en_US.UTF-8")
         Try
@@ -120,8 +124,21 @@ Public Class RLMTests
             Environment.SetEnvironmentVariable("LANG", lang)
         End Try
 
+        Assert.Equal({"lic1 alice alicepc cad 1.0 06-03 09:05 06-03 10:30"}, Sessions())
         Assert.Equal({"carl 06-03 11:15"}, db.Rows("SELECT UserName, FirstDenial FROM tblDeniedUserLog"))
         Assert.Equal({"bob cad 1.0 06-03 09:10"}, db.Rows("SELECT UserName, AppName, CheckedOutDate FROM tblUserDetailedLogPrev"))
+    End Sub
+
+    <Fact>
+    Public Sub Format1ServiceReadsTheLinesAfterAnOpenCheckout()
+        Dim a = WriteFile("a.log", Log1("OUT cad 1.0 bob bobpc isv 1 2b 0 09:10"))
+        CoreRegistry.Set(Sub(k) k.SetValue("RLMlicenses", {"5053@lic1" & vbTab & vbTab & vbTab & a & vbTab & "FALSE" & vbTab & "0" & vbTab}, RegistryValueKind.MultiString))
+        Assert.Equal(0, prog.Run("BELVORIA.exe", "SERVICE"))
+        File.AppendAllText(a, "IN inuse 1 2b 11:30" & vbLf & "DENY cad 1.0 dora dorapc isv 1 toomany 1 06/03 11:40" & vbLf)
+        Assert.Equal(0, prog.Run("BELVORIA.exe", "SERVICE"))
+
+        Assert.Equal({"lic1 bob bobpc cad 1.0 06-03 09:10 06-03 11:30"}, Sessions())
+        Assert.Equal({"dora 06-03 11:40"}, db.Rows("SELECT UserName, FirstDenial FROM tblDeniedUserLog"))
     End Sub
 
     <Fact>
