@@ -1725,11 +1725,11 @@ namespace Group_Administrator
             }
             else
             {
-                // Same filter for SQL Server. Here the link column is compared without a
-                // conversion.
+                // Same filter for SQL Server. The integer link column is converted to text before
+                // it is compared with the addresses.
                 strQuery = "SELECT HostName,'' AS HostGroupName FROM tblHostDetails WHERE HostID NOT IN (SELECT HostName FROM tblUserNameHostGroup) " +
-                 "AND (HostIPv4 NOT IN (SELECT HostName FROM tblUserNameHostGroup) OR HostIPv4 IS NULL) " +                
-                 "AND (HostIPv6 NOT IN (SELECT HostName FROM tblUserNameHostGroup) OR HostIPv6 IS NULL) ORDER BY HostName";
+                 "AND (HostIPv4 NOT IN (SELECT convert(nvarchar,HostName) FROM tblUserNameHostGroup) OR HostIPv4 IS NULL) " +                
+                 "AND (HostIPv6 NOT IN (SELECT convert(nvarchar,HostName) FROM tblUserNameHostGroup) OR HostIPv6 IS NULL) ORDER BY HostName";
             }
             return ExcecuteDataSet(strQuery, "GetUserNameHostGroupList");
         }
@@ -2108,10 +2108,8 @@ namespace Group_Administrator
             }
             else
             {
-                // @HostID stays NULL for an unknown name, so the following delete removes nothing.
-                strQuery = "DECLARE @HostID INT ";
-                strQuery = strQuery + " SELECT @HostID=HostID FROM tblHostDetails Where HostName = @HostName ";
-                strQuery = strQuery + "DELETE FROM tblUserNameHostGroup Where HostName = @HostID";
+                // Every group link of every host row with this name; an unknown name removes nothing.
+                strQuery = "DELETE FROM tblUserNameHostGroup Where HostName IN (SELECT HostID FROM tblHostDetails Where HostName = @HostName)";
             }
             strQuery = SetLanguageToQuery(db, strQuery);
             try
@@ -2292,10 +2290,15 @@ namespace Group_Administrator
             bool bOut = false;
             try
             {
-                // The hidden IPv4 and IPv6 values are passed as empty strings. A stored host row
-                // with non-null addresses then matches only if those stored addresses are empty
-                // too. Otherwise a second row with the same name is inserted.
-                bOut = AddUpdateHostName(db, transaction, strHostName, string.Empty, string.Empty,string.Empty,string.Empty, strHostName,string.Empty,string.Empty);
+                // A stored host row with addresses would not match the empty hidden IPv4 and IPv6
+                // values, and a second row of its name breaks the HostName key: so only a host not
+                // stored yet is added, and a stored one is kept as it is.
+                DbCommand dbcmd = db.GetSqlStringCommand(SetLanguageToQuery(db, "SELECT Count(HostName) FROM tblHostDetails WHERE HostName=@HostName"));
+                DbParameter dbparameter = dbcmd.CreateParameter(); dbparameter.DbType = DbType.String;
+                dbparameter.ParameterName = "@HostName"; dbparameter.Value = strHostName;
+                dbcmd.Parameters.Add(dbparameter);
+                if (Convert.ToInt32(db.ExecuteScalar(dbcmd, transaction)) == 0)
+                    bOut = AddUpdateHostName(db, transaction, strHostName, string.Empty, string.Empty,string.Empty,string.Empty, strHostName,string.Empty,string.Empty);
                 // Same as the user import: the host group is updated or inserted with an empty
                 // description and MaxLic 0.
                 bOut = AddUpdateUserHostGroupName(db, transaction, strHostGroup, string.Empty, 0, strHostGroup);

@@ -305,6 +305,26 @@ namespace Group_Administrator.Tests
             }
         }
 
+        // Job 6: a HOST_GROUP line naming a stored host that has an address links that host.
+        private void OptionsFileLinksHostWithAddress()
+        {
+            Db("INSERT INTO tblHostDetails (HostName, HostIPv4) VALUES ('oh1', '10.0.0.9')");
+            string file = Path.Combine(Path.GetTempPath(), "options-" + Guid.NewGuid().ToString("N") + ".opt");
+            File.WriteAllLines(file, new[] { "HOST_GROUP olab oh1" });
+            try
+            {
+                using (Window w = new Window())
+                    Assert.Equal(new[] { "0 user groups and 1 host groups were read from the options file." },
+                        w.Click("btnUserReadFromOptionFile", ModalAnswers.ChooseFiles(file), Ok).Skip(1));
+                Assert.Equal(new[] { "olab|oh1|10.0.0.9" }, Db("SELECT g.HostGroupName, h.HostName, h.HostIPv4 FROM tblUserNameHostGroup j JOIN tblHostDetails h ON h.HostID = j.HostName " +
+                    "JOIN tblHostGroups g ON g.HostGroupId = j.HostGroupId WHERE g.HostGroupName = 'olab'"));
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
         // Jobs 8 and 9: a Lists tab fills its lists and its width input sizes them; closing with
         // unsaved rows asks first.
         private void ListsAndClosingPrompt()
@@ -367,6 +387,12 @@ namespace Group_Administrator.Tests
         public void OptionsFileMakesUserAndHostGroups()
         {
             domain.Run("OptionsFileMakesUserAndHostGroups");
+        }
+
+        [Fact]
+        public void OptionsFileLinksHostWithAddress()
+        {
+            domain.Run("OptionsFileLinksHostWithAddress");
         }
 
         [Fact]
