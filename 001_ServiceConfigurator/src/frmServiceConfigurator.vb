@@ -270,6 +270,8 @@ Public Class frmServiceConfigurator
 
             Me.Cursor = Cursors.Default
         Catch ex As Exception
+            Me.Cursor = Cursors.Default
+            MessageBox.Show(Me, ex.Message, "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -380,7 +382,7 @@ Public Class frmServiceConfigurator
     Public Shared Function IsLocalDrive(ByVal s1 As String) As Boolean
         ' Check for a local drive
         Dim u As New System.Uri(s1)
-        If u.Host = System.Net.Dns.GetHostName Then
+        If String.Equals(u.Host, System.Net.Dns.GetHostName, StringComparison.OrdinalIgnoreCase) Then
             Return True
         End If
         If String.IsNullOrEmpty(u.Host) Then
@@ -464,11 +466,11 @@ Public Class frmServiceConfigurator
                 Exit Sub
             End Try
             Try
-                ' A failure here is only reported. The config copies and the configured flag below
-                ' still follow.
+                ' A failure here is reported and ends Configure: nothing was saved to copy or flag.
                 objServiceConfigurator.UpdateInstancemdb(Me.txtDBName.Text, String.Empty)
             Catch ex As Exception
                 MessageBox.Show(Me, ex.Message.ToString(), "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                Exit Sub
             End Try
         Else
             MessageBox.Show(Me, "Select Access Database", "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -532,6 +534,7 @@ Public Class frmServiceConfigurator
 
                     Dim _objConnection As SqlConnection = New SqlConnection(_connectionString)
                     _objConnection.Open()
+                    _objConnection.Close()
                     MessageBox.Show(Me, "Database Connection Succeeded", "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     blnConfigure = True
                     blnStartService = True
@@ -549,6 +552,7 @@ Public Class frmServiceConfigurator
 
                     Dim _objConnection As OleDbConnection = New OleDbConnection(_connectionString)
                     _objConnection.Open()
+                    _objConnection.Close()
                     MessageBox.Show(Me, "Database Connection Succeeded.", "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     blnConfigure = True
                     blnStartService = True
@@ -567,6 +571,7 @@ Public Class frmServiceConfigurator
 
                     Dim _objConnection As SqlConnection = New SqlConnection(_connectionString)
                     _objConnection.Open()
+                    _objConnection.Close()
                     MessageBox.Show(Me, "Database Connection Succeeded", "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     blnConfigure = True
                     blnStartService = True
@@ -635,7 +640,7 @@ Public Class frmServiceConfigurator
         ' Only a setup that is both configured and tested closes without a question; every other
         ' state asks first. The registry flag counts as configured, as it does in
         ' btnTestConnection_Click.
-        If Not blnConfigure And Not blnTestDBCon Then
+        If Not blnConfigure And strConfiguredOrNot <> "true" And Not blnTestDBCon Then
             If MessageBox.Show("Do you want to Exit without Configure and Test DB Connection?", "FENROTOR FlexReport", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                 Me.Dispose()
             End If
@@ -670,7 +675,7 @@ Public Class frmServiceConfigurator
             End Try
         End If
 
-        If Not blnConfigure And Not blnTestDBCon Then
+        If Not blnConfigure And strConfiguredOrNot <> "true" And Not blnTestDBCon Then
             If MessageBox.Show("Do you want to Exit without Configure and Test DB Connection?", "FENROTOR FlexReport", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                 Me.Dispose()
             Else
@@ -735,7 +740,8 @@ Public Class frmServiceConfigurator
             Me.Cursor = Cursors.Default
 
         Catch ex As Exception
-
+            Me.Cursor = Cursors.Default
+            MessageBox.Show(Me, ex.Message, "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 

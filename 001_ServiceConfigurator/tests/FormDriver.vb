@@ -49,6 +49,11 @@ Public Class FormDriver
         Return CStr(Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\FENROTOR World\\FENROTOR FlexReport\\Configured").GetValue("Configure"))
     End Function
 
+    ''' <summary>Removes the configured flag that an earlier run left in the registry.</summary>
+    Public Sub ClearRegistryFlag()
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("SOFTWARE\\FENROTOR World\\FENROTOR FlexReport\\Configured", False)
+    End Sub
+
     ''' <summary>Closes the window, answering its exit question with Yes.</summary>
     Public Sub Close()
         If Not form.IsDisposed Then Answering(Sub() form.Close(), {"Yes"})

@@ -188,6 +188,7 @@ Public Class ServiceConfiguratorTests
     <Fact>
     Public Sub ExitAsksUntilConfiguredAndTested()
         Dim d = f.StartForm()
+        d.ClearRegistryFlag()
         Assert.Equal({"Do you want to Exit without Configure and Test DB Connection?"}, d.Click("btn_Cancel_Click", "No"))
         Assert.False(d.IsDisposed)
         d.Click("btn_Cancel_Click", "Yes")
