@@ -3,6 +3,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports Microsoft.Win32
 Imports System.Xml
+Imports System.Text.RegularExpressions
 
 
 Public Class DORRORIAForm
@@ -328,8 +329,9 @@ Public Class DORRORIAForm
                 'loop through console nodes
                 If console.Attributes("name").Value = "ConnectionStringServer" Then
                     connectStringServer = console.Attributes("connectionString").Value
-                    ' This copy, without the MARS flag, is used only for the debug line below.
-                    database = connectStringServer.Replace("MultipleActiveResultSets=True;", "")
+                    ' This copy, without the MARS flag and the password, is used only for the debug
+                    ' lines below.
+                    database = Regex.Replace(connectStringServer.Replace("MultipleActiveResultSets=True;", ""), "(Password|Pwd)\s*=[^;]*;?", "", RegexOptions.IgnoreCase)
 
                     ' Multiple active result sets are switched on, so one SqlConnection can serve
                     ' several open commands.
@@ -355,7 +357,7 @@ Public Class DORRORIAForm
                 'loop through console nodes
                 If console.Attributes("name").Value = "Connectionstring" Then
                     connectStringServerWithoutPasword = console.Attributes("connectionString").Value
-                    database = connectStringServerWithoutPasword.Replace("MultipleActiveResultSets=True;", "")
+                    database = Regex.Replace(connectStringServerWithoutPasword.Replace("MultipleActiveResultSets=True;", ""), "(Password|Pwd)\s*=[^;]*;?", "", RegexOptions.IgnoreCase)
                     If Not connectStringServerWithoutPasword.Contains("MultipleActiveResultSets") Then
                         connectStringServerWithoutPasword += "MultipleActiveResultSets=True;"
                     End If
@@ -392,11 +394,11 @@ Public Class DORRORIAForm
 
                 If connectStringServer <> String.Empty Then
 
-                    DebugLog(Now & " DORRORIA database connection strSQLServer: " & connectStringServer)
+                    DebugLog(Now & " DORRORIA database connection strSQLServer: " & database)
 
                     sqlConn = SQLServer_OpenDB(connectStringServer)
                 ElseIf connectStringServerWithoutPasword <> String.Empty Then
-                    DebugLog(Now & " DORRORIA database connection strSqlServerWithoutPswd: " & connectStringServerWithoutPasword)
+                    DebugLog(Now & " DORRORIA database connection strSqlServerWithoutPswd: " & database)
                     sqlConn = SQLServer_OpenDB(connectStringServerWithoutPasword)
                 End If
 

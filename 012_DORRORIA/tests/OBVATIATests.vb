@@ -36,6 +36,7 @@ Public Class OBVATIATests
         TestRegistry.Use()
         Using key = Registry.LocalMachine.CreateSubKey(RegKey)
             key.SetValue("temp", prog.Folder)
+            key.SetValue("DebugLog", -1)
             key.SetValue("LSTClicenses", entries, RegistryValueKind.MultiString)
         End Using
         Return prog
@@ -76,6 +77,11 @@ Public Class OBVATIATests
             Assert.Equal({"CAROL WS03 SOLVER 10:06 10:06 1", "FRANK WS06 SOLVER 14:00 14:00 2", "FRANK WS06 SOLVER 14:05 14:05 1", "FRANK WS06 SOLVER 14:20 14:20 1"},
                          Rows(sql, "SELECT UserName, HostName, AppName, FirstDenial, LastDenial, Denials FROM tblDeniedUserLog ORDER BY UserName, FirstDenial"))
             Assert.Equal({" DAVE WS04 MESHER 13:00 4004 1 DORRORIA"}, Rows(sql, OpenCheckouts))
+
+            ' The debug log names the database but not the password.
+            Dim debugLog As String = {Path.Combine(prog.Folder, "FENROTORFlexReportDORRORIADebug.log"), prog.Folder & "\FENROTORFlexReportDORRORIADebug.log"}.First(AddressOf File.Exists)
+            Assert.Contains("Initial Catalog=FlexReport", File.ReadAllText(debugLog))
+            Assert.DoesNotContain("Password", File.ReadAllText(debugLog))
         End Using
     End Sub
 
