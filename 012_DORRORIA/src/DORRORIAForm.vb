@@ -697,10 +697,6 @@ Public Class DORRORIAForm
                                 aSplit(4) & vbTab &
                                 ds.Tables("LastUsed").Rows(0).Item("LastRowId").ToString & vbTab & ds.Tables("LastUsed").Rows(0).Item("LastRowString")
 
-                            ' The whole array is written back after each entry, so the positions
-                            ' of entries already done survive if a later entry fails.
-                            Registry.SetValue(sRegLoc, "LSTClicenses", LSTClicenses)
-
                         End If
 
 
@@ -835,15 +831,21 @@ Public Class DORRORIAForm
             DebugLog(Now & " DORRORIA dtFeatureUsage count: " & dtFeatureUsage.Rows.Count.ToString)
         End If
         Try
-
+            Dim bStored As Boolean
 
             If spath <> String.Empty Then
                 ' The same table is passed as both the full and the per-row detailed table.
-                AppendToMDB(cnn1, dTimeStamp, lmstatError, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+                bStored = AppendToMDB(cnn1, dTimeStamp, lmstatError, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
             ElseIf connectStringServer <> String.Empty Then
-                AppendToSQLServer(sqlConn, dTimeStamp, lmstatError, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+                bStored = AppendToSQLServer(sqlConn, dTimeStamp, lmstatError, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
             ElseIf connectStringServerWithoutPasword <> String.Empty Then
-                AppendToSQLServer(sqlConn, dTimeStamp, lmstatError, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+                bStored = AppendToSQLServer(sqlConn, dTimeStamp, lmstatError, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+            End If
+
+            ' The read positions are written back only once the rows are stored, so lines whose
+            ' rows failed to store are read again on the next run.
+            If bStored AndAlso arg = "SERVICE" AndAlso LSTClicenses IsNot Nothing Then
+                Registry.SetValue(sRegLoc, "LSTClicenses", LSTClicenses)
             End If
 
         Catch ex As Exception
@@ -868,10 +870,10 @@ Public Class DORRORIAForm
     ' Append data to MDB database
     ' Main differences between this and the JLI version is that costs are not calculated for DORRORIA
     ' Another diffrence is that the lingering fields are stored in this version.
-    Private Sub AppendToMDB(ByVal cnn1 As OleDbConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, _
+    Private Function AppendToMDB(ByVal cnn1 As OleDbConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, _
                       ByVal dtDetailedLogTableAll As System.Data.DataTable, _
                       ByVal dtDetailedLogTableTmp As System.Data.DataTable, _
-                      ByVal dtFeatureUsage As System.Data.DataTable)
+                      ByVal dtFeatureUsage As System.Data.DataTable) As Boolean
 
         Dim myTrans As OleDbTransaction
         Dim drv, drv_DetailedLogTable As DataRowView
@@ -969,22 +971,25 @@ Public Class DORRORIAForm
 
                 ' Commit the changes
                 myTrans.Commit()
+                Return True
             Catch
-                ' Rollback the changes
+                ' Rollback the changes; the error is logged below
                 myTrans.Rollback()
+                Throw
             End Try
         Catch ex As Exception
             ErrLog(Now & " Error in DORRORIA AppendToMDB: " & ex.ToString)
         End Try
-    End Sub
+        Return False
+    End Function
 
     ' Append data to SQL Server database
     ' Main differences between this and the JLI version is that costs are not calculated for DORRORIA
     ' Another diffrence is that the lingering fields are stored in this version.
-    Private Sub AppendToSQLServer(ByVal sqlConn As SqlConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, _
+    Private Function AppendToSQLServer(ByVal sqlConn As SqlConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, _
                       ByVal dtDetailedLogTableAll As System.Data.DataTable, _
                       ByVal dtDetailedLogTableTmp As System.Data.DataTable, _
-                      ByVal dtFeatureUsage As System.Data.DataTable)
+                      ByVal dtFeatureUsage As System.Data.DataTable) As Boolean
 
         Dim myTrans As SqlTransaction
         Dim drv, drv_DetailedLogTable As DataRowView
@@ -1026,7 +1031,7 @@ Public Class DORRORIAForm
 
             SqlCommand = New SqlClient.SqlCommand
             ' One transaction covers all detailed rows. Any failure rolls back every row of this
-            ' call, and that failure is not logged.
+            ' call, is logged and makes the call return False.
             myTrans = sqlConn.BeginTransaction(Data.IsolationLevel.ReadUncommitted)
             SqlCommand.Transaction = myTrans
             SqlCommand.Connection = sqlConn
@@ -1117,14 +1122,17 @@ Public Class DORRORIAForm
 
                 ' Commit the changes
                 myTrans.Commit()
+                Return True
             Catch
-                ' Rollback the changes
+                ' Rollback the changes; the error is logged below
                 myTrans.Rollback()
+                Throw
             End Try
         Catch ex As Exception
             ErrLog(Now & " Error in DORRORIA AppendToSQLServer: " & ex.ToString)
         End Try
-    End Sub
+        Return False
+    End Function
 
     ''' <summary>
     ''' Characters below code 128 move up by 128 and those above 128 move down by 128, so applying

@@ -125,4 +125,19 @@ Public Class OBVATIATests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ServiceKeepsThePositionWhenTheSessionsCannotBeStored()
+        Using sql As New SqlServerStandIn(), prog As New ProgramFolder("OBVATIA.exe")
+            Start(sql, prog, Entry("lic1", "31010", WriteLog(prog, "lic1.log", Log2)))
+            Using c As New SqlConnection(sql.ConnectionString()), cmd As New SqlCommand("DROP TABLE tblUserDetailedLog", c)
+                c.Open()
+                cmd.ExecuteNonQuery()
+            End Using
+
+            Assert.Equal(0, prog.Run("OBVATIA.exe", "SERVICE"))
+            ' erin's session was rolled back: her lines are read again next run (they were once skipped).
+            Assert.Equal("0 | ", Positions()(0))
+        End Using
+    End Sub
+
 End Class
