@@ -56,7 +56,7 @@ Public Class DORRORIAForm
             Next
 
 
-            If argsDORRORIA.Length > 0 Then
+            If argsDORRORIA.Length > 1 Then
                 iInterval = 10
 
                 Try
@@ -67,13 +67,13 @@ Public Class DORRORIAForm
                     ErrLog(CStr(Now) & " DORRORIA Error Interval (" & My.Computer.Registry.GetValue(sRegLoc, "Interval", 10).ToString + "): " & ex.Message)
                 End Try
 
-                EmailFrom = My.Computer.Registry.GetValue(sRegLoc, "EmailFrom", "").ToString
-                EmailTo = My.Computer.Registry.GetValue(sRegLoc, "EmailTo", "").ToString
-                EmailSubject = My.Computer.Registry.GetValue(sRegLoc, "EmailSubject", "").ToString
-                EmailSubjectUrgent = My.Computer.Registry.GetValue(sRegLoc, "EmailSubjectUrgent", "").ToString
-                EmailSMTP = My.Computer.Registry.GetValue(sRegLoc, "EmailSMTP", "").ToString
-                EmailSMTPUserName = My.Computer.Registry.GetValue(sRegLoc, "EmailSMTPUserName", "").ToString
-                EmailSMTPPW = SimpleCrypt(My.Computer.Registry.GetValue(sRegLoc, "EmailSMTPPW", "").ToString)
+                EmailFrom = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailFrom", ""))
+                EmailTo = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailTo", ""))
+                EmailSubject = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailSubject", ""))
+                EmailSubjectUrgent = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailSubjectUrgent", ""))
+                EmailSMTP = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailSMTP", ""))
+                EmailSMTPUserName = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailSMTPUserName", ""))
+                EmailSMTPPW = SimpleCrypt(Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "EmailSMTPPW", "")))
                 ' A blank user name or password is replaced with the text "empty", so later code
                 ' never receives a blank string for either.
                 If EmailSMTPUserName = "" Then
@@ -149,8 +149,8 @@ Public Class DORRORIAForm
                 End Try
 
                 ' Commas become semicolons, so these lists always use a single separator.
-                sPingHosts = My.Computer.Registry.GetValue(sRegLoc, "PingHosts", "").ToString.Replace(",", ";")
-                sHostIPtimes = My.Computer.Registry.GetValue(sRegLoc, "HostIPtimes", "").ToString.Replace(",", ";")
+                sPingHosts = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "PingHosts", "")).Replace(",", ";")
+                sHostIPtimes = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "HostIPtimes", "")).Replace(",", ";")
                 Try
                     iHostIPday = CInt(My.Computer.Registry.GetValue(sRegLoc, "HostIPday", 0))
                 Catch ex As Exception
@@ -159,7 +159,7 @@ Public Class DORRORIAForm
                     End If
                     iHostIPday = 0
                 End Try
-                sHostIPtime = My.Computer.Registry.GetValue(sRegLoc, "HostIPtime", "").ToString.Replace(",", ";")
+                sHostIPtime = Convert.ToString(My.Computer.Registry.GetValue(sRegLoc, "HostIPtime", "")).Replace(",", ";")
 
                 If argsDORRORIA.Length > 2 Then
                     sLogFileName = argsDORRORIA(2)

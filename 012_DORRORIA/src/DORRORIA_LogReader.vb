@@ -103,6 +103,7 @@ Public Class DORRORIA_LogReader
                 FirstRowString = row.Item(6).ToString
 
                 intRowcounter = 0
+                tmpRowString = ""
                 Dim dorroriaRow As String
                 ' FileShare.ReadWrite lets the log be read while the license server still has it
                 ' open for writing.
@@ -173,6 +174,7 @@ Public Class DORRORIA_LogReader
                     End If
 1:
                 End While
+                sReader.Close()
 
                 Dim drNew As DataRow
                 drNew = LastUsed.NewRow
@@ -232,7 +234,7 @@ Public Class DORRORIA_LogReader
         strFeature = appendAry(2)
 
         'We can assume that the actiontype is the last word, It may have the comma attached to it.
-        readerAction = appendAry.Last().ToLower()
+        readerAction = appendAry.Last().ToLower().TrimEnd(","c)
 
         ' licenses keeps the value the caller set when the fourth word holds no "=number".
         Try

@@ -19,7 +19,7 @@ Public Class clsConfigurationSettings
         Dim docCfg As XmlDocument = New XmlDocument
         loadConfigDoc(docCfg)
         Dim node As XmlNode = docCfg.SelectSingleNode("configuration/dataConfiguration")
-        If IsDBNull(node) Then
+        If node Is Nothing Then
             Throw New System.Exception("connectionStrings section not found")
         End If
         Try

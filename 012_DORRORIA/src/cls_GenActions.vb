@@ -183,6 +183,7 @@ Public Class cls_GenActions
                     usrHostFeature.currentRow.Item("FirstDenial") = Time
                     usrHostFeature.currentRow.Item("LastDenial") = Time
                     usrHostFeature.currentRow.Item("Denials") = 1
+                    usrHostFeature.currentRow.Item("Licenses") = Licenses
                     DSummaryActions.Rows.Add(usrHostFeature.currentRow)
                 Else
                     usrHostFeature.currentRow.Item("LastDenial") = Time

@@ -70,10 +70,12 @@ Public Class OBVATIATests
             ' frank's denials: two within 60 s of each other, two later ones a row each.
             Dim denials As String = Lic("14:00:00", "frank 6006@ws06 solver queued") & Lic("14:00:30", "frank 6006@ws06 solver queued") &
                 Lic("14:05:00", "frank 6006@ws06 solver queued") & Lic("14:20:00", "frank 6006@ws06 solver queued")
-            Assert.Equal(0, prog.Run("OBVATIA.exe", "IMPORT", WriteLog(prog, "lstc.log", Log1 & denials)))
+            ' gina's action words carry a comma; her checkout once counted as a check-in.
+            Dim gina As String = Lic("15:00:00", "gina 7007@ws07 cad licenses=1 started,") & Lic("15:30:00", "gina 7007@ws07 cad released,")
+            Assert.Equal(0, prog.Run("OBVATIA.exe", "IMPORT", WriteLog(prog, "lstc.log", Log1 & denials & gina)))
 
             ' bob's line has no count: 0 licenses (it once took alice's 2 from the line before).
-            Assert.Equal({"ALICE WS01 SOLVER 10:00 11:30 1001 2", "BOB WS02 SOLVER 10:05 12:15 2002 0"}, Rows(sql, Sessions))
+            Assert.Equal({"ALICE WS01 SOLVER 10:00 11:30 1001 2", "BOB WS02 SOLVER 10:05 12:15 2002 0", "GINA WS07 CAD 15:00 15:30 7007 1"}, Rows(sql, Sessions))
             Assert.Equal({"CAROL WS03 SOLVER 10:06 10:06 1", "FRANK WS06 SOLVER 14:00 14:00 2", "FRANK WS06 SOLVER 14:05 14:05 1", "FRANK WS06 SOLVER 14:20 14:20 1"},
                          Rows(sql, "SELECT UserName, HostName, AppName, FirstDenial, LastDenial, Denials FROM tblDeniedUserLog ORDER BY UserName, FirstDenial"))
             Assert.Equal({" DAVE WS04 MESHER 13:00 4004 1 DORRORIA"}, Rows(sql, OpenCheckouts))
