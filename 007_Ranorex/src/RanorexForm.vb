@@ -52,19 +52,18 @@ Public Class RanorexForm
         OpenFileDialog1.Title = "Ranorex log file location"
         OpenFileDialog1.FileName = ""
 
-        ' Cancelling leaves the form open. After a run, End closes the application once "Ready" is
-        ' acknowledged.
+        ' Cancelling leaves the form open. After a run, End closes the application, once "Ready" is
+        ' acknowledged when the rows were stored.
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             sLogFileName = OpenFileDialog1.FileName
 
-            Ranorex()
-            MessageBox.Show("Ready")
+            If Ranorex() Then MessageBox.Show("Ready")
             End
         End If
 
     End Sub
 
-    Public Sub Ranorex()
+    Public Function Ranorex() As Boolean
         'Initialize data objects
         'FeatureUsage table
         Dim dtFeatureUsage As New DataTable("FeatureUsage")
@@ -222,7 +221,7 @@ Public Class RanorexForm
                         ' A "temp" registry value overrides the system temp folder. Environment
                         ' variables are expanded and exactly one trailing backslash is kept, so
                         ' "%TEMP%\flex\\" becomes a full path ending in "flex\".
-                        Dim tempPath As String = My.Computer.Registry.GetValue(sRegLoc, "temp", "").ToString()
+                        Dim tempPath As String = CStr(My.Computer.Registry.GetValue(sRegLoc, "temp", ""))
                         ' In VB an empty string equals Nothing, so an empty registry value also
                         ' falls back to GetTempPath.
                         If tempPath = Nothing Then
@@ -390,11 +389,11 @@ Public Class RanorexForm
                 ' dtDetailedLogTable is passed as both the "All" and the "Tmp" table. No rows are
                 ' ever added to dtFeatureUsage, so the summary loop in the append routines writes
                 ' nothing and only the detailed rows are stored.
-                AppendToMDB(cnn1, TimeStamp, sTmpServerOutput, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+                Ranorex = AppendToMDB(cnn1, TimeStamp, sTmpServerOutput, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
             ElseIf sServerConnstr <> String.Empty Then
-                AppendToSQLServer(sqlConn, TimeStamp, sTmpServerOutput, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+                Ranorex = AppendToSQLServer(sqlConn, TimeStamp, sTmpServerOutput, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
             ElseIf sSqlConnstr <> String.Empty Then
-                AppendToSQLServer(sqlConn, TimeStamp, sTmpServerOutput, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
+                Ranorex = AppendToSQLServer(sqlConn, TimeStamp, sTmpServerOutput, dtDetailedLogTable, dtDetailedLogTable, dtFeatureUsage)
             End If
         Catch ex As Exception
             ErrLog(Now & " Error in Ranorex AppendTo1: " & ex.ToString)
@@ -416,13 +415,13 @@ Public Class RanorexForm
         sTmpServerOutput = Nothing
 
         DebugLog(Now & " Ranorex ready")
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Writes one summary row per FeatureUsage row, then the detailed rows in one transaction.
-    ''' Errors are logged, not thrown.
+    ''' Errors are logged, not thrown; True once the detailed rows are committed.
     ''' </summary>
-    Private Sub AppendToMDB(ByVal cnn1 As OleDb.OleDbConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, ByVal dtDetailedLogTableAll As DataTable, ByVal dtDetailedLogTableTmp As DataTable, ByVal dtFeatureUsage As DataTable)
+    Private Function AppendToMDB(ByVal cnn1 As OleDb.OleDbConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, ByVal dtDetailedLogTableAll As DataTable, ByVal dtDetailedLogTableTmp As DataTable, ByVal dtFeatureUsage As DataTable) As Boolean
         Try
             Dim dvFeatureUsage As New DataView(dtFeatureUsage)
             dvFeatureUsage.Sort = "PortAtServer,Feature"
@@ -472,7 +471,7 @@ Public Class RanorexForm
 
             Dim trans As OleDb.OleDbTransaction
             ' Only the detailed inserts are inside this transaction. Any failure rolls back all of
-            ' them, and the exception is not logged.
+            ' them, and the exception is logged below.
             trans = cnn1.BeginTransaction
 
             Try
@@ -493,19 +492,22 @@ Public Class RanorexForm
                     End If
                 Next ' drDetailedLogTableTmp
                 trans.Commit()
+                Return True
             Catch
                 trans.Rollback()
+                Throw
             End Try
         Catch ex As Exception
             ErrLog(Now & " Error in Ranorex AppendToMDB: " & ex.ToString)
         End Try
-    End Sub
+        Return False
+    End Function
 
     ''' <summary>
     ''' SQL Server counterpart of AppendToMDB. Unlike it, rows with an empty Feature are not skipped
     ''' in the summary loop.
     ''' </summary>
-    Private Sub AppendToSQLServer(ByVal sqlConn As SqlClient.SqlConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, ByVal dtDetailedLogTableAll As DataTable, ByVal dtDetailedLogTableTmp As DataTable, ByVal dtFeatureUsage As DataTable)
+    Private Function AppendToSQLServer(ByVal sqlConn As SqlClient.SqlConnection, ByVal dTimeStamp As Date, ByVal lmstatError() As String, ByVal dtDetailedLogTableAll As DataTable, ByVal dtDetailedLogTableTmp As DataTable, ByVal dtFeatureUsage As DataTable) As Boolean
         Try
             Dim dvFeatureUsage As New DataView(dtFeatureUsage)
             dvFeatureUsage.Sort = "PortAtServer,Feature"
@@ -597,13 +599,16 @@ Public Class RanorexForm
                     End If
                 Next ' drDetailedLogTableTmp
                 SQLtrans.Commit()
+                Return True
             Catch
                 SQLtrans.Rollback()
+                Throw
             End Try
         Catch ex As Exception
             ErrLog(Now & " Error in Ranorex AppendToSQLServer: " & ex.ToString)
         End Try
-    End Sub
+        Return False
+    End Function
 
     ''' <summary>
     ''' Characters with codes below 128 are shifted up by 128 and those above 128 shifted down, so
