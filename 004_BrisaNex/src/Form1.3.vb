@@ -67,6 +67,7 @@ Partial Public Class Form1
                 ' BACKUP TO DISK resolves the path on the SQL Server machine's file system, using
                 ' the server service's rights.
                 cmdSQL = New SqlClient.SqlCommand("BACKUP DATABASE @DBName  TO DISK = @BkpFile with Compression", cnSQL)
+                cmdSQL.CommandTimeout = 0
                 cmdSQL.Parameters.AddWithValue("@DBName", txtDBName.Text.Trim())
                 cmdSQL.Parameters.AddWithValue("@BkpFile", strSQLBkpFilePath)
                 cmdSQL.ExecuteNonQuery()
@@ -89,25 +90,25 @@ Partial Public Class Form1
             ' other error, skips only that statement.
             Try
                 Try
-                    cmdSQL.CommandText = "alter table tblAppName add AppID Counter"
+                    cmdSQL.CommandText = "alter table tblAppName add AppID int IDENTITY(1,1)"
                     cmdSQL.ExecuteNonQuery()
                 Catch ex As Exception
 
                 End Try
                 Try
-                    cmdSQL.CommandText = "alter table tblServerNames add ServerID Counter"
+                    cmdSQL.CommandText = "alter table tblServerNames add ServerID int IDENTITY(1,1)"
                     cmdSQL.ExecuteNonQuery()
                 Catch ex As Exception
 
                 End Try
                 Try
-                    cmdSQL.CommandText = "alter table tblUserDetails add UserID Counter"
+                    cmdSQL.CommandText = "alter table tblUserDetails add UserID int IDENTITY(1,1)"
                     cmdSQL.ExecuteNonQuery()
                 Catch ex As Exception
 
                 End Try
                 Try
-                    cmdSQL.CommandText = "alter table tblHostDetails add HostID Counter"
+                    cmdSQL.CommandText = "alter table tblHostDetails add HostID int IDENTITY(1,1)"
                     cmdSQL.ExecuteNonQuery()
                 Catch ex As Exception
 
@@ -257,7 +258,8 @@ Partial Public Class Form1
             End Try
 
             ' Pruning copies the non-zero rows to tblLogTemp, drops log, and copies them back. j
-            ' counts the steps that succeeded, and all four give j = 4.
+            ' counts the steps that succeeded, and all four give j = 4; each step runs only when
+            ' the ones before it succeeded.
             Try
                 If CheckBoxDelete0.Checked = True Then
                     Dim j As Integer = 0
@@ -265,12 +267,15 @@ Partial Public Class Form1
                         ' SELECT INTO creates tblLogTemp, so this step fails if that table is left
                         ' over from an earlier run.
                         cmdSQL = New SqlClient.SqlCommand("select * into tblLogTemp from log where UsedLic <> 0", cnSQL)
+                        cmdSQL.CommandTimeout = 0
                         cmdSQL.ExecuteNonQuery()
                         j += 1
                     Catch ex As Exception
                     End Try
 
                     Try
+                        ' log is kept unless its rows were copied to tblLogTemp just now.
+                        If j <> 1 Then Exit Try
                         cmdSQL = New SqlClient.SqlCommand("drop table log", cnSQL)
                         cmdSQL.ExecuteNonQuery()
                         j += 1
@@ -280,16 +285,20 @@ Partial Public Class Form1
                     ' At this point log may already be dropped, with its rows only in tblLogTemp.
                     ' A failure here therefore tells the user to restore the backup.
                     Try
+                        If j <> 2 Then Exit Try
                         ' SELECT INTO creates log again with the columns of tblLogTemp, without
                         ' the original table's indexes or keys.
                         cmdSQL = New SqlClient.SqlCommand("select * into log from tblLogTemp", cnSQL)
+                        cmdSQL.CommandTimeout = 0
                         cmdSQL.ExecuteNonQuery()
                         j += 1
                     Catch ex As Exception
                         MsgBox("Problem to optimize the log table. Restore the backup and contact FENROTOR World.")
+                        cnSQL.Close()
                         Exit Sub
                     End Try
                     Try
+                        If j <> 3 Then Exit Try
                         cmdSQL = New SqlClient.SqlCommand("drop table tblLogTemp", cnSQL)
                         cmdSQL.ExecuteNonQuery()
                         j += 1
@@ -301,6 +310,7 @@ Partial Public Class Form1
                     If j <> 4 Then
                         Try
                             cmdSQL = New SqlClient.SqlCommand("delete from log where UsedLic = 0", cnSQL)
+                            cmdSQL.CommandTimeout = 0
                             cmdSQL.ExecuteNonQuery()
                             j += 1
                         Catch ex As Exception

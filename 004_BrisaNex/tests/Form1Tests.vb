@@ -105,6 +105,25 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    ' A tblLogTemp left over from an earlier run: the prune keeps log's own rows.
+    <Fact>
+    Public Sub Button1_PruneKeepsTheLogWhenTblLogTempIsLeftOver()
+        Using db As New SqlServerStandIn(), f = SqlForm(db)
+            Dim cs As String = db.ConnectionString()
+            Seed(cs)
+            Scalar(cs, "SELECT * INTO tblLogTemp FROM log WHERE 1=2")
+            Scalar(cs, "INSERT INTO tblLogTemp (ServerName, [DateTime], AppName, MaxLic, UsedLic, Linger) VALUES ('old', @p0, 'FeatA', 5, 1, 0)", New Date(2020, 1, 1))
+            Ctl(Of TextBox)(f, "txtSQLBkpLoc").Text = db.DataFolder
+            Ctl(Of CheckBox)(f, "CheckBoxDelete0").Checked = True
+            Using answers As New ModalAnswers(OKs(20))
+                Ctl(Of Button)(f, "Button1").PerformClick()
+                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "BackUp Created"}, answers.Seen)
+            End Using
+            Assert.Equal(5, Scalar(cs, "SELECT COUNT(*) FROM log"))
+            Assert.Equal(5, Scalar(cs, "SELECT COUNT(*) FROM log WHERE UsedLic <> 0 AND ServerName = 'srv1'"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Move_CopiesSetupTablesAndTheDateRangeToTheNewDatabase()
         Using db As New SqlServerStandIn(), f = SqlForm(db)
