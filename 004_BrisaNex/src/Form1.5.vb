@@ -42,11 +42,11 @@ Partial Public Class Form1
         Dim d1 As Date = Convert.ToDateTime(DateTimePicker1.Value)
         Dim d2 As Date = Convert.ToDateTime(DateTimePicker2.Value)
 
-        ' Only the date part is kept. For datetime columns, the string in BETWEEN is read as
-        ' midnight at the start of that day, so the stop bound is the first instant of the stop
-        ' day.
-        DateStart = d1.ToString("yyyy-MM-dd")
-        DateStop = d2.ToString("yyyy-MM-dd")
+        ' Only the date part is kept, at midnight at the start of that day, so the stop bound is the
+        ' first instant of the stop day. The ISO form with "T" is read the same way whatever the
+        ' session's date format or language.
+        DateStart = d1.ToString("yyyy-MM-ddT00:00:00", Globalization.CultureInfo.InvariantCulture)
+        DateStop = d2.ToString("yyyy-MM-ddT00:00:00", Globalization.CultureInfo.InvariantCulture)
 
         ' Only the UserDetailedLogTemp schema copy and the tblProjects insert name this database.
         ' Every other unqualified table name resolves in the current database of the connection.
@@ -203,7 +203,7 @@ Partial Public Class Form1
 
             Try
 
-                SQLwC.CommandText = "ALTER TABLE " & NewDbName & "..[tblUserDetailedLogPrev] ALTER COLUMN CheckedOutDate nvarchar(200) not NULL"
+                SQLwC.CommandText = "ALTER TABLE " & NewDbName & "..[tblUserDetailedLogPrev] ALTER COLUMN CheckedOutDate datetime NULL"
                 SQLwC.ExecuteNonQuery()
 
             Catch ex As Exception
@@ -363,7 +363,7 @@ Partial Public Class Form1
 
             Try
                 ' tblHostGroups is defined here instead of being copied. HostGroupId is an
-                ' identity, so the insert step leaves it out and new ids are numbered from 1.
+                ' identity; the insert step copies its values with IDENTITY_INSERT.
                 SQLwC.CommandText = "CREATE TABLE " & NewDbName & "..[tblHostGroups]([HostGroupId] [int] IDENTITY(1,1) Primary Key NOT NULL,[HostGroupName] [nvarchar](100) NOT NULL,[HostGroupDescription] [nvarchar](255) NULL,[MaxLic] [int] NULL) "
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
@@ -401,8 +401,8 @@ Partial Public Class Form1
 
 
             Try
-                ' GroupId is an identity with no key, so the insert step lists only the other
-                ' three columns.
+                ' GroupId is an identity with no key; the insert step copies its values with
+                ' IDENTITY_INSERT.
                 SQLwC.CommandText = "CREATE TABLE " & NewDbName & "..[tblGroups]([GroupId] [int] IDENTITY(1,1) NOT NULL,[GroupName] [nvarchar](100) NOT NULL,[GroupDescription] [nvarchar](255) NULL,[MaxLic] [int] NULL)"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
@@ -567,9 +567,9 @@ Partial Public Class Form1
 
             Try
                 SQLs = String.Empty
-                ' No column list is given on the target, so SQL Server skips the identity column
-                ' GroupId. The three selected columns must match the remaining columns in order.
-                SQLs = " INSERT INTO " & NewDbName & "..[tblGroups] SELECT GroupName,GroupDescription,MaxLic FROM [tblGroups] "
+                ' GroupId is copied as it is (IDENTITY_INSERT), so tblUserNameGroup still points
+                ' at the same groups.
+                SQLs = " SET IDENTITY_INSERT " & NewDbName & "..[tblGroups] ON; INSERT INTO " & NewDbName & "..[tblGroups] (GroupId,GroupName,GroupDescription,MaxLic) SELECT GroupId,GroupName,GroupDescription,MaxLic FROM [tblGroups]; SET IDENTITY_INSERT " & NewDbName & "..[tblGroups] OFF "
                 SQLwC.CommandText = SQLs
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
@@ -587,7 +587,7 @@ Partial Public Class Form1
 
             Try
                 SQLs = String.Empty
-                SQLs = SQLs & " INSERT INTO " & NewDbName & "..[tblHostGroups] SELECT HostGroupName,HostGroupDescription,MaxLic FROM [tblHostGroups] "
+                SQLs = SQLs & " SET IDENTITY_INSERT " & NewDbName & "..[tblHostGroups] ON; INSERT INTO " & NewDbName & "..[tblHostGroups] (HostGroupId,HostGroupName,HostGroupDescription,MaxLic) SELECT HostGroupId,HostGroupName,HostGroupDescription,MaxLic FROM [tblHostGroups]; SET IDENTITY_INSERT " & NewDbName & "..[tblHostGroups] OFF "
                 SQLwC.CommandText = SQLs
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
@@ -596,9 +596,8 @@ Partial Public Class Form1
 
 
             Try
-                ' Only pings before the start date are copied; the delete mode instead removes
-                ' pings inside the range.
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblPingedHosts] SELECT * FROM [tblPingedHosts] WHERE [PingDate]<'" & DateStart & "'"
+                ' The pings inside the range are copied; the delete mode removes the same pings.
+                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblPingedHosts] SELECT * FROM [tblPingedHosts] WHERE [PingDate] BETWEEN '" & DateStart & "' AND '" & DateStop & "'"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -763,8 +762,7 @@ Partial Public Class Form1
 
 
             Try
-                ' Unlike the copy step, which keeps pings before the start date, this removes
-                ' pings inside the range.
+                ' The same pings inside the range as the copy step copies.
                 SQLwC.CommandText = "DELETE FROM [tblPingedHosts] WHERE [PingDate] BETWEEN '" & DateStart & "' AND '" & DateStop & "'"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception

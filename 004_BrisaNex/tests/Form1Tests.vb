@@ -159,6 +159,39 @@ Public Class Form1Tests
         End Using
     End Sub
 
+    ' Group ids with a gap keep their ids (the memberships point at them); the pings of the range
+    ' and tblUserDetailedLogPrev rows with no checkout date are copied too.
+    <Fact>
+    Public Sub Move_KeepsGroupIdsPingsAndPrevRows()
+        Using db As New SqlServerStandIn(), f = SqlForm(db)
+            Dim cs As String = db.ConnectionString()
+            Seed(cs)
+            For Each sql As String In {"INSERT INTO tblGroups (GroupName) VALUES ('G2')", "DELETE FROM tblGroups WHERE GroupName = 'G1'", "UPDATE tblUserNameGroup SET GroupId = 2",
+                                       "INSERT INTO tblHostGroups (HostGroupName) VALUES ('HG2')", "DELETE FROM tblHostGroups WHERE HostGroupName = 'HG1'", "UPDATE tblUserNameHostGroup SET HostGroupId = 2"}
+                Scalar(cs, sql)
+            Next
+            For Each d As Integer In {1, 5, 10}
+                Scalar(cs, "INSERT INTO tblPingedHosts (ServerName, UserName, UserHost, AppName, PingDate, PingResult) VALUES ('srv1', 'alice', 'host1', 'FeatA', @p0, 'ok')", New DateTime(2024, 3, d, 11, 0, 0))
+            Next
+            Dim checkout As New DateTime(2024, 3, 6, 9, 30, 0, 250)
+            Scalar(cs, "INSERT INTO tblUserDetailedLogPrev (ServerName, UserName, UserHost, AppName, DateField, LicHandle) VALUES ('srv1', 'alice', 'host1', 'FeatA', @p0, 7)", New Date(2024, 3, 5))
+            Scalar(cs, "INSERT INTO tblUserDetailedLogPrev (ServerName, UserName, UserHost, AppName, DateField, CheckedOutDate, LicHandle) VALUES ('srv1', 'alice', 'host1', 'FeatA', @p0, @p1, 8)", New Date(2024, 3, 6), checkout)
+            Ctl(Of TextBox)(f, "txtBackupDBName").Text = "FlexReportBak"
+            Ctl(Of DateTimePicker)(f, "DateTimePicker1").Value = New Date(2024, 3, 4)
+            Ctl(Of DateTimePicker)(f, "DateTimePicker2").Value = New Date(2024, 3, 16)
+            Dim answers As New ModalAnswers(OKs(60))
+            Ctl(Of Button)(f, "ButtonMove").PerformClick()
+            answers.Dispose()
+            Dim bak As String = db.ConnectionString("FlexReportBak")
+            Assert.Equal(2, Scalar(bak, "SELECT GroupId FROM tblGroups WHERE GroupName = 'G2'"))
+            Assert.Equal(2, Scalar(bak, "SELECT HostGroupId FROM tblHostGroups WHERE HostGroupName = 'HG2'"))
+            Assert.Equal(2, Scalar(bak, "SELECT COUNT(*) FROM tblPingedHosts"))
+            Assert.Equal(2, Scalar(bak, "SELECT COUNT(*) FROM tblUserDetailedLogPrev"))
+            Assert.Equal(checkout, Scalar(bak, "SELECT CheckedOutDate FROM tblUserDetailedLogPrev WHERE LicHandle = 8"))
+            Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "Ready.!"}, answers.Seen)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Delete_RemovesTheDateRangeFromTheMainDatabase()
         Using db As New SqlServerStandIn(), f = SqlForm(db)
