@@ -24,7 +24,14 @@ Partial Public Class Form1
         txtServerName.Text = My.Computer.Registry.GetValue(appRegKey, "SQLServerName", "")
         txtDBName.Text = My.Computer.Registry.GetValue(appRegKey, "SQLDBName", "")
         txtUsrId.Text = My.Computer.Registry.GetValue(appRegKey, "SQLDBUserId", "")
-        txtUsrPwd.Text = My.Computer.Registry.GetValue(appRegKey, "SQLDBPwd", "")
+        Dim sPwd As String = My.Computer.Registry.GetValue(appRegKey, "SQLDBPwd", "")
+        ' The password is stored protected for the current user (txtSQLBkpLoc_TextChanged); a value
+        ' that does not unprotect, such as one saved in clear before, is shown as it is.
+        Try
+            sPwd = System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(sPwd), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As Exception
+        End Try
+        txtUsrPwd.Text = sPwd
         TextBoxMain.Text = sMDB
         txtSQLBkpLoc.Text = sBkpLoc
         If sDBType = "MSSQL" Then
@@ -32,7 +39,10 @@ Partial Public Class Form1
         Else
             rbtnDBAccess.Checked = True
         End If
-        If sDBType <> "" Then My.Computer.Registry.SetValue(appRegKey, "DBType", sDBType)
+        Try
+            If sDBType <> "" Then My.Computer.Registry.SetValue(appRegKey, "DBType", sDBType)
+        Catch ex As Exception
+        End Try
         refreshinfo(True)
     End Sub
 

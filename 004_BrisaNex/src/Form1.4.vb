@@ -327,12 +327,15 @@ Partial Public Class Form1
     Private Sub TextBoxMain_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxMain.TextChanged
         Dim appRegKey As String
         ' Writing under HKEY_LOCAL_MACHINE needs write access to this key; without it SetValue
-        ' throws, and nothing here catches it.
+        ' throws, and the settings are then not saved.
         appRegKey = "HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core"
         ' Runs on every keystroke, so each partial path is stored and DBType is reset to MSAccess
         ' whenever the path text changes.
-        My.Computer.Registry.SetValue(appRegKey, "DBType", "MSAccess")
-        My.Computer.Registry.SetValue(appRegKey, "MDBDBA", TextBoxMain.Text)
+        Try
+            My.Computer.Registry.SetValue(appRegKey, "DBType", "MSAccess")
+            My.Computer.Registry.SetValue(appRegKey, "MDBDBA", TextBoxMain.Text)
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Sub rbtnDBSQL_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbtnDBSQL.CheckedChanged

@@ -3,21 +3,26 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub btnSQLBkpLoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSQLBkpLoc.Click
-        Dim bckPath As New FolderBrowserDialog()
+        Using bckPath As New FolderBrowserDialog()
 
-        If bckPath.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            txtSQLBkpLoc.Text = bckPath.SelectedPath()
-        End If
+            If bckPath.ShowDialog() = Windows.Forms.DialogResult.OK Then
+                txtSQLBkpLoc.Text = bckPath.SelectedPath()
+            End If
+        End Using
 
     End Sub
 
     Private Sub txtSQLBkpLoc_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtSQLBkpLoc.TextChanged
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "MDFDBA", txtSQLBkpLoc.Text)
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "DBType", "MSSQL")
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLServerName", txtServerName.Text.Trim)
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLDBName", txtDBName.Text.Trim)
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLDBUserId", txtUsrId.Text.Trim)
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLDBPwd", txtUsrPwd.Text.Trim)
+        Try
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "MDFDBA", txtSQLBkpLoc.Text)
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "DBType", "MSSQL")
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLServerName", txtServerName.Text.Trim)
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLDBName", txtDBName.Text.Trim)
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLDBUserId", txtUsrId.Text.Trim)
+            ' The password is kept protected for the current Windows user; Form1_Load unprotects it.
+            My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\FENROTOR World\FENROTOR FlexReport Core", "SQLDBPwd", Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(txtUsrPwd.Text.Trim), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser)))
+        Catch ex As Exception
+        End Try
 
     End Sub
 

@@ -269,6 +269,8 @@ Public Class Form1Tests
             Using f = SqlForm(db)
                 Ctl(Of TextBox)(f, "txtSQLBkpLoc").Text = db.DataFolder
             End Using
+            ' The password is not kept in clear.
+            Assert.NotEqual("sa", Registry.GetValue(RegKey, "SQLDBPwd", Nothing))
             Dim mdb As String = Path.Combine(db.DataFolder, "Missing.mdb")
             Using answers As New ModalAnswers(OKs(5)), f As New BrisaNex.Form1()
                 f.Show()
