@@ -332,7 +332,7 @@ Partial Public Class Form1
         Dim DBName As String
 
         ' The Access path treats the text box as a full file path. The names below are derived
-        ' from it by replacing ".mdb". For example, "C:\Data\Lic.mdb" gives
+        ' from it by putting a suffix in place of its extension. For example, "C:\Data\Lic.mdb" gives
         ' "C:\Data\Lic-temp.mdb", "C:\Data\Lic_compacted.mdb" and "C:\Data\Lic_old.mdb".
         DBName = TextBoxMain.Text
         If Not File.Exists(DBName) Then
@@ -384,17 +384,18 @@ Partial Public Class Form1
         ' The companion "-temp" database is probed the same way, because it is also compacted and
         ' replaced below.
         Try
-            FileOpen(3, DBName.Replace(".mdb", "-temp.mdb"), OpenMode.Append, OpenAccess.ReadWrite)
+            FileOpen(3, Path.ChangeExtension(DBName, Nothing) & "-temp.mdb", OpenMode.Append, OpenAccess.ReadWrite)
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            MsgBox("The database must not be in use or locked." & vbCrLf & DBName.Replace(".mdb", "-temp.mdb"), MsgBoxStyle.Exclamation)
+            MsgBox("The database must not be in use or locked." & vbCrLf & Path.ChangeExtension(DBName, Nothing) & "-temp.mdb", MsgBoxStyle.Exclamation)
             Exit Sub
         Finally
             FileClose(3)
         End Try
 
         Dim NewDbName As String
-        NewDbName = DBName.Replace(".mdb", "_compacted.mdb")
+        NewDbName = Path.ChangeExtension(DBName, Nothing) & "_compacted.mdb"
+        Dim bCompacted As Boolean
 
         ' CompactDatabase cannot write over its source, so it writes a new file. Engine Type 5
         ' makes that file Jet 4.0 format. Any existing target is deleted first because the target
@@ -405,6 +406,7 @@ Partial Public Class Form1
             End If
             Dim myJet As JetEngine = New JetEngineClass
             myJet.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBName, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NewDbName & ";Jet OLEDB:Engine Type=5")
+            bCompacted = True
         Catch ex As Exception
             MsgBox("Problem to compact the database" & vbCrLf & NewDbName & vbCrLf & ex.Message)
         End Try
@@ -414,7 +416,7 @@ Partial Public Class Form1
                 My.Computer.FileSystem.DeleteFile(NewDbName.Replace(".mdb", "-temp.mdb"))
             End If
             Dim myJet As JetEngine = New JetEngineClass
-            myJet.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBName.Replace(".mdb", "-temp.mdb"), "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NewDbName.Replace(".mdb", "-temp.mdb") & ";Jet OLEDB:Engine Type=5")
+            myJet.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.ChangeExtension(DBName, Nothing) & "-temp.mdb", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NewDbName.Replace(".mdb", "-temp.mdb") & ";Jet OLEDB:Engine Type=5")
         Catch ex As Exception
             MsgBox("Problem to compact the database" & vbCrLf & NewDbName.Replace(".mdb", "-temp.mdb") & vbCrLf & ex.Message)
         End Try
@@ -422,9 +424,10 @@ Partial Public Class Form1
 
         ' This swaps the files: the original becomes "_old", the compacted copy takes the original
         ' name, and "_old" is deleted. If the second rename fails, the original database is left
-        ' only under the "_old" name.
+        ' only under the "_old" name. Without a compacted copy nothing is swapped.
         Try
-            Dim OldDbName As String = DBName.Replace(".mdb", "_old.mdb")
+            If Not bCompacted Then Exit Try
+            Dim OldDbName As String = Path.ChangeExtension(DBName, Nothing) & "_old.mdb"
             If File.Exists(OldDbName) Then
                 My.Computer.FileSystem.DeleteFile(OldDbName)
             End If
@@ -441,13 +444,13 @@ Partial Public Class Form1
                 ' The file number is closed again so it holds no handle on the temp file before
                 ' that file is deleted and replaced.
                 FileClose(3)
-                My.Computer.FileSystem.DeleteFile(DBName.Replace(".mdb", "-temp.mdb"))
+                My.Computer.FileSystem.DeleteFile(Path.ChangeExtension(DBName, Nothing) & "-temp.mdb")
             Catch ex As Exception
             End Try
-            My.Computer.FileSystem.RenameFile(NewDbName.Replace(".mdb", "-temp.mdb"), My.Computer.FileSystem.GetName(DBName.Replace(".mdb", "-temp.mdb")))
+            My.Computer.FileSystem.RenameFile(NewDbName.Replace(".mdb", "-temp.mdb"), My.Computer.FileSystem.GetName(Path.ChangeExtension(DBName, Nothing) & "-temp.mdb"))
 
         Catch ex As Exception
-            MsgBox("Problem to rename " & NewDbName.Replace(".mdb", "-temp.mdb") & " to " & DBName.Replace(".mdb", "-temp.mdb") & vbCrLf & ex.Message)
+            MsgBox("Problem to rename " & NewDbName.Replace(".mdb", "-temp.mdb") & " to " & Path.ChangeExtension(DBName, Nothing) & "-temp.mdb" & vbCrLf & ex.Message)
         End Try
 
         Dim myConnection As OleDbConnection
@@ -914,12 +917,16 @@ Partial Public Class Form1
         Try
             ' Grouping collapses rows that differ only in DateField into one row holding the
             ' largest DateField. For example, two otherwise equal rows with DateField day 1 and
-            ' day 3 become one row with day 3. ID is renumbered by COUNTER. Licenses is not in the
-            ' column list, so rebuilt rows carry no value for it.
-            myCommand.CommandText = "INSERT INTO tblUserDetailedLogTmp (ServerName, UserName, UserHost, AppName, DateField, LingerDate, CheckedOutDate, LicHandle, ProjectID) SELECT ServerName, UserName, UserHost, AppName, Max(DateField) AS MaxDateField, LingerDate, CheckedOutDate, LicHandle, ProjectID FROM tblUserDetailedLog GROUP BY ServerName, UserName, UserHost, AppName, LingerDate, CheckedOutDate, LicHandle, ProjectID"
+            ' day 3 become one row with day 3. ID is renumbered by COUNTER. Licenses is copied
+            ' and grouped on like the other columns.
+            myCommand.CommandText = "INSERT INTO tblUserDetailedLogTmp (ServerName, UserName, UserHost, AppName, DateField, LingerDate, CheckedOutDate, LicHandle, Licenses, ProjectID) SELECT ServerName, UserName, UserHost, AppName, Max(DateField) AS MaxDateField, LingerDate, CheckedOutDate, LicHandle, Licenses, ProjectID FROM tblUserDetailedLog GROUP BY ServerName, UserName, UserHost, AppName, LingerDate, CheckedOutDate, LicHandle, Licenses, ProjectID"
             myCommand.ExecuteNonQuery()
         Catch ex As Exception
             MsgBox("Problem to add data to table tblUserDetailedLogTmp")
+            ' tblUserDetailedLog is not replaced by a work table that lacks its rows.
+            Me.Cursor = Cursors.Default
+            ADONET_CloseDB(myConnection)
+            Exit Sub
         End Try
 
         Call CreateTempDatabase(DBName)
@@ -980,7 +987,8 @@ Partial Public Class Form1
 
         ' A second compact after the upgrade reclaims the space freed by dropped tables and
         ' deleted rows. It uses the same swap as the first compact.
-        NewDbName = DBName.Replace(".mdb", "_compacted.mdb")
+        NewDbName = Path.ChangeExtension(DBName, Nothing) & "_compacted.mdb"
+        bCompacted = False
 
         Try
             If File.Exists(NewDbName) Then
@@ -988,6 +996,7 @@ Partial Public Class Form1
             End If
             Dim myJet As JetEngine = New JetEngineClass
             myJet.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBName, "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NewDbName & ";Jet OLEDB:Engine Type=5")
+            bCompacted = True
         Catch ex As Exception
             MsgBox("Problem to compact the database" & vbCrLf & NewDbName & vbCrLf & ex.Message)
         End Try
@@ -997,13 +1006,14 @@ Partial Public Class Form1
                 My.Computer.FileSystem.DeleteFile(NewDbName.Replace(".mdb", "-temp.mdb"))
             End If
             Dim myJet As JetEngine = New JetEngineClass
-            myJet.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBName.Replace(".mdb", "-temp.mdb"), "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NewDbName.Replace(".mdb", "-temp.mdb") & ";Jet OLEDB:Engine Type=5")
+            myJet.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Path.ChangeExtension(DBName, Nothing) & "-temp.mdb", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & NewDbName.Replace(".mdb", "-temp.mdb") & ";Jet OLEDB:Engine Type=5")
         Catch ex As Exception
             MsgBox("Problem to compact the database" & vbCrLf & NewDbName.Replace(".mdb", "-temp.mdb") & vbCrLf & ex.Message)
         End Try
 
         Try
-            Dim OldDbName As String = DBName.Replace(".mdb", "_old.mdb")
+            If Not bCompacted Then Exit Try
+            Dim OldDbName As String = Path.ChangeExtension(DBName, Nothing) & "_old.mdb"
             If File.Exists(OldDbName) Then
                 My.Computer.FileSystem.DeleteFile(OldDbName)
             End If
@@ -1016,13 +1026,13 @@ Partial Public Class Form1
         End Try
 
         Try
-            My.Computer.FileSystem.DeleteFile(DBName.Replace(".mdb", "-temp.mdb"))
+            My.Computer.FileSystem.DeleteFile(Path.ChangeExtension(DBName, Nothing) & "-temp.mdb")
         Catch
         End Try
         Try
-            My.Computer.FileSystem.RenameFile(NewDbName.Replace(".mdb", "-temp.mdb"), My.Computer.FileSystem.GetName(DBName.Replace(".mdb", "-temp.mdb")))
+            My.Computer.FileSystem.RenameFile(NewDbName.Replace(".mdb", "-temp.mdb"), My.Computer.FileSystem.GetName(Path.ChangeExtension(DBName, Nothing) & "-temp.mdb"))
         Catch ex As Exception
-            MsgBox("Problem to rename " & NewDbName.Replace(".mdb", "-temp.mdb") & " to " & DBName.Replace(".mdb", "-temp.mdb") & vbCrLf & ex.Message)
+            MsgBox("Problem to rename " & NewDbName.Replace(".mdb", "-temp.mdb") & " to " & Path.ChangeExtension(DBName, Nothing) & "-temp.mdb" & vbCrLf & ex.Message)
         End Try
 
         ' The picker values are saved before refreshinfo and written back after it, so the user's

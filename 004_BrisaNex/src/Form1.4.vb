@@ -25,10 +25,9 @@ Partial Public Class Form1
                     "Data Source=" & cnnOleDb.DataSource & ";" & _
                     "Jet OLEDB:Engine Type=4"
 
-            ' The temp file path is the main path with ".mdb" replaced by "-temp.mdb", e.g.
-            ' C:\data\report.mdb becomes C:\data\report-temp.mdb. The match is case-sensitive and
-            ' replaces every occurrence.
-            Dim cnnTemp As New System.Data.OleDb.OleDbConnection(strcnn.Replace(".mdb", "-temp.mdb"))
+            ' The temp file path is the main path with its extension replaced by "-temp.mdb", e.g.
+            ' C:\data\report.mdb (or REPORT.MDB) becomes C:\data\report-temp.mdb.
+            Dim cnnTemp As New System.Data.OleDb.OleDbConnection(strcnn.Replace(cnnOleDb.DataSource, IO.Path.ChangeExtension(cnnOleDb.DataSource, Nothing) & "-temp.mdb"))
             Try
                 cnnTemp.Open()
                 Dim cmdOleDbTemp As New System.Data.OleDb.OleDbCommand
@@ -150,7 +149,7 @@ Partial Public Class Form1
                 tbl.Properties("Jet OLEDB:Remote Table Name").Value = "UserDetailedLogTemp"
                 ' The link target comes from dbn, not from cnnOleDb.DataSource, so dbn must name
                 ' the same main database for the link to reach the file created above.
-                tbl.Properties("Jet OLEDB:Link Datasource").Value = dbn.Replace(".mdb", "-temp.mdb")
+                tbl.Properties("Jet OLEDB:Link Datasource").Value = IO.Path.ChangeExtension(dbn, Nothing) & "-temp.mdb"
                 tbl.Properties("Jet OLEDB:Link Provider String").Value = "MS Access;"
                 tbl.Properties("Jet OLEDB:Create Link").Value = True
                 ' Removes any existing link of this name so Append does not fail on a duplicate.
@@ -167,7 +166,7 @@ Partial Public Class Form1
                 tbl.Name = "SamplingInterval"
                 tbl.ParentCatalog = cat
                 tbl.Properties("Jet OLEDB:Remote Table Name").Value = "SamplingInterval"
-                tbl.Properties("Jet OLEDB:Link Datasource").Value = dbn.Replace(".mdb", "-temp.mdb")
+                tbl.Properties("Jet OLEDB:Link Datasource").Value = IO.Path.ChangeExtension(dbn, Nothing) & "-temp.mdb"
                 tbl.Properties("Jet OLEDB:Link Provider String").Value = "MS Access;"
                 tbl.Properties("Jet OLEDB:Create Link").Value = True
                 Try
@@ -196,11 +195,12 @@ Partial Public Class Form1
             Dim strDBTemp As String
             Dim cnnOleDbTemp As System.Data.OleDb.OleDbConnection
             Dim cmdOleDbTemp As System.Data.OleDb.OleDbCommand
-            strDBTemp = dbn.Replace(".mdb", "-temp.mdb")
+            strDBTemp = IO.Path.ChangeExtension(dbn, Nothing) & "-temp.mdb"
             Dim Temp_catalog As New ADOX.Catalog
             Temp_catalog.Create("Provider=Microsoft.Jet.OLEDB.4.0;" & _
                                     "Data Source=" & strDBTemp & ";" & _
                                     "Jet OLEDB:Engine Type=5")
+            Temp_catalog.ActiveConnection.Close()
 
             Dim CnString As String
             CnString = "Provider=Microsoft.Jet.OLEDB.4.0;"

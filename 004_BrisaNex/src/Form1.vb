@@ -89,6 +89,7 @@ Partial Public Class Form1
             Dim cat As New ADOX.Catalog
             cat.Create("Provider=Microsoft.Jet.OLEDB.4.0;" & "Data Source=" & TextBoxBackup.Text & ";" _
                 & "Jet OLEDB:Engine Type=5")
+            cat.ActiveConnection.Close()
             Console.WriteLine("Database Created Successfully")
             DBCreated = True
         End If
@@ -99,6 +100,7 @@ Partial Public Class Form1
 
         Dim mycmd As New OleDbCommand
         mycmd.Connection = cn
+        Dim bCopyFailed As Boolean
 
         If CheckBoxDelete.Checked = False Then
 
@@ -389,6 +391,7 @@ Partial Public Class Form1
                         mycmd.ExecuteNonQuery()
                     Catch ex2 As Exception
                         MsgBox("SELECT log.* INTO: " & ex2.Message)
+                        bCopyFailed = True
                     End Try
                 End Try
             End If
@@ -416,6 +419,7 @@ Partial Public Class Form1
                         mycmd.ExecuteNonQuery()
                     Catch ex2 As Exception
                         MsgBox("SELECT tblUserDetailedLog.* INTO: " & ex2.Message)
+                        bCopyFailed = True
                     End Try
                 End Try
 
@@ -435,6 +439,7 @@ Partial Public Class Form1
                         mycmd.ExecuteNonQuery()
                     Catch ex2 As Exception
                         MsgBox("SELECT tblUserDetailedLogPrev.* INTO: " & ex2.Message)
+                        bCopyFailed = True
                     End Try
                 End Try
             End If
@@ -442,7 +447,8 @@ Partial Public Class Form1
 
 
         ' The DELETE statements below run whether or not this box is checked. The box only skips
-        ' the copy above and asks for confirmation before deleting.
+        ' the copy above and asks for confirmation before deleting. When a copy failed in both
+        ' tries, nothing is deleted.
         If CheckBoxDelete.Checked = True Then
             If MessageBox.Show("Press OK if you want to delete data between these dates permanently", "Warning", MessageBoxButtons.OKCancel, _
                                  MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = _
@@ -452,12 +458,13 @@ Partial Public Class Form1
                 ' stay in the backup. The cursor is restored because this exit comes after the
                 ' wait cursor was set.
                 Me.Cursor = Cursors.Default
+                ADONET_CloseDB(cn)
                 Exit Sub
             End If
         End If
 
         ' upper bound continues to 23:59:59
-        If CheckBox1.Checked Then
+        If CheckBox1.Checked And Not bCopyFailed Then
             Try
                 mycmd.CommandText = "DELETE * FROM log WHERE AppName IN (" _
                     & strWhereAppName & ")" _
@@ -467,7 +474,7 @@ Partial Public Class Form1
                 MsgBox(ex.Message)
             End Try
         End If
-        If CheckBox2.Checked Then
+        If CheckBox2.Checked And Not bCopyFailed Then
             Try
                 mycmd.CommandText = "DELETE * FROM tblUserDetailedLog WHERE AppName IN (" _
                     & strWhereAppName & ")" _
@@ -521,7 +528,8 @@ Partial Public Class Form1
 
         End If
 
-        Dim sNewNameDB As String = strMDBFile.Replace(".mdb", "_compacted.mdb")
+        Dim sNewNameDB As String = Path.ChangeExtension(strMDBFile, Nothing) & "_compacted.mdb"
+        Dim bCompacted As Boolean
 
         Try
             ' CompactDatabase fails if the destination file already exists, so a leftover from an
@@ -537,13 +545,16 @@ Partial Public Class Form1
                                         & "Data Source=" & sNewNameDB & ";" _
                                         & "Jet OLEDB:Engine Type=5"
             jetEngine.CompactDatabase(sCompactDB, (sDestDB))
+            bCompacted = True
 
         Catch ex As Exception
             MsgBox("Problem to compact the database")
         End Try
 
         Try
-            Dim sOldNameDB As String = strMDBFile.Replace(".mdb", "_old.mdb")
+            ' Without a compacted copy the main file stays where it is.
+            If Not bCompacted Then Exit Try
+            Dim sOldNameDB As String = Path.ChangeExtension(strMDBFile, Nothing) & "_old.mdb"
 
             ' RenameFile fails when the target name is already taken, so a leftover _old file is
             ' removed first.
