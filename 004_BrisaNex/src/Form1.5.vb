@@ -427,9 +427,9 @@ Partial Public Class Form1
             End Try
 
             Try
-                ' Explicit definition with AppName as the primary key. The insert step names these
-                ' ten columns, so the source's identity AppID is left out.
-                SQLwC.CommandText = "CREATE TABLE " & NewDbName & "..[tblAppName]([AppName] [nvarchar](100) NOT NULL PRIMARY KEY, [Description] [nvarchar](255) NULL,[NoLog] [bit] NULL,[EmailNotificationPercentageLevel] [int] NULL, [EmailNotificationLicensesLeft] [int] NULL,[EmailNotificationLicensesMax] [int] NULL, [EmailNotificationDenials] [bit] NULL,	[MaxLic] [int] NULL,[PriceFactorPerHour] [real] NULL, [DisplayAsUser] [bit] NULL)"
+                ' Explicit definition with AppName as the primary key. The insert step copies the
+                ' source's identity AppID as it is, since tblAppGroupsJunction points at it.
+                SQLwC.CommandText = "CREATE TABLE " & NewDbName & "..[tblAppName]([AppName] [nvarchar](100) NOT NULL PRIMARY KEY, [Description] [nvarchar](255) NULL,[NoLog] [bit] NULL,[EmailNotificationPercentageLevel] [int] NULL, [EmailNotificationLicensesLeft] [int] NULL,[EmailNotificationLicensesMax] [int] NULL, [EmailNotificationDenials] [bit] NULL,	[MaxLic] [int] NULL,[PriceFactorPerHour] [real] NULL, [DisplayAsUser] [bit] NULL, [AppID] [int] IDENTITY(1,1) NOT NULL)"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 ClsLogError.Save("Unable to CREATE tblAppName ", ex.ToString)
@@ -550,7 +550,7 @@ Partial Public Class Form1
             End Try
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblAppName] SELECT AppName,[Description],NoLog,EmailNotificationPercentageLevel,EmailNotificationLicensesLeft,EmailNotificationLicensesMax,EmailNotificationDenials,MaxLic,PriceFactorPerHour,DisplayAsUser FROM [tblAppName]"
+                SQLwC.CommandText = "SET IDENTITY_INSERT " & NewDbName & "..[tblAppName] ON; INSERT INTO " & NewDbName & "..[tblAppName] (AppName,[Description],NoLog,EmailNotificationPercentageLevel,EmailNotificationLicensesLeft,EmailNotificationLicensesMax,EmailNotificationDenials,MaxLic,PriceFactorPerHour,DisplayAsUser,AppID) SELECT AppName,[Description],NoLog,EmailNotificationPercentageLevel,EmailNotificationLicensesLeft,EmailNotificationLicensesMax,EmailNotificationDenials,MaxLic,PriceFactorPerHour,DisplayAsUser,AppID FROM [tblAppName]; SET IDENTITY_INSERT " & NewDbName & "..[tblAppName] OFF"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -578,7 +578,7 @@ Partial Public Class Form1
 
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblHostDetails] SELECT HostName,HostDescription1,HostDescription2,HostIPv4,HostIPv6 FROM [tblHostDetails]"
+                SQLwC.CommandText = "SET IDENTITY_INSERT " & NewDbName & "..[tblHostDetails] ON; INSERT INTO " & NewDbName & "..[tblHostDetails] (HostName,HostDescription1,HostDescription2,HostIPv4,HostIPv6,HostID) SELECT HostName,HostDescription1,HostDescription2,HostIPv4,HostIPv6,HostID FROM [tblHostDetails]; SET IDENTITY_INSERT " & NewDbName & "..[tblHostDetails] OFF"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -632,9 +632,9 @@ Partial Public Class Form1
             End Try
 
             Try
-                ' ServerID is left out. This works only if ServerID is an identity in the copy, so
-                ' that the four selected columns fill the remaining columns in order.
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblServerNames] SELECT ServerName,[Description],MaxLic,EmailNotificationPing FROM [tblServerNames]"
+                ' ServerID, an identity in the copy, is copied as it is (IDENTITY_INSERT), so
+                ' tblServerGroupsJunction still points at the same servers.
+                SQLwC.CommandText = "SET IDENTITY_INSERT " & NewDbName & "..[tblServerNames] ON; INSERT INTO " & NewDbName & "..[tblServerNames] (ServerName,[Description],MaxLic,EmailNotificationPing,ServerID) SELECT ServerName,[Description],MaxLic,EmailNotificationPing,ServerID FROM [tblServerNames]; SET IDENTITY_INSERT " & NewDbName & "..[tblServerNames] OFF"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -679,7 +679,7 @@ Partial Public Class Form1
 
 
             Try
-                SQLwC.CommandText = "INSERT INTO " & NewDbName & "..[tblUserDetails] SELECT UserName,UserDescription1,UserDescription2,UserDescription3 FROM [tblUserDetails]"
+                SQLwC.CommandText = "SET IDENTITY_INSERT " & NewDbName & "..[tblUserDetails] ON; INSERT INTO " & NewDbName & "..[tblUserDetails] (UserName,UserDescription1,UserDescription2,UserDescription3,UserID) SELECT UserName,UserDescription1,UserDescription2,UserDescription3,UserID FROM [tblUserDetails]; SET IDENTITY_INSERT " & NewDbName & "..[tblUserDetails] OFF"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())

@@ -159,15 +159,19 @@ Public Class Form1Tests
         End Using
     End Sub
 
-    ' Group ids with a gap keep their ids (the memberships point at them); the pings of the range
-    ' and tblUserDetailedLogPrev rows with no checkout date are copied too.
+    ' Group, user, host, server and feature ids with a gap keep their ids (memberships point at them);
+    ' the pings of the range and tblUserDetailedLogPrev rows with no checkout date are copied too.
     <Fact>
     Public Sub Move_KeepsGroupIdsPingsAndPrevRows()
         Using db As New SqlServerStandIn(), f = SqlForm(db)
             Dim cs As String = db.ConnectionString()
             Seed(cs)
             For Each sql As String In {"INSERT INTO tblGroups (GroupName) VALUES ('G2')", "DELETE FROM tblGroups WHERE GroupName = 'G1'", "UPDATE tblUserNameGroup SET GroupId = 2",
-                                       "INSERT INTO tblHostGroups (HostGroupName) VALUES ('HG2')", "DELETE FROM tblHostGroups WHERE HostGroupName = 'HG1'", "UPDATE tblUserNameHostGroup SET HostGroupId = 2"}
+                                       "INSERT INTO tblHostGroups (HostGroupName) VALUES ('HG2')", "DELETE FROM tblHostGroups WHERE HostGroupName = 'HG1'", "UPDATE tblUserNameHostGroup SET HostGroupId = 2",
+                                       "INSERT INTO tblUserDetails (UserName) VALUES ('bob')", "DELETE FROM tblUserDetails WHERE UserName = 'alice'", "UPDATE tblUserNameGroup SET UserName = 2",
+                                       "INSERT INTO tblHostDetails (HostName) VALUES ('host2')", "DELETE FROM tblHostDetails WHERE HostName = 'host1'", "UPDATE tblUserNameHostGroup SET HostName = 2",
+                                       "INSERT INTO tblServerNames (ServerName) VALUES ('srv2')", "DELETE FROM tblServerNames WHERE ServerName = 'srv1'", "UPDATE tblServerGroupsJunction SET ServerName = 2",
+                                       "DELETE FROM tblAppName WHERE AppName = 'FeatA'", "UPDATE tblAppGroupsJunction SET AppName = 2"}
                 Scalar(cs, sql)
             Next
             For Each d As Integer In {1, 5, 10}
@@ -185,6 +189,8 @@ Public Class Form1Tests
             Dim bak As String = db.ConnectionString("FlexReportBak")
             Assert.Equal(2, Scalar(bak, "SELECT GroupId FROM tblGroups WHERE GroupName = 'G2'"))
             Assert.Equal(2, Scalar(bak, "SELECT HostGroupId FROM tblHostGroups WHERE HostGroupName = 'HG2'"))
+            Assert.Equal({2, 2, 2, 2}, {Scalar(bak, "SELECT UserID FROM tblUserDetails WHERE UserName = 'bob'"), Scalar(bak, "SELECT HostID FROM tblHostDetails WHERE HostName = 'host2'"),
+                                        Scalar(bak, "SELECT ServerID FROM tblServerNames WHERE ServerName = 'srv2'"), Scalar(bak, "SELECT AppID FROM tblAppName WHERE AppName = 'FeatB'")})
             Assert.Equal(2, Scalar(bak, "SELECT COUNT(*) FROM tblPingedHosts"))
             Assert.Equal(2, Scalar(bak, "SELECT COUNT(*) FROM tblUserDetailedLogPrev"))
             Assert.Equal(checkout, Scalar(bak, "SELECT CheckedOutDate FROM tblUserDetailedLogPrev WHERE LicHandle = 8"))
