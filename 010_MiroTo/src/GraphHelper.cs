@@ -262,7 +262,7 @@ namespace MiroTo
                                     {
                                         searcher.Filter = "(objectClass=user)";
 
-                                            searcher.Filter = "(name=" + EscapeLdapFilterValue(user.UserName) + ")";
+                                            searcher.Filter = "(&" + searcher.Filter + "(name=" + EscapeLdapFilterValue(user.UserName) + "))";
                                         
 
                                             searcher.SearchScope = SearchScope.Subtree;
@@ -356,7 +356,7 @@ namespace MiroTo
                                 {
                                     searcher.Filter = "(objectClass=computer)";
 
-                                    searcher.Filter = "(name=" + EscapeLdapFilterValue(device.DevicesName) + ")";
+                                    searcher.Filter = "(&" + searcher.Filter + "(name=" + EscapeLdapFilterValue(device.DevicesName) + "))";
 
 
                                     searcher.SearchScope = SearchScope.Subtree;

@@ -107,7 +107,7 @@ namespace MiroTo
                     {
                         // Keys are "property~group": index 0 names the custom property, index 1
                         // the group. A key with no '~' throws IndexOutOfRange, which the outer
-                        // catch swallows, ending the whole run silently.
+                        // catch passes on, so the caller reports the sync as failed.
                         int GroupId = await GetGroupIdAsync(conn, groupDetails.Key.Split('~')[1], "User");
 
                         // Zero means no group row was found, because the lookup maps null, DBNull
@@ -186,7 +186,7 @@ namespace MiroTo
             }
             catch (Exception ex)
             {
-
+                throw;
             }
 
         }
@@ -274,7 +274,7 @@ namespace MiroTo
             }
             catch (Exception ex)
             {
-
+                throw;
             }
 
         }
