@@ -809,7 +809,7 @@ namespace CyteVik
             this.btnSave.Size = new System.Drawing.Size(172, 23);
             this.btnSave.TabIndex = 21;
             this.btnSave.Text = "Save Groups and Configuration";
-            this.btnSave.Click += new System.EventHandler(this.btnSave_Click);
+            this.btnSave.Click += new System.EventHandler(async (s, e) => await this.btnSave_Click(s, e));
             // 
             // btnManually
             // 

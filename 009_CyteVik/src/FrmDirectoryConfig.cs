@@ -412,7 +412,7 @@ namespace CyteVik
                                         {
                                             dpItems.Add(property.Key.ToString());
                                         }
-                                        RetrivePropertieForGrideAsync("User", dpItems);
+                                        RetrivePropertieForGrideAsync(stcGroup.SelectedTab.Name, dpItems);
                                     }
                                     MessageBox.Show("Successfully Configured.", "FENROTOR Directory Configurator", MessageBoxButtons.OK, MessageBoxIcon.Information);
                                 }
@@ -431,7 +431,7 @@ namespace CyteVik
             }
         }
 
-        private async void btnSave_Click(object sender, EventArgs e)
+        private async Task btnSave_Click(object sender, EventArgs e)
         {
             try
             {
@@ -671,9 +671,11 @@ namespace CyteVik
                 {
                     if (MessageBox.Show("Do you want to save the changes?", "Confirm Action", MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
                     {
-                        // btnSave_Click is async void and is not awaited, so its work may still be
-                        // running while the properties are saved again here and the form closes.
-                        this.btnSave_Click(sender, e);
+                        // btnSave_Click is awaited, so its work is done before the properties are
+                        // saved again here; when its checks fail it leaves isEdited set and the form
+                        // stays open.
+                        await this.btnSave_Click(sender, e);
+                        if (isEdited) return;
                         await LocalDbSync.SaveProperties(GetGroupNames(), stcGroup.SelectedTab.Name);
                     }
                 }

@@ -254,6 +254,7 @@ namespace CyteVik.Tests
         private void TestConnection()
         {
             PointAzureAtStandIn();
+            Db("INSERT INTO tblPropertiesList (PropertiesName, PropertiesType) VALUES ('Department', 'User')");
             using (Window w = new Window())
             {
                 Assert.Equal(new[] { "Please enter Tenant ID, Client Id and Client Secret." }, w.Click("btnConfigureAzure", Ok));
@@ -269,7 +270,14 @@ namespace CyteVik.Tests
                 Assert.Contains("department", w.Choices());
                 w.Fill("txtPassword", "wrong");
                 Assert.NotEqual(new[] { "Successfully Configured." }, w.Click("btnConfigureAzure", Ok));
+                // On the Host tab the grid keeps the Host properties, so Save puts no User one under Host.
+                w.Fill(Ad);
+                w.Tab("stcGroup", "Host");
+                w.Click("btnConfigureAzure", Ok);
+                Assert.Equal("Host Properties Name", w.Grid.Columns[0].FieldName);
+                w.Click("btnSave", Ok);
             }
+            Assert.Equal(new[] { "Department|User" }, Db(Properties));
         }
 
         // Job 4: Delete Configuration, once confirmed, removes both directories' values.
@@ -398,8 +406,7 @@ namespace CyteVik.Tests
         }
 
         // Job 10: Exit after a change asks to save: No closes the window unsaved; Yes saves the values
-        // and properties. (Yes also closes it while the unawaited Save still runs: that Save's own
-        // message then comes before or after the close, as the two saves finish.)
+        // and properties, then closes it, but leaves it open, unsaved, when Save's own check fails.
         private void ExitAsksToSave()
         {
             using (Window w = new Window())
@@ -413,14 +420,19 @@ namespace CyteVik.Tests
             Assert.Empty(Db(Properties));
             using (Window w = new Window())
             {
-                w.Fill(Azure);
                 w.Type("Department");
-                Assert.Equal("Do you want to save the changes?", w.Click("btnClose", Yes, Ok)[0]);
-                Window.Pump(() => Db(Properties).Length > 0);
+                Assert.Equal(new[] { "Do you want to save the changes?", "Please enter Tenant ID, Client Id and Client Secret." }, w.Click("btnClose", Yes, Ok));
+                DateTime until = DateTime.Now.AddSeconds(3);
+                Window.Pump(() => w.Form.IsDisposed || DateTime.Now > until);
+                Assert.False(w.Form.IsDisposed);
+                Assert.Empty(Db(Properties));
+                w.Fill(Azure);
+                Assert.Equal(new[] { "Do you want to save the changes?", "Successfully Saved." }, w.Click("btnClose", Yes, Ok));
+                Window.Pump(() => w.Form.IsDisposed);
+                Assert.True(w.Form.IsDisposed);
             }
             Assert.Equal(Encrypted("ClientId", "sync-app", "ClientSecret", "s3cret", "TenantId", "contoso"), Values("AzureAD"));
-            // Both saves check for the name before adding it, at the same time: it may be added twice.
-            Assert.Equal(new[] { "Department|User" }, Db(Properties).Distinct());
+            Assert.Equal(new[] { "Department|User" }, Db(Properties));
         }
     }
 
