@@ -66,8 +66,9 @@ namespace CyteVik
                 styleSheet.GroupByRow.CellFont = styleSheet.ColumnManagerRow.Font;
                 styleSheet.GroupMargin.BackColor = Color.FromArgb(236, 236, 241);
                 styleSheet.GroupManagerRow.BackColor = styleSheet.GroupMargin.BackColor;
-                // Two data row styles are added, and data rows cycle through them in order; only
-                // the first sets a back colour.
+                // Two data row styles replace any added before, and data rows cycle through them
+                // in order; only the first sets a back colour.
+                styleSheet.DataRows.Clear();
                 styleSheet.DataRows.Add(new VisualGridElementStyle());
                 styleSheet.DataRows[0].ForeColor = Color.FromArgb(23, 40, 111);
                 styleSheet.DataRows[0].BackColor = Color.FromArgb(254, 235, 200);
@@ -401,7 +402,7 @@ namespace CyteVik
 
                                 try
                                 {
-                                    SearchResultCollection results = searcher.FindAll();
+                                    using (SearchResultCollection results = searcher.FindAll())
                                     // The first user's attribute names become the dropdown
                                     // choices. With zero results the grid is left as it was, but
                                     // success is still reported.
@@ -1034,7 +1035,7 @@ namespace CyteVik
 
                             try
                             {
-                                SearchResultCollection results = searcher.FindAll();
+                                using (SearchResultCollection results = searcher.FindAll())
                                 if (results.Count > 0)
                                 {
                                     List<string> dpItems = new List<string>();
