@@ -59,6 +59,17 @@ Public Class Form1Tests
     End Sub
 
     ' The form, shown, switched to SQL Server and pointed at the stand-in's FlexReport database.
+    ' Compact (Button1) with "Delete rows with 0 licenses used", backing up to folder; it shows
+    ' only its first message and "BackUp Created".
+    Private Shared Sub CompactAndPrune(ByVal f As Form, ByVal folder As String)
+        Ctl(Of TextBox)(f, "txtSQLBkpLoc").Text = folder
+        Ctl(Of CheckBox)(f, "CheckBoxDelete0").Checked = True
+        Using answers As New ModalAnswers(OKs(20))
+            Ctl(Of Button)(f, "Button1").PerformClick()
+            Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "BackUp Created"}, answers.Seen)
+        End Using
+    End Sub
+
     Private Shared Function SqlForm(ByVal db As SqlServerStandIn) As BrisaNex.Form1
         TestRegistry.Use()
         Dim f As New BrisaNex.Form1()
@@ -92,12 +103,7 @@ Public Class Form1Tests
             Dim schema As String = Columns(cs)
             Dim folder As String = Path.Combine(db.DataFolder, "bkp")
             Directory.CreateDirectory(folder)
-            Ctl(Of TextBox)(f, "txtSQLBkpLoc").Text = folder
-            Ctl(Of CheckBox)(f, "CheckBoxDelete0").Checked = True
-            Using answers As New ModalAnswers(OKs(20))
-                Ctl(Of Button)(f, "Button1").PerformClick()
-                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "BackUp Created"}, answers.Seen)
-            End Using
+            CompactAndPrune(f, folder)
             Assert.True(File.Exists(Path.Combine(folder, "FlexReport.BAK")))
             Assert.Equal(schema, Columns(cs))
             Assert.Equal(0, Scalar(cs, "SELECT COUNT(*) FROM log WHERE UsedLic = 0"))
@@ -113,12 +119,7 @@ Public Class Form1Tests
             Seed(cs)
             Scalar(cs, "SELECT * INTO tblLogTemp FROM log WHERE 1=2")
             Scalar(cs, "INSERT INTO tblLogTemp (ServerName, [DateTime], AppName, MaxLic, UsedLic, Linger) VALUES ('old', @p0, 'FeatA', 5, 1, 0)", New Date(2020, 1, 1))
-            Ctl(Of TextBox)(f, "txtSQLBkpLoc").Text = db.DataFolder
-            Ctl(Of CheckBox)(f, "CheckBoxDelete0").Checked = True
-            Using answers As New ModalAnswers(OKs(20))
-                Ctl(Of Button)(f, "Button1").PerformClick()
-                Assert.Equal({"Before proceeding stop all FENROTOR services and start them after ready.", "BackUp Created"}, answers.Seen)
-            End Using
+            CompactAndPrune(f, db.DataFolder)
             Assert.Equal(5, Scalar(cs, "SELECT COUNT(*) FROM log"))
             Assert.Equal(5, Scalar(cs, "SELECT COUNT(*) FROM log WHERE UsedLic <> 0 AND ServerName = 'srv1'"))
         End Using
