@@ -11,9 +11,6 @@ Public Class DORRORIA_LogReader
     ''' </summary>
     Function fillDataTable(ByVal CompleteLog As Boolean, ByVal FullPath As String, ByVal TimeZone As Double, ByVal LastRowId As Long, ByVal LastRowString As String, ByVal iFileSize As Long, ByVal FirstRowString As String, ByVal dtbInput As DataTable) As DataTable
 
-        Dim dtbReturn As New DataTable
-        dtbReturn = dtbInput
-
         Dim drowNew As DataRow
         drowNew = dtbInput.NewRow
         drowNew.Item("CompleteLog") = CompleteLog
@@ -25,9 +22,9 @@ Public Class DORRORIA_LogReader
         drowNew.Item("LastRowString") = LastRowString.Trim.Replace(vbTab, " ")
         drowNew.Item("FileSize") = iFileSize
         drowNew.Item("FirstRowString") = FirstRowString.Replace(vbTab, " ")
-        dtbReturn.Rows.Add(drowNew)
+        dtbInput.Rows.Add(drowNew)
 
-        Return dtbReturn
+        Return dtbInput
 
     End Function
     ''' <summary>
@@ -118,7 +115,6 @@ Public Class DORRORIA_LogReader
                 End If
 
                 dorroriaRow = sReader.ReadLine()
-                Dim tmpCharArray As Char()
                 Dim tmpString As String
 
                 While Not dorroriaRow Is Nothing
@@ -129,9 +125,7 @@ Public Class DORRORIA_LogReader
                     intRowcounter = intRowcounter + 1
 
 
-                    tmpCharArray = New Char(dorroriaRow.Length - 1) {}
-                    tmpCharArray = dorroriaRow.ToCharArray()
-                    tmpString = New String(tmpCharArray)
+                    tmpString = dorroriaRow
                     ' The next line is read ahead here; the While condition tests it on the next
                     ' pass.
                     dorroriaRow = sReader.ReadLine()
@@ -172,7 +166,6 @@ Public Class DORRORIA_LogReader
                             End If
                         End If
                     End If
-1:
                 End While
                 sReader.Close()
 
@@ -238,8 +231,7 @@ Public Class DORRORIA_LogReader
 
         ' licenses keeps the value the caller set when the fourth word holds no "=number".
         Try
-            Dim ary = appendAry(3)
-            licenses = CInt(ary.Split("=")(1))
+            licenses = CInt(appendAry(3).Split("=")(1))
         Catch ex As Exception
             'do nothing
         End Try
