@@ -314,10 +314,10 @@ Public Class DORRORIAForm
         ' whatever follows ";Data Source=" (13 characters), with surrounding double quotes
         ' trimmed. Example: ...;Data Source="C:\db\rep.mdb" gives C:\db\rep.mdb.
         If sConnStr = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
-            For Each console As XmlNode In node
-                'loop through console nodes
-                If console.Attributes("name").Value = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
-                    spath = console.Attributes("connectionString").Value
+            For Each connNode As XmlNode In node
+                'loop through the connection string nodes
+                If connNode.Attributes("name").Value = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
+                    spath = connNode.Attributes("connectionString").Value
                     spath = spath.Substring((spath.IndexOf(";Data Source=")) + 13).Trim(Chr(34))
                     database = spath
                     Exit For
@@ -325,10 +325,10 @@ Public Class DORRORIAForm
 
             Next
         ElseIf sConnStr = "ConnectionStringServer" Then
-            For Each console As XmlNode In node
-                'loop through console nodes
-                If console.Attributes("name").Value = "ConnectionStringServer" Then
-                    connectStringServer = console.Attributes("connectionString").Value
+            For Each connNode As XmlNode In node
+                'loop through the connection string nodes
+                If connNode.Attributes("name").Value = "ConnectionStringServer" Then
+                    connectStringServer = connNode.Attributes("connectionString").Value
                     ' This copy, without the MARS flag and the password, is used only for the debug
                     ' lines below.
                     database = Regex.Replace(connectStringServer.Replace("MultipleActiveResultSets=True;", ""), "(Password|Pwd)\s*=[^;]*;?", "", RegexOptions.IgnoreCase)
@@ -353,10 +353,10 @@ Public Class DORRORIAForm
 
             Next
         ElseIf sConnStr = "Connectionstring" Then
-            For Each console As XmlNode In node
-                'loop through console nodes
-                If console.Attributes("name").Value = "Connectionstring" Then
-                    connectStringServerWithoutPasword = console.Attributes("connectionString").Value
+            For Each connNode As XmlNode In node
+                'loop through the connection string nodes
+                If connNode.Attributes("name").Value = "Connectionstring" Then
+                    connectStringServerWithoutPasword = connNode.Attributes("connectionString").Value
                     database = Regex.Replace(connectStringServerWithoutPasword.Replace("MultipleActiveResultSets=True;", ""), "(Password|Pwd)\s*=[^;]*;?", "", RegexOptions.IgnoreCase)
                     If Not connectStringServerWithoutPasword.Contains("MultipleActiveResultSets") Then
                         connectStringServerWithoutPasword += "MultipleActiveResultSets=True;"
@@ -387,9 +387,9 @@ Public Class DORRORIAForm
 
                 cnn1 = MDB_OpenDB(spath)
 
-                Dim cmdcmd As New OleDbCommand
+                Dim cmd As New OleDbCommand
 
-                cmdcmd.Connection = cnn1
+                cmd.Connection = cnn1
             Else
 
                 If connectStringServer <> String.Empty Then
@@ -414,7 +414,7 @@ Public Class DORRORIAForm
         Dim i As Integer
 
         Try
-            Dim sl As Integer = 1
+            Dim iEntryCount As Integer = 1
 
             If arg = "SERVICE" Then
                 ' Each string in this registry array describes one licence log. It holds seven
@@ -424,15 +424,15 @@ Public Class DORRORIAForm
                 LSTClicenses = CType(My.Computer.Registry.GetValue(sRegLoc, "LSTClicenses", Nothing), String())
 
                 If Not LSTClicenses Is Nothing Then
-                    sl = LSTClicenses.Length
-                    DebugLog(Now & " DORRORIA sl: " & sl.ToString)
+                    iEntryCount = LSTClicenses.Length
+                    DebugLog(Now & " DORRORIA sl: " & iEntryCount.ToString)
                 End If
 
             End If
 
             ' In SERVICE mode nothing is read when the registry holds no log entries.
-            If arg = "IMPORT" OrElse (arg = "SERVICE" And Not LSTClicenses Is Nothing And sl > 0) Then
-                For i = 0 To sl - 1
+            If arg = "IMPORT" OrElse (arg = "SERVICE" And Not LSTClicenses Is Nothing And iEntryCount > 0) Then
+                For i = 0 To iEntryCount - 1
                     Try
                         Dim aSplit() As String
                         Dim sDORRORIAPortServerS As String
@@ -580,12 +580,12 @@ Public Class DORRORIAForm
 
                                 Try
                                     DebugLog(Now & " DORRORIA rows for number of denials found: " & ds.Tables(1).Rows.Count.ToString)
-                                    Dim d11Year As DateTime
+                                    Dim dMissingDate As DateTime
                                     Dim FirstDenialDate_tmp, LastDenialDate_tmp, OUT_tmp As DateTime
 
                                     ' 2001-01-01 stands in for any denial date that is missing in
                                     ' the log.
-                                    d11Year = DateSerial(2001, 1, 1)
+                                    dMissingDate = DateSerial(2001, 1, 1)
                                     For Each selectedRow As DataRow In ds.Tables(1).Rows
                                         Dim sUserName, sUserHost, sFeature As String
 
@@ -595,17 +595,17 @@ Public Class DORRORIAForm
 
 
                                         If IsDBNull(selectedRow("FirstDenial")) Then
-                                            FirstDenialDate_tmp = d11Year
+                                            FirstDenialDate_tmp = dMissingDate
                                         Else
                                             FirstDenialDate_tmp = CDate(selectedRow("FirstDenial"))
                                         End If
                                         If IsDBNull(selectedRow("LastDenial")) Then
-                                            LastDenialDate_tmp = d11Year
+                                            LastDenialDate_tmp = dMissingDate
                                         Else
                                             LastDenialDate_tmp = CDate(selectedRow("LastDenial"))
                                         End If
                                         If IsDBNull(selectedRow("OUT")) Then
-                                            OUT_tmp = d11Year
+                                            OUT_tmp = dMissingDate
                                         Else
                                             OUT_tmp = CDate(selectedRow("OUT"))
                                         End If
@@ -881,7 +881,7 @@ Public Class DORRORIAForm
         Dim dv_DetailedLogTableTmp As DataView
         Dim dv_DetailedLogTableAll As DataView
         Dim iCount As Integer
-        Dim sPort As String
+        Dim sServer As String
         Try
             dv_FeatureUsage = New DataView(dtFeatureUsage)
             dv_FeatureUsage.Sort = "PortAtServer,Feature"
@@ -907,14 +907,14 @@ Public Class DORRORIAForm
                 End If
                 ' Takes the text between "@" and the first comma. Example: "31010@host1,host2"
                 ' gives "host1". A value without "@" throws and ends the whole append.
-                sPort = drv("PortAtServer").ToString().Split("@")(1).Split(",")(0)
+                sServer = drv("PortAtServer").ToString().Split("@")(1).Split(",")(0)
                 dTimeStamp = drv("DateTime")
                 If drv("AvailableLicences").ToString() <> "" Then
                     ' With no available count, both the available and the borrowed counts are
                     ' written as 0.
-                    Call MDB_AddToLog(cnn1, sPort, dTimeStamp, drv("Feature").ToString(), CInt(drv("AvailableLicences")), CInt(drv("UsedLicences")), iCount)
+                    Call MDB_AddToLog(cnn1, sServer, dTimeStamp, drv("Feature").ToString(), CInt(drv("AvailableLicences")), CInt(drv("UsedLicences")), iCount)
                 Else
-                    Call MDB_AddToLog(cnn1, sPort, dTimeStamp, drv("Feature").ToString(), 0, CInt(drv("UsedLicences")), 0)
+                    Call MDB_AddToLog(cnn1, sServer, dTimeStamp, drv("Feature").ToString(), 0, CInt(drv("UsedLicences")), 0)
                 End If
             Next
 
@@ -997,11 +997,11 @@ Public Class DORRORIAForm
         Dim dv_DetailedLogTableTmp As DataView
         Dim dv_DetailedLogTableAll As DataView
 
-        Dim isempty, hostCountEmpty, appNameEmpty, serverNameEmpty As Boolean
+        Dim userDetailsEmpty, hostCountEmpty, appNameEmpty, serverNameEmpty As Boolean
         Dim SqlCommand As SqlClient.SqlCommand
 
         Dim iCount As Integer
-        Dim sPort As String
+        Dim sServer As String
         Try
             dv_FeatureUsage = New DataView(dtFeatureUsage)
             dv_FeatureUsage.Sort = "PortAtServer,Feature"
@@ -1020,12 +1020,12 @@ Public Class DORRORIAForm
                         End If
                     Next
                 End If
-                sPort = drv("PortAtServer").ToString().Split("@")(1).Split(",")(0)
+                sServer = drv("PortAtServer").ToString().Split("@")(1).Split(",")(0)
                 dTimeStamp = drv("DateTime")
                 If drv("AvailableLicences").ToString() <> "" Then
-                    Call SQLServer_AddToLog(sqlConn, sPort, dTimeStamp, drv("Feature").ToString(), CInt(drv("AvailableLicences")), CInt(drv("UsedLicences")), iCount)
+                    Call SQLServer_AddToLog(sqlConn, sServer, dTimeStamp, drv("Feature").ToString(), CInt(drv("AvailableLicences")), CInt(drv("UsedLicences")), iCount)
                 Else
-                    Call SQLServer_AddToLog(sqlConn, sPort, dTimeStamp, drv("Feature").ToString(), 0, CInt(drv("UsedLicences")), 0)
+                    Call SQLServer_AddToLog(sqlConn, sServer, dTimeStamp, drv("Feature").ToString(), 0, CInt(drv("UsedLicences")), 0)
                 End If
             Next
 
@@ -1041,7 +1041,7 @@ Public Class DORRORIAForm
                 SqlCommand.CommandText = "SELECT TOP(1) * FROM tblUserDetails"
                 ' ExecuteScalar returns Nothing when the table has no rows. Each flag is checked
                 ' once per batch, not once per row.
-                isempty = (SqlCommand.ExecuteScalar Is Nothing)
+                userDetailsEmpty = (SqlCommand.ExecuteScalar Is Nothing)
 
                 SqlCommand.CommandText = "SELECT TOP(1) * FROM tblHostDetails"
                 hostCountEmpty = (SqlCommand.ExecuteScalar Is Nothing)
@@ -1078,7 +1078,7 @@ Public Class DORRORIAForm
                                     drv_DetailedLogTable("CheckedOutDate"), _
                                     drv_DetailedLogTable("LicHandle").ToString, _
                                     CInt(drv_DetailedLogTable("Licenses")), _
-                                    isempty, hostCountEmpty, appNameEmpty, serverNameEmpty)
+                                    userDetailsEmpty, hostCountEmpty, appNameEmpty, serverNameEmpty)
                             Else
                                 SQLServer_AddDetailedUserLog(sqlConn, SqlCommand, drv_DetailedLogTable("Server").ToString(), _
                                     drv_DetailedLogTable("Feature").ToString(), _
@@ -1089,7 +1089,7 @@ Public Class DORRORIAForm
                                     drv_DetailedLogTable("CheckedOutDate"), _
                                     drv_DetailedLogTable("LicHandle").ToString, _
                                     CInt(drv_DetailedLogTable("Licenses")), _
-                                    isempty, hostCountEmpty, appNameEmpty, serverNameEmpty)
+                                    userDetailsEmpty, hostCountEmpty, appNameEmpty, serverNameEmpty)
                             End If
                         Else
                             If drv_DetailedLogTable("LicenseSystem").ToString() = "DORRORIA" Then
@@ -1102,7 +1102,7 @@ Public Class DORRORIAForm
                                     drv_DetailedLogTable("CheckedOutDate"), _
                                     drv_DetailedLogTable("LicHandle").ToString, _
                                     CInt(drv_DetailedLogTable("Licenses")), _
-                                    isempty, hostCountEmpty, appNameEmpty, serverNameEmpty)
+                                    userDetailsEmpty, hostCountEmpty, appNameEmpty, serverNameEmpty)
                             Else
                                 SQLServer_AddDetailedUserLog(sqlConn, SqlCommand, drv_DetailedLogTable("Server").ToString(), _
                                     drv_DetailedLogTable("Feature").ToString(), _
@@ -1113,7 +1113,7 @@ Public Class DORRORIAForm
                                     drv_DetailedLogTable("CheckedOutDate"), _
                                     drv_DetailedLogTable("LicHandle").ToString, _
                                     CInt(drv_DetailedLogTable("Licenses")), _
-                                    isempty, hostCountEmpty, appNameEmpty, serverNameEmpty)
+                                    userDetailsEmpty, hostCountEmpty, appNameEmpty, serverNameEmpty)
                             End If
                         End If
                     End If

@@ -65,14 +65,14 @@ Public Class DORRORIA_LogReader
             Dim NewColumn As New DataColumn
 
             'gather last which lines have been changed
-            Dim ChangedColumn As New DataColumn
+            Dim LastRowIdColumn As New DataColumn
             NewColumn.DataType = System.Type.GetType("System.String")
             NewColumn.ColumnName = "Changed"
             LastUsed.Columns.Add(NewColumn)
 
-            ChangedColumn.DataType = System.Type.GetType("System.Int64")
-            ChangedColumn.ColumnName = "LastRowId"
-            LastUsed.Columns.Add(ChangedColumn)
+            LastRowIdColumn.DataType = System.Type.GetType("System.Int64")
+            LastRowIdColumn.ColumnName = "LastRowId"
+            LastUsed.Columns.Add(LastRowIdColumn)
 
             NewColumn = New DataColumn
             NewColumn.DataType = System.Type.GetType("System.String")
