@@ -65,8 +65,7 @@ Public Class cls_GenActions
         NewRow.Item("Licenses") = Licenses
 
         NewRow.Item("ID") = PID
-        ' Zero is fCheckOut, the first member of ActionType.
-        If ActionType = 0 Then
+        If ActionType = cls_GenActions.ActionType.fCheckOut Then
 
             NewRow.Item("Out") = TimeStamp
             ' A second check-out while one is still open is counted, and the newer row then
@@ -94,9 +93,9 @@ Public Class cls_GenActions
         ' stays short when events arrive nearly in time order. For example, with rows at 10:00 and
         ' 10:05 and currentRow = 1, a 10:02 event walks back to index 0 and is inserted at index
         ' 1.
-        If CDate(Me.TimeStamp(DActions.Rows(currentRow))) > TimeStamp Then
+        If Me.TimeStamp(DActions.Rows(currentRow)) > TimeStamp Then
             currentRow -= 1
-            While currentRow >= 0 AndAlso CDate(Me.TimeStamp(DActions.Rows(currentRow))) > TimeStamp
+            While currentRow >= 0 AndAlso Me.TimeStamp(DActions.Rows(currentRow)) > TimeStamp
                 currentRow -= 1
             End While
             DActions.Rows.InsertAt(NewRow, currentRow + 1)
@@ -105,7 +104,7 @@ Public Class cls_GenActions
             currentRow += 1
             ' Rows with an equal timestamp are skipped, so the new row goes after them and events
             ' with the same time keep their arrival order.
-            While currentRow < DActions.Rows.Count AndAlso CDate(Me.TimeStamp(DActions.Rows(currentRow))) <= TimeStamp
+            While currentRow < DActions.Rows.Count AndAlso Me.TimeStamp(DActions.Rows(currentRow)) <= TimeStamp
                 currentRow += 1
             End While
             If currentRow = DActions.Rows.Count Then
@@ -121,7 +120,7 @@ Public Class cls_GenActions
         Return row.Item("TimeStamp")
     End Function
     Private Function ReplaceDate(OldDate As DateTime, NewDate As DateTime) As DateTime
-        OldDate = CDate(OldDate) & NewDate
+        OldDate = OldDate & NewDate
         Return OldDate
     End Function
     Public Function Output1() As DataTable
@@ -169,7 +168,7 @@ Public Class cls_GenActions
             If TypeName(row("Denied")) = "Date" Then
                 NewActionType = ActionType.fDenied
             Else
-                NewActionType = 0
+                NewActionType = ActionType.fCheckOut
             End If
             If NewActionType = ActionType.fDenied Then
                 ' Denials for the same user, host and feature that are no more than 60 seconds
