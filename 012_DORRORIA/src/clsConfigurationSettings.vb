@@ -42,11 +42,9 @@ Public Class clsConfigurationSettings
     ''' file is not in the application base directory.
     ''' </summary>
     Public Function loadConfigDoc(ByVal cfgDoc As XmlDocument) As XmlDocument
-        Dim fle As String = String.Empty
-        fle = "FENROTORFlexReport.exe.config"
+        Dim fle As String = "FENROTORFlexReport.exe.config"
         Dim fn = System.AppDomain.CurrentDomain.BaseDirectory & fle
-        Dim result = System.IO.File.Exists(fn)
-        If (result = False) Then
+        If Not System.IO.File.Exists(fn) Then
             Throw New Exception(fn & " not found")
         End If
 
