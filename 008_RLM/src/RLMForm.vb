@@ -273,10 +273,10 @@ Public Class RLMForm
         dtPortsServed.Columns.Add("Data_In", Type.GetType("System.DateTime"))
 
 
-        Dim writer As New Xml.XmlDocument
+        Dim configDoc As New Xml.XmlDocument
         Dim CS As New clsConfigurationSettings
-        CS.loadConfigDoc(writer)
-        Dim most_be_here As Xml.XmlNode = writer.SelectSingleNode("configuration/connectionStrings")
+        CS.loadConfigDoc(configDoc)
+        Dim connectionStrings As Xml.XmlNode = configDoc.SelectSingleNode("configuration/connectionStrings")
         Dim defaultConnectSTR As String
         Dim dbstring As String
         Dim serverstring As String
@@ -288,7 +288,7 @@ Public Class RLMForm
         ' path, dbstring or serverstring is set, and at most one of them. If the name matches
         ' none of the three, no connection is opened.
         If defaultConnectSTR = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
-            For Each item As Xml.XmlNode In most_be_here
+            For Each item As Xml.XmlNode In connectionStrings
                 If item.Attributes("name").Value = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
                     MDBstring = item.Attributes("connectionString").Value
                     ' Takes everything after the first ";Data Source=" and strips surrounding
@@ -301,7 +301,7 @@ Public Class RLMForm
                 End If
             Next
         ElseIf defaultConnectSTR = "ConnectionStringServer" Then
-            For Each item As Xml.XmlNode In most_be_here
+            For Each item As Xml.XmlNode In connectionStrings
                 If item.Attributes("name").Value = "ConnectionStringServer" Then
                     dbstring = item.Attributes("connectionString").Value
                     ' cnStr keeps the string without the MARS setting and is used only for the
@@ -326,7 +326,7 @@ Public Class RLMForm
                 End If
             Next
         ElseIf defaultConnectSTR = "Connectionstring" Then
-            For Each item As Xml.XmlNode In most_be_here
+            For Each item As Xml.XmlNode In connectionStrings
                 If item.Attributes("name").Value = "Connectionstring" Then
                     serverstring = item.Attributes("connectionString").Value
                     cnStr = serverstring.Replace("MultipleActiveResultSets=True;", "")
