@@ -249,7 +249,7 @@ Public Class RLMForm
         dtLogTablePrev = dtDetailedLogTablePrev.Clone
 
         Dim lmstatError() As String = Nothing
-        Dim bPing As Boolean
+        Dim bTempCopy As Boolean
 
         Dim tempValue As DataRow
         Dim sRLMLastRowString As String = ""
@@ -499,14 +499,14 @@ Public Class RLMForm
                                 Catch ex As Exception
                                     DebugLog(Now() & " Debug log (ProcessRLM) SetAttributes error: " & ex.Message)
                                 End Try
-                                ' If the copy failed, the original log is read in place. bPing
+                                ' If the copy failed, the original log is read in place. bTempCopy
                                 ' then stays False, so the delete at the end only ever removes
                                 ' the temporary copy and never the source log.
                                 If Not File.Exists(tempPath) Then
                                     tempPath = RLMFullPath
-                                    bPing = False
+                                    bTempCopy = False
                                 Else
-                                    bPing = True
+                                    bTempCopy = True
                                 End If
                                 DebugLog(Now() & " Debug log (ProcessRLM) tempPath=" & tempPath)
                                 ' The reader gets the saved position. The registry write below
@@ -999,7 +999,7 @@ Public Class RLMForm
                                 ' Runs only for the temporary copy. A failed delete is ignored
                                 ' and the next run's delete step retries it.
                                 Try
-                                    If bPing Then
+                                    If bTempCopy Then
                                         My.Computer.FileSystem.DeleteFile(tempPath)
                                     End If
                                 Catch ex As Exception
