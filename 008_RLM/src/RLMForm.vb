@@ -192,7 +192,7 @@ Public Class RLMForm
         Dim dtFeatureUsage As New DataTable("FeatureUsage")
         Dim dtDetailedLogTable As New DataTable("DetailedLogTable")
         Dim dtDetailedLogTablePrev As New DataTable("DetailedLogTable")
-        Dim arguments(), RLMPortServer, RLMServer, RLMFullPath, strRLMLastRowString As String
+        Dim RLMlicenses(), RLMPortServer, RLMServer, RLMFullPath, RLMKeptField As String
         Dim sSplit() As String
         Dim RLMLastRowID As Long
         Dim bRLMignore, bRLMreread As Boolean
@@ -371,10 +371,10 @@ Public Class RLMForm
             sqlcmd.Connection = sqlConn
 
         End If
-        Dim iV As Integer
+        Dim iEntries As Integer
         DebugLog(Now() & " RLM arg: " & arg)
         Try
-            iV = 1
+            iEntries = 1
             ' Each registry number becomes a Boolean, where any non-zero value is True.
             ' RLMFeatureVersion is on by default and the other two are off. The three flags
             ' are independent: each one that is set adds its own rows. With RLMFeatureVersion
@@ -383,18 +383,18 @@ Public Class RLMForm
             Dim bFeatureVersion As Boolean = CInt(My.Computer.Registry.GetValue(sRegLoc, "RLMFeatureVersion", -1))
             Dim bFeatureVersionBoth As Boolean = CInt(My.Computer.Registry.GetValue(sRegLoc, "RLMFeatureVersionBoth", 0))
             If arg = "SERVICE" Then
-                ' The value is read as a multi-string. In IMPORT mode iV stays 1, so the loop
+                ' The value is read as a multi-string. In IMPORT mode iEntries stays 1, so the loop
                 ' below runs once over sLogFileName.
-                arguments = My.Computer.Registry.GetValue(sRegLoc, "RLMlicenses", Nothing)
-                If Not arguments Is Nothing Then
-                    iV = arguments.Length
-                    DebugLog(Now() & " RLM sl: " & iV.ToString)
+                RLMlicenses = My.Computer.Registry.GetValue(sRegLoc, "RLMlicenses", Nothing)
+                If Not RLMlicenses Is Nothing Then
+                    iEntries = RLMlicenses.Length
+                    DebugLog(Now() & " RLM sl: " & iEntries.ToString)
                 End If
             End If
             ' In SERVICE mode a missing or empty RLMlicenses value processes nothing. The
             ' database steps after this block still run.
-            If arg = "IMPORT" OrElse (arg = "SERVICE" And Not arguments Is Nothing And iV > 0) Then
-                For i = 0 To iV - 1
+            If arg = "IMPORT" OrElse (arg = "SERVICE" And Not RLMlicenses Is Nothing And iEntries > 0) Then
+                For i = 0 To iEntries - 1
                     Try
                         If arg = "SERVICE" Then
                             ' Each RLMlicenses entry holds seven tab-separated fields:
@@ -402,7 +402,7 @@ Public Class RLMForm
                             ' ignore flag, last row ID, last row string. A wrong count is only
                             ' logged. With fewer than seven fields the indexing below throws,
                             ' the per-entry Catch logs it and the next entry still runs.
-                            sSplit = arguments(i).Split(vbTab)
+                            sSplit = RLMlicenses(i).Split(vbTab)
                             If sSplit.Length <> 7 Then
                                 ErrLog(Now() & " Error in ProcessRLM: Problem with registry key RLMlicenses, i=" & i & ", aSplit.Lenght=" & sSplit.Length)
                             End If
@@ -412,7 +412,7 @@ Public Class RLMForm
                             ' command-line port for this entry and every later one.
                             sPort = RLMPortServer.Split("@")(0)
                             RLMServer = sSplit(1)
-                            strRLMLastRowString = sSplit(2)
+                            RLMKeptField = sSplit(2)
                             RLMFullPath = sSplit(3)
                             ' Only the text "TRUE", in any case, turns the ignore flag on. An
                             ' ignored entry is not read but is still written back to the
@@ -1024,8 +1024,8 @@ Public Class RLMForm
                             ' later entry throws. An exception anywhere above in this entry
                             ' skips this write, and the next run reads from the old position
                             ' again.
-                            arguments(i) = RLMPortServer & vbTab & RLMServer & vbTab & strRLMLastRowString & vbTab & RLMFullPath & vbTab & sSplit(4) & vbTab & RLMLastRowID.ToString & vbTab & sRLMLastRowString
-                            Microsoft.Win32.Registry.SetValue(sRegLoc, "RLMlicenses", arguments)
+                            RLMlicenses(i) = RLMPortServer & vbTab & RLMServer & vbTab & RLMKeptField & vbTab & RLMFullPath & vbTab & sSplit(4) & vbTab & RLMLastRowID.ToString & vbTab & sRLMLastRowString
+                            Microsoft.Win32.Registry.SetValue(sRegLoc, "RLMlicenses", RLMlicenses)
                         End If
                     Catch ex As Exception
                         DebugLog(Now() & " Error in ProcessRLM inner2 (i=" & i.ToString & "): " & ex.Message)
