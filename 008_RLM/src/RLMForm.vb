@@ -1316,8 +1316,7 @@ Public Class RLMForm
                 ' DBNull and counts as not empty. The flags are taken once per run, before any
                 ' insert.
                 command.CommandText = "SELECT TOP(1) * FROM tblUserDetails"
-                Dim result As Object = command.ExecuteScalar
-                USERNAMES = result Is Nothing
+                USERNAMES = command.ExecuteScalar Is Nothing
                 command.CommandText = "SELECT TOP(1) * FROM tblHostDetails"
                 HOSTNAMES = command.ExecuteScalar Is Nothing
                 command.CommandText = "SELECT TOP(1) * FROM tblAppName"
