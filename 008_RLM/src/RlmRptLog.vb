@@ -747,7 +747,7 @@ Public Class RlmRptLog
         Dim InRowsCorrespondingToOutRows As New Microsoft.VisualBasic.Collection
         Dim RoamingOutRows As New Microsoft.VisualBasic.Collection
         Dim dtDateTimeOut As Date
-        Dim tsOvernac As TimeSpan
+        Dim tsToMidnight As TimeSpan
         Dim dtDateTimeIn As Date
         Dim LastLogDateAndTime As Date
         For Each Idx_OutRows In OutRows
@@ -836,9 +836,9 @@ Public Class RlmRptLog
             ' hours, so midnight of the following day. A time that is already midnight moves a
             ' full 24 hours.
             dtDateTimeIn = dtDateTimeOut.AddDays(DtrReservation("Roam_days"))
-            tsOvernac = New TimeSpan(24, 0, 0)
-            tsOvernac -= dtDateTimeIn.TimeOfDay
-            dtDateTimeIn = dtDateTimeIn.Add(tsOvernac)
+            tsToMidnight = New TimeSpan(24, 0, 0)
+            tsToMidnight -= dtDateTimeIn.TimeOfDay
+            dtDateTimeIn = dtDateTimeIn.Add(tsToMidnight)
             DtrReservation("DateAndTimeIn") = dtDateTimeIn
             ' A synthetic return is only made when it falls within the log, that is not after the
             ' later of the last OUT and last IN time. Later returns still set DateAndTimeIn in
