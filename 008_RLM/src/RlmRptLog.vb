@@ -737,58 +737,58 @@ Public Class RlmRptLog
     Private Sub Gen_dtbOutput3(ByVal dtbOutput3 As DataTable, ByRef OutRows As DataRow(), ByRef InRows As DataRow(), ByVal roamingInRows As Microsoft.VisualBasic.Collection)
 
         'RLM_ROAMING
-        Dim Idx_OutRows As DataRow
-        Dim Intcrement_InRows, Start_Intcrement_InRows As Long
-        Dim Idx_InRows As DataRow
+        Dim OutRow As DataRow
+        Dim Pos_InRows, Start_Pos_InRows As Long
+        Dim InRow As DataRow
         Dim bFound_IN As Boolean
         Dim DtrReservation As DataRow
         Dim Max_In_Rows As Long = InRows.Length - 1
-        Start_Intcrement_InRows = 0
+        Start_Pos_InRows = 0
         Dim InRowsCorrespondingToOutRows As New Microsoft.VisualBasic.Collection
         Dim RoamingOutRows As New Microsoft.VisualBasic.Collection
         Dim dtDateTimeOut As Date
         Dim tsToMidnight As TimeSpan
         Dim dtDateTimeIn As Date
         Dim LastLogDateAndTime As Date
-        For Each Idx_OutRows In OutRows
+        For Each OutRow In OutRows
 
             'RLM_ROAMING
-            If Idx_OutRows("Roam_handle") = "0" Then
+            If OutRow("Roam_handle") = "0" Then
                 DtrReservation = dtbOutput3.NewRow()
-                AddDataTo_drwOutput3(DtrReservation, Idx_OutRows)
-                DtrReservation("DateAndTimeOut") = Idx_OutRows("DateAndTime")
-                DtrReservation("Roam_days") = Idx_OutRows("Roam_days")
+                AddDataTo_drwOutput3(DtrReservation, OutRow)
+                DtrReservation("DateAndTimeOut") = OutRow("DateAndTime")
+                DtrReservation("Roam_days") = OutRow("Roam_days")
                 If DtrReservation("Roam_days") <> 0 Then
                     RoamingOutRows.Add(DtrReservation, Nothing, Nothing, Nothing)
                 End If
                 bFound_IN = False
                 ' Scanning starts at the first IN at or after the previous OUT's time. OutRows is
                 ' sorted by time, so no earlier IN can match a later OUT.
-                For Intcrement_InRows = Start_Intcrement_InRows To Max_In_Rows
-                    Idx_InRows = InRows(CInt(Intcrement_InRows))
-                    If Not bFound_IN AndAlso Idx_InRows("DateAndTime") >= Idx_OutRows("DateAndTime") Then
+                For Pos_InRows = Start_Pos_InRows To Max_In_Rows
+                    InRow = InRows(CInt(Pos_InRows))
+                    If Not bFound_IN AndAlso InRow("DateAndTime") >= OutRow("DateAndTime") Then
                         bFound_IN = True
-                        Start_Intcrement_InRows = Intcrement_InRows
+                        Start_Pos_InRows = Pos_InRows
                     End If
                     If bFound_IN Then
                         ' A SHUTDOWN of the same server ends the scan; START lines add such rows
                         ' too. It closes a non-roaming checkout at that time. A roaming one stays
                         ' open for the roaming pass below.
-                        If Idx_InRows("Why") = "SHUTDOWN" AndAlso Idx_InRows("Server") = DtrReservation("Server") Then
+                        If InRow("Why") = "SHUTDOWN" AndAlso InRow("Server") = DtrReservation("Server") Then
                             If DtrReservation("Roam_days") = 0 Then
-                                DtrReservation("DateAndTimeIn") = Idx_InRows("DateAndTime")
+                                DtrReservation("DateAndTimeIn") = InRow("DateAndTime")
                             End If
                             Exit For
                         Else
                             ' Each IN closes at most one OUT, because its Index is recorded once
                             ' used. A match needs Product, Version, User, Host and Handle all
                             ' equal. An OUT with no match keeps DateAndTimeIn as DBNull.
-                            If Not InRowsCorrespondingToOutRows.Contains(CStr(Idx_InRows("Index"))) Then
-                                If (Idx_InRows("Product") = DtrReservation("Product")) AndAlso (Idx_InRows("Version") = DtrReservation("Version")) AndAlso (Idx_InRows("User") = DtrReservation("User")) AndAlso (Idx_InRows("Host") = DtrReservation("Host")) AndAlso (Idx_InRows("Handle") = DtrReservation("Handle")) Then
-                                    DtrReservation("DateAndTimeIn") = Idx_InRows("DateAndTime")
-                                    InRowsCorrespondingToOutRows.Add(Idx_InRows, Idx_InRows("Index").ToString, Nothing, Nothing)
+                            If Not InRowsCorrespondingToOutRows.Contains(CStr(InRow("Index"))) Then
+                                If (InRow("Product") = DtrReservation("Product")) AndAlso (InRow("Version") = DtrReservation("Version")) AndAlso (InRow("User") = DtrReservation("User")) AndAlso (InRow("Host") = DtrReservation("Host")) AndAlso (InRow("Handle") = DtrReservation("Handle")) Then
+                                    DtrReservation("DateAndTimeIn") = InRow("DateAndTime")
+                                    InRowsCorrespondingToOutRows.Add(InRow, InRow("Index").ToString, Nothing, Nothing)
                                     If DtrReservation("Roam_days") <> 0 Then
-                                        roamingInRows.Add(Idx_InRows, CStr(Idx_InRows("Index")), Nothing, Nothing)
+                                        roamingInRows.Add(InRow, CStr(InRow("Index")), Nothing, Nothing)
                                     End If
                                     Exit For
                                 End If
@@ -802,12 +802,12 @@ Public Class RlmRptLog
 
         ' INs with no matching OUT get a row with only DateAndTimeIn. An example is an IN whose
         ' OUT line lay before the resume point and so was never inserted.
-        For Each Idx_InRows In InRows
-            If Idx_InRows("Why") = "SHUTDOWN" Then Continue For
-            If InRowsCorrespondingToOutRows.Contains(CStr(Idx_InRows("Index"))) Then Continue For
+        For Each InRow In InRows
+            If InRow("Why") = "SHUTDOWN" Then Continue For
+            If InRowsCorrespondingToOutRows.Contains(CStr(InRow("Index"))) Then Continue For
             DtrReservation = dtbOutput3.NewRow()
-            AddDataTo_drwOutput3(DtrReservation, Idx_InRows)
-            DtrReservation("DateAndTimeIn") = Idx_InRows("DateAndTime")
+            AddDataTo_drwOutput3(DtrReservation, InRow)
+            DtrReservation("DateAndTimeIn") = InRow("DateAndTime")
             dtbOutput3.Rows.Add(DtrReservation)
         Next
 
