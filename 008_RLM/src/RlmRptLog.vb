@@ -974,7 +974,7 @@ Public Class RlmRptLog
     ''' the last server read, not the row's own.
     ''' </summary>
     Private Function AddTo_dtbOutput4(ByVal Row As DataRow, ByVal productRows As DataRow()) As DataRow
-        Dim drowIN As DataRow = Nothing
+        Dim productRow As DataRow = Nothing
 
         Dim dtrNewRow As DataRow = dtbOutput4.NewRow()
         dtrNewRow("Server") = strServer
@@ -990,10 +990,10 @@ Public Class RlmRptLog
         End If
 
         Dim drowProduct As DataRow = Nothing
-        For Each drowIN In productRows
-            If drowIN("DateAndTime") > Row("DateAndTime") Then Exit For
-            If drowIN("Name") = dtrNewRow("Product") Then
-                drowProduct = drowIN
+        For Each productRow In productRows
+            If productRow("DateAndTime") > Row("DateAndTime") Then Exit For
+            If productRow("Name") = dtrNewRow("Product") Then
+                drowProduct = productRow
             End If
         Next
         If drowProduct IsNot Nothing Then
