@@ -54,7 +54,7 @@ Public Class RlmRptLog
             Dim strUser As String = ""
             Dim strHost As String = ""
             Dim strIsv_Def As String = ""
-            Dim intCount As String = ""
+            Dim strCount As String = ""
             Dim strCur_Use As String = ""
             Dim strCur_Resuse As String = ""
             Dim strHandle As String = ""
@@ -67,8 +67,8 @@ Public Class RlmRptLog
             strServer = ""
 
             Dim strName As String = ""
-            Dim intNrReservations As String = ""
-            Dim intSoft_Limit As String = ""
+            Dim strNrReservations As String = ""
+            Dim strSoft_Limit As String = ""
             Dim strHostId As String = ""
             Dim strContract As String = ""
             Dim strCustomer As String = ""
@@ -314,9 +314,9 @@ Public Class RlmRptLog
                     strName = arrayString(1).ToString
                     strVersion = arrayString(2).ToString
                     strPoolNr = arrayString(3).ToString
-                    intCount = arrayString(4).ToString
-                    intNrReservations = arrayString(5).ToString
-                    intSoft_Limit = arrayString(6).ToString
+                    strCount = arrayString(4).ToString
+                    strNrReservations = arrayString(5).ToString
+                    strSoft_Limit = arrayString(6).ToString
                     strHostId = arrayString(7).ToString
                     strContract = arrayString(8).ToString
                     ' Customer, Issuer and Line_Item are optional trailing fields, and missing
@@ -343,9 +343,9 @@ Public Class RlmRptLog
                     dtRow("Name") = strName
                     dtRow("Version") = strVersion
                     dtRow("PoolNr") = strPoolNr
-                    dtRow("Count") = intCount
-                    dtRow("NrReservations") = intNrReservations
-                    dtRow("Soft_Limit") = intSoft_Limit
+                    dtRow("Count") = strCount
+                    dtRow("NrReservations") = strNrReservations
+                    dtRow("Soft_Limit") = strSoft_Limit
                     dtRow("HostId") = strHostId
                     dtRow("Contract") = strContract
                     dtRow("Customer") = strCustomer
@@ -380,7 +380,7 @@ Public Class RlmRptLog
                                     strUser = arrayString(4).ToString
                                     strHost = arrayString(5).ToString
                                     strIsv_Def = arrayString(6).ToString
-                                    intCount = arrayString(7).ToString
+                                    strCount = arrayString(7).ToString
                                     strCur_Use = arrayString(8).ToString
                                     strCur_Resuse = arrayString(9).ToString
                                     strHandle = arrayString(10).ToString
@@ -418,7 +418,7 @@ Public Class RlmRptLog
                                     strUser = arrayString(3).ToString
                                     strHost = arrayString(4).ToString
                                     strIsv_Def = arrayString(5).ToString
-                                    intCount = arrayString(6).ToString
+                                    strCount = arrayString(6).ToString
                                     strCur_Use = Nothing
                                     strCur_Resuse = Nothing
                                     strHandle = arrayString(7).ToString
@@ -444,7 +444,7 @@ Public Class RlmRptLog
                                     strUser = arrayString(4).ToString
                                     strHost = arrayString(5).ToString
                                     strIsv_Def = arrayString(6).ToString
-                                    intCount = arrayString(7).ToString
+                                    strCount = arrayString(7).ToString
                                     strCur_Use = arrayString(8).ToString
                                     strCur_Resuse = arrayString(9).ToString
                                     strHandle = arrayString(10).ToString
@@ -464,7 +464,7 @@ Public Class RlmRptLog
                                     strUser = Nothing
                                     strHost = Nothing
                                     strIsv_Def = Nothing
-                                    intCount = arrayString(2).ToString
+                                    strCount = arrayString(2).ToString
                                     strCur_Use = Nothing
                                     strCur_Resuse = Nothing
                                     strHandle = arrayString(3).ToString
@@ -500,7 +500,7 @@ Public Class RlmRptLog
                                         strUser = arrayString(3).ToString
                                         strHost = arrayString(4).ToString
                                         strIsv_Def = arrayString(5).ToString
-                                        intCount = arrayString(6).ToString
+                                        strCount = arrayString(6).ToString
                                         strCur_Use = Nothing
                                         strCur_Resuse = Nothing
                                         strHandle = Nothing
@@ -527,7 +527,7 @@ Public Class RlmRptLog
                                 dtRow1("Version") = strVersion
                                 dtRow1("User") = strUser
                                 dtRow1("Host") = strHost
-                                dtRow1("Count") = intCount
+                                dtRow1("Count") = strCount
                                 dtRow1("DateAndTime") = dtEventDateTime
 
                                 dtbOutput5.Rows.Add(dtRow1)
@@ -549,7 +549,7 @@ Public Class RlmRptLog
                         dtrOutput("User") = strUser
                         dtrOutput("Host") = strHost
                         dtrOutput("Isv_Def") = strIsv_Def
-                        dtrOutput("Count") = intCount
+                        dtrOutput("Count") = strCount
                         dtrOutput("Cur_Use") = strCur_Use
                         dtrOutput("Cur_Resuse") = strCur_Resuse
                         dtrOutput("Handle") = strHandle
