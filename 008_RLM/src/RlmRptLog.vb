@@ -197,9 +197,8 @@ Public Class RlmRptLog
                 ' Counted before the blank-line skip so numbers match physical lines for resuming.
                 RowCount += 1
                 Dim strIn As String = sr.ReadLine
-                Dim strInString = New String(strIn.ToCharArray)
-                Dim iLength = strInString.Length
-                strfileContent = strInString
+                Dim iLength = strIn.Length
+                strfileContent = strIn
 
                 ' Only the first 99 lines are logged.
                 If RowCount < 100 Then
@@ -563,7 +562,7 @@ Public Class RlmRptLog
                         dtrOutput("Index") = dtbOutput1.Rows.Count
                         'RLM_ROAMING
                         dtrOutput("Roam_days") = iRoam_days
-                        dtrOutput("Roam_handle") = (strRoam_handle)
+                        dtrOutput("Roam_handle") = strRoam_handle
 
                         dtbOutput1.Rows.Add(dtrOutput)
                     End If
@@ -1022,7 +1021,7 @@ Public Class RlmRptLog
 
         For intCount As Integer = 0 To StringToSplit.Length - 1
 
-            chrCur = CChar(StringToSplit(intCount))
+            chrCur = StringToSplit(intCount)
             If chrCur = Chr(34) And quotes = False Then
                 quotes = True
             ElseIf chrCur = Chr(34) And quotes = True Then
