@@ -241,11 +241,11 @@ Public Class RLMForm
 
         ' The InOnly, InOut and LogTablePrev tables are clones of dtDetailedLogTablePrev, so
         ' all of them carry the extra CheckedOutDateOrg column used for matching.
-        Dim dtDetailedLogTableInOnly As New DataTable("DetailedLogTable")
+        Dim dtDetailedLogTableInOnly As DataTable
         dtDetailedLogTableInOnly = dtDetailedLogTablePrev.Clone
-        Dim dtDetailedLogTableInOut As New DataTable("DetailedLogTable")
+        Dim dtDetailedLogTableInOut As DataTable
         dtDetailedLogTableInOut = dtDetailedLogTablePrev.Clone
-        Dim dtLogTablePrev As New DataTable("DetailedLogTable")
+        Dim dtLogTablePrev As DataTable
         dtLogTablePrev = dtDetailedLogTablePrev.Clone
 
         Dim lmstatError() As String = Nothing
