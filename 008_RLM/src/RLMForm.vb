@@ -1180,7 +1180,7 @@ Public Class RLMForm
             ' per server.
             For Each drv1 In dv1
                 If drv1("Feature").ToString <> "" Then
-                    Dim iCountLingerds As Integer = 0
+                    Dim iCountLingering As Integer = 0
                     If InStr(drv1("Feature").ToString, " @ ") = 0 And drv1("AvailableLicences").ToString <> "" Then
                         ' Counts detailed rows of the same port@server whose Feature is this
                         ' one exactly or starts with this one followed by " @ " and that carry
@@ -1190,7 +1190,7 @@ Public Class RLMForm
                         dv3.RowFilter = "PortAtServer LIKE '" & drv1("PortAtServer").ToString & "' AND (Feature LIKE '" & drv1("Feature").ToString.Replace("'", "''") & "' OR Feature LIKE '" & drv1("Feature").ToString.Replace("'", "''") & " @ *')"
                         For Each drv3 In dv3
                             If IsDate(drv3("LingerDate")) Then
-                                iCountLingerds = iCountLingerds + 1
+                                iCountLingering = iCountLingering + 1
                             End If
                         Next
                     End If
@@ -1202,7 +1202,7 @@ Public Class RLMForm
                     dTimeStamp = CDate(drv1("DateTime"))
                     ' Format 1 logs give no used count: it is stored as 0.
                     If drv1("AvailableLicences").ToString <> "" Then
-                        MDB_AddToLog(cnn1, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(Val(drv1("UsedLicences").ToString)), iCountLingerds)
+                        MDB_AddToLog(cnn1, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(Val(drv1("UsedLicences").ToString)), iCountLingering)
                     Else
                         MDB_AddToLog(cnn1, server, dTimeStamp, drv1("Feature").ToString, 0, CInt(drv1("UsedLicences")), 0)
                     End If
@@ -1283,13 +1283,13 @@ Public Class RLMForm
             dv2 = New DataView(dtDetailedLogTableTmp)
             dv3 = New DataView(dtDetailedLogTableAll)
             For Each drv1 In dv1
-                Dim iCountLingerds As Integer = 0
+                Dim iCountLingering As Integer = 0
                 ' Unlike AppendToMDB, rows with an empty Feature are also written here.
                 If InStr(drv1("Feature").ToString, " @ ") = 0 And drv1("AvailableLicences").ToString <> "" Then
                     dv3.RowFilter = "PortAtServer LIKE '" & drv1("PortAtServer").ToString & "' AND (Feature LIKE '" & drv1("Feature").ToString.Replace("'", "''") & "' OR Feature LIKE '" & drv1("Feature").ToString.Replace("'", "''") & " @ *')"
                     For Each drv3 In dv3
                         If IsDate(drv3("LingerDate")) Then
-                            iCountLingerds = iCountLingerds + 1
+                            iCountLingering = iCountLingering + 1
                         End If
                     Next
                 End If
@@ -1297,7 +1297,7 @@ Public Class RLMForm
                 dTimeStamp = CDate(drv1("DateTime"))
                 ' Format 1 logs give no used count: it is stored as 0.
                 If drv1("AvailableLicences").ToString <> "" Then
-                    SQLServer_AddToLog(sqlConn, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(Val(drv1("UsedLicences").ToString)), iCountLingerds)
+                    SQLServer_AddToLog(sqlConn, server, dTimeStamp, drv1("Feature").ToString, CInt(drv1("AvailableLicences")), CInt(Val(drv1("UsedLicences").ToString)), iCountLingering)
                 Else
                     SQLServer_AddToLog(sqlConn, server, dTimeStamp, drv1("Feature").ToString, 0, CInt(drv1("UsedLicences")), 0)
                 End If
