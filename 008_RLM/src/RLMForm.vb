@@ -257,7 +257,7 @@ Public Class RLMForm
         Dim dsLog As DataSet
         Dim cnStr As String = ""
 
-        Dim strRow As DataRow
+        Dim drUsage As DataRow
         ' Added 201611219 to allow using Connectionstrings in configData.xml
         Dim dtPortsFound As New DataTable
         dtPortsFound.Columns.Add("Feature")
@@ -745,80 +745,80 @@ Public Class RLMForm
                                 If Not dsLog Is Nothing AndAlso dsLog.Tables.Count > 0 AndAlso Not dsLog.Tables("Log") Is Nothing Then
                                     For Each drFeature As DataRow In dsLog.Tables("Log").Rows
                                         If bFeatureVersion Then
-                                            strRow = dtFeatureUsage.NewRow
+                                            drUsage = dtFeatureUsage.NewRow
                                             ' Unlike the detailed rows, the usage rows put the
                                             ' RLMServer override into PortAtServer when it is
                                             ' set.
                                             If RLMServer = "" Then
-                                                strRow("PortAtServer") = sPort & "@" & drFeature("Server").ToString
+                                                drUsage("PortAtServer") = sPort & "@" & drFeature("Server").ToString
                                             Else
-                                                strRow("PortAtServer") = sPort & "@" & RLMServer
+                                                drUsage("PortAtServer") = sPort & "@" & RLMServer
                                             End If
-                                            strRow("Feature") = drFeature("Product").ToString & " " & drFeature("Version").ToString
-                                            strRow("DateTime") = drFeature("DateAndTime")
+                                            drUsage("Feature") = drFeature("Product").ToString & " " & drFeature("Version").ToString
+                                            drUsage("DateTime") = drFeature("DateAndTime")
                                             ' A missing or empty Count is stored as 0 available
                                             ' licences.
                                             If Not IsDBNull(drFeature("Count")) AndAlso drFeature("Count") <> "" Then
-                                                strRow("AvailableLicences") = drFeature("Count")
+                                                drUsage("AvailableLicences") = drFeature("Count")
                                             Else
-                                                strRow("AvailableLicences") = 0
+                                                drUsage("AvailableLicences") = 0
                                             End If
-                                            strRow("UsedLicences") = drFeature("Cur_Use")
-                                            strRow("FeatureStatus") = ""
-                                            dtFeatureUsage.Rows.Add(strRow)
+                                            drUsage("UsedLicences") = drFeature("Cur_Use")
+                                            drUsage("FeatureStatus") = ""
+                                            dtFeatureUsage.Rows.Add(drUsage)
                                         End If
                                         If bFeature Then
-                                            strRow = dtFeatureUsage.NewRow
+                                            drUsage = dtFeatureUsage.NewRow
                                             If RLMServer = "" Then
-                                                strRow("PortAtServer") = sPort & "@" & drFeature("Server").ToString
+                                                drUsage("PortAtServer") = sPort & "@" & drFeature("Server").ToString
                                             Else
-                                                strRow("PortAtServer") = sPort & "@" & RLMServer
+                                                drUsage("PortAtServer") = sPort & "@" & RLMServer
                                             End If
-                                            strRow("Feature") = drFeature("Product").ToString
-                                            strRow("DateTime") = drFeature("DateAndTime")
+                                            drUsage("Feature") = drFeature("Product").ToString
+                                            drUsage("DateTime") = drFeature("DateAndTime")
                                             If Not IsDBNull(drFeature("Count")) AndAlso drFeature("Count") <> "" Then
-                                                strRow("AvailableLicences") = drFeature("Count")
+                                                drUsage("AvailableLicences") = drFeature("Count")
                                             Else
-                                                strRow("AvailableLicences") = 0
+                                                drUsage("AvailableLicences") = 0
                                             End If
-                                            strRow("UsedLicences") = drFeature("Cur_Use")
-                                            strRow("FeatureStatus") = ""
-                                            dtFeatureUsage.Rows.Add(strRow)
+                                            drUsage("UsedLicences") = drFeature("Cur_Use")
+                                            drUsage("FeatureStatus") = ""
+                                            dtFeatureUsage.Rows.Add(drUsage)
                                         End If
                                         If bFeatureVersionBoth Then
-                                            strRow = dtFeatureUsage.NewRow
+                                            drUsage = dtFeatureUsage.NewRow
                                             If RLMServer = "" Then
-                                                strRow("PortAtServer") = sPort & "@" & drFeature("Server").ToString
+                                                drUsage("PortAtServer") = sPort & "@" & drFeature("Server").ToString
                                             Else
-                                                strRow("PortAtServer") = sPort & "@" & RLMServer
+                                                drUsage("PortAtServer") = sPort & "@" & RLMServer
                                             End If
-                                            strRow("Feature") = drFeature("Product").ToString & " " & drFeature("Version").ToString
-                                            strRow("DateTime") = drFeature("DateAndTime")
+                                            drUsage("Feature") = drFeature("Product").ToString & " " & drFeature("Version").ToString
+                                            drUsage("DateTime") = drFeature("DateAndTime")
                                             If Not IsDBNull(drFeature("Count")) AndAlso drFeature("Count") <> "" Then
-                                                strRow("AvailableLicences") = drFeature("Count")
+                                                drUsage("AvailableLicences") = drFeature("Count")
                                             Else
-                                                strRow("AvailableLicences") = 0
+                                                drUsage("AvailableLicences") = 0
                                             End If
-                                            strRow("UsedLicences") = drFeature("Cur_Use")
-                                            strRow("FeatureStatus") = ""
-                                            dtFeatureUsage.Rows.Add(strRow)
+                                            drUsage("UsedLicences") = drFeature("Cur_Use")
+                                            drUsage("FeatureStatus") = ""
+                                            dtFeatureUsage.Rows.Add(drUsage)
 
-                                            strRow = dtFeatureUsage.NewRow
+                                            drUsage = dtFeatureUsage.NewRow
                                             If RLMServer = "" Then
-                                                strRow("PortAtServer") = sPort & "@" & drFeature("Server").ToString
+                                                drUsage("PortAtServer") = sPort & "@" & drFeature("Server").ToString
                                             Else
-                                                strRow("PortAtServer") = sPort & "@" & RLMServer
+                                                drUsage("PortAtServer") = sPort & "@" & RLMServer
                                             End If
-                                            strRow("Feature") = drFeature("Product").ToString
-                                            strRow("DateTime") = drFeature("DateAndTime")
+                                            drUsage("Feature") = drFeature("Product").ToString
+                                            drUsage("DateTime") = drFeature("DateAndTime")
                                             If Not IsDBNull(drFeature("Count")) AndAlso drFeature("Count") <> "" Then
-                                                strRow("AvailableLicences") = drFeature("Count")
+                                                drUsage("AvailableLicences") = drFeature("Count")
                                             Else
-                                                strRow("AvailableLicences") = 0
+                                                drUsage("AvailableLicences") = 0
                                             End If
-                                            strRow("UsedLicences") = drFeature("Cur_Use")
-                                            strRow("FeatureStatus") = ""
-                                            dtFeatureUsage.Rows.Add(strRow)
+                                            drUsage("UsedLicences") = drFeature("Cur_Use")
+                                            drUsage("FeatureStatus") = ""
+                                            dtFeatureUsage.Rows.Add(drUsage)
                                         End If
                                     Next
                                 End If
