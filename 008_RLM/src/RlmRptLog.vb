@@ -521,15 +521,15 @@ Public Class RlmRptLog
                                 ' Denials go to dtbOutput5 and also to dtbOutput1 with State DENY.
                                 ' Pairing selects only IN and OUT, so the DENY rows take no part
                                 ' in it.
-                                Dim dtRow1 As DataRow = dtbOutput5.NewRow()
-                                dtRow1("Product") = strProduct
-                                dtRow1("Version") = strVersion
-                                dtRow1("User") = strUser
-                                dtRow1("Host") = strHost
-                                dtRow1("Count") = strCount
-                                dtRow1("DateAndTime") = dtEventDateTime
+                                Dim dtrDenial As DataRow = dtbOutput5.NewRow()
+                                dtrDenial("Product") = strProduct
+                                dtrDenial("Version") = strVersion
+                                dtrDenial("User") = strUser
+                                dtrDenial("Host") = strHost
+                                dtrDenial("Count") = strCount
+                                dtrDenial("DateAndTime") = dtEventDateTime
 
-                                dtbOutput5.Rows.Add(dtRow1)
+                                dtbOutput5.Rows.Add(dtrDenial)
                             Else
                                 dtrOutput = Nothing
                             End If
