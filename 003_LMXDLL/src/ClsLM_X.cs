@@ -1,7 +1,6 @@
 namespace LM_X_DLL
 {
     using System;
-    using System.Collections;
     using System.Collections.Generic;
     using System.Data;
     using System.IO;
@@ -22,14 +21,13 @@ namespace LM_X_DLL
             string ReportPath = FilePath;
             try
             {
-                ArrayList info = new ArrayList();
                 FeatureCollection featurecollection = new FeatureCollection();
                 UserCollection usercollection = new UserCollection();
                 List<FeatureCollection> featurelist = new List<FeatureCollection>();
                 DataSet dsresult = new DataSet();
-                DataTable data = null;
-                DataTable data1 = null;
-                string PlanameIP = string.Empty;
+                DataTable featureTable = null;
+                DataTable userTable = null;
+                string ServerName = string.Empty;
 
                 // Whitespace-only paths count as blank, so no file is read.
                 if (!FilePath.Trim().Equals(string.Empty))
@@ -37,8 +35,8 @@ namespace LM_X_DLL
                     FilePath = XMLFileErrorCorection(FilePath);
 
                     XmlDocument doc = new XmlDocument();
-                    data = GetDataTableForOutPut1();
-                    data1 = GetDataTableForOutPut2();
+                    featureTable = GetDataTableForOutPut1();
+                    userTable = GetDataTableForOutPut2();
                     doc.Load(FilePath);
                     XmlNode LicensePathNode = doc.SelectSingleNode("LM-X//LICENSE_PATH");
 
@@ -47,7 +45,7 @@ namespace LM_X_DLL
                         // The HOST attribute must exist when LICENSE_PATH is present, otherwise
                         // Value is read on null. Every row in both tables is stamped with this
                         // host, and it stays empty when LICENSE_PATH is missing.
-                        PlanameIP = LicensePathNode.Attributes["HOST"].Value;
+                        ServerName = LicensePathNode.Attributes["HOST"].Value;
                     }
 
                     // A feature is added only when it has attributes. Missing NAME, USED_LICENSES
@@ -147,19 +145,19 @@ namespace LM_X_DLL
                     {
                         // Row values are assigned by position, so the order must match the columns
                         // built in GetDataTableForOutPut1 and GetDataTableForOutPut2.
-                        DataRow dr = data.NewRow();
-                        dr[0] = PlanameIP;
+                        DataRow dr = featureTable.NewRow();
+                        dr[0] = ServerName;
                         dr[1] = feature.FeatureName;
                         dr[2] = feature.UsedLic;
                         dr[3] = feature.TotalLic;
-                        data.Rows.Add(dr);
+                        featureTable.Rows.Add(dr);
 
                         if (feature.UserInfo != null)
                         {
                             foreach (UserCollection user in feature.UserInfo)
                             {
-                                DataRow dr1 = data1.NewRow();
-                                dr1[0] = PlanameIP;
+                                DataRow dr1 = userTable.NewRow();
+                                dr1[0] = ServerName;
                                 dr1[1] = feature.FeatureName;
                                 dr1[2] = user.UserName;
                                 dr1[3] = user.UserHost;
@@ -168,20 +166,20 @@ namespace LM_X_DLL
                                 dr1[6] = user.LoginTime;
                                 dr1[7] = user.CheckOutTime;
                                 dr1[8] = user.BorrowExpireTime;
-                                data1.Rows.Add(dr1);
+                                userTable.Rows.Add(dr1);
                             }
                         }
                     }
                 }
 
-                if (data != null)
+                if (featureTable != null)
                 {
-                    dsresult.Tables.Add(data);
+                    dsresult.Tables.Add(featureTable);
                 }
 
-                if (data1 != null)
+                if (userTable != null)
                 {
-                    dsresult.Tables.Add(data1);
+                    dsresult.Tables.Add(userTable);
                 }
 
                 return dsresult;
@@ -352,7 +350,7 @@ namespace LM_X_DLL
                     if (sLine.StartsWith("<") && sLine.EndsWith(">") && !sLine.ToUpper().Equals("</LICSTAT>") && !sLine.ToUpper().Equals("<LICSTAT>"))
                     {
                         string sLstLine = string.Empty;
-                        bool bCheck = false;
+                        bool bClosed = false;
 
                         // The tag name ends at the first space when attributes follow. For
                         // example, "<USER NAME="a">" gives "USER" and the expected closing line
@@ -375,7 +373,7 @@ namespace LM_X_DLL
                         {
                             if (fileLines[j].Equals(sLstLine))
                             {
-                                bCheck = true;
+                                bClosed = true;
                                 break;
                             }
                         }
@@ -384,10 +382,10 @@ namespace LM_X_DLL
                         // found.
                         if (sLine == "<DENIALS>")
                         {
-                            bCheck = true;
+                            bClosed = true;
                         }
 
-                        if (!bCheck)
+                        if (!bClosed)
                         {
                             if (sLine.StartsWith("</"))
                             {
