@@ -27,8 +27,8 @@ Public Class DSLSRptLog
             Dim Product As String = ""
             Dim User As String = ""
             Dim Host As String = ""
-            Dim Logged As String = ""
-            Dim Nr As String = ""
+            Dim Licenses As String = ""
+            Dim Server As String = ""
             Dim DateAndTime As Date
             Dim r As Array
 
@@ -120,7 +120,7 @@ Public Class DSLSRptLog
             Dim detailed As Boolean = True
             Do While oReader.Peek() > -1
                 ActualRowNumber = ActualRowNumber + 1
-                strActualRow = New String(oReader.ReadLine().ToCharArray())
+                strActualRow = oReader.ReadLine()
 
                 Dim l As Integer = strActualRow.Length
                 strRowBefore = strActualRow
@@ -198,10 +198,10 @@ Public Class DSLSRptLog
                                         User = r(10).ToString
                                         Status = StateFound
                                         Product = r(2).ToString
-                                        Nr = "DSLS"
-                                        ' Logged is a String, so the count is stored as "1". Each
+                                        Server = "DSLS"
+                                        ' Licenses is a String, so the count is stored as "1". Each
                                         ' matched line stands for one license.
-                                        Logged = 1
+                                        Licenses = 1
                                         ' The time part's first 8 characters are hh:mm:ss and
                                         ' characters 9 to 11 are milliseconds, so "10:11:12:345"
                                         ' becomes "10:11:12.345". Slashes in the date become
@@ -228,8 +228,8 @@ Public Class DSLSRptLog
                                             ' value stays one field and each extra space adds an
                                             ' empty one.
                                             Product = r(4).ToString
-                                            Nr = r(3).ToString
-                                            Logged = 1
+                                            Server = r(3).ToString
+                                            Licenses = 1
                                             DateAndTime = Convert.ToDateTime(r(0).ToString.Replace("/", "-") & " " & r(1).ToString.Substring(0, 8) & "." & _
                                                                  r(1).ToString.Substring(9, 3))
                                         End If
@@ -240,8 +240,8 @@ Public Class DSLSRptLog
                                         User = r(10).ToString
                                         Status = StateFound
                                         Product = r(2).ToString
-                                        Nr = "DSLS"
-                                        Logged = 1
+                                        Server = "DSLS"
+                                        Licenses = 1
                                         DateAndTime = Convert.ToDateTime(r(0).Split(" ")(0).Replace("/", "-") + " " + r(0).Split(" ")(1).ToString.Substring(0, 8) + "." + _
                                          r(0).Split(" ")(1).Substring(9, 3))
                                     Else
@@ -255,8 +255,8 @@ Public Class DSLSRptLog
 
                                             Status = StateFound
                                             Product = r(4).ToString
-                                            Nr = r(3).ToString
-                                            Logged = 1
+                                            Server = r(3).ToString
+                                            Licenses = 1
                                             DateAndTime = Convert.ToDateTime(r(0).ToString.Replace("/", "-") & " " & r(1).ToString.Substring(0, 8) & "." & _
                                                                  r(1).ToString.Substring(9, 3))
                                         End If
@@ -284,8 +284,8 @@ Public Class DSLSRptLog
                                         EndIndex = strRowBefore.Substring(StartIndex + 1 + "from client".Length).IndexOf(" ")
                                         User = strRowBefore.Substring(StartIndex + 1 + "from client".Length, EndIndex)
 
-                                        Nr = ""
-                                        Logged = 1
+                                        Server = ""
+                                        Licenses = 1
                                         DateAndTime = Convert.ToDateTime(r(0).ToString.Replace("/", "-") & " " & r(1).ToString.Substring(0, 8) & "." & _
                                                          r(1).ToString.Substring(9, 3))
                                     End If
@@ -296,7 +296,7 @@ Public Class DSLSRptLog
                                     row_D("Product") = Product.Trim
                                     row_D("User") = User.Trim
                                     row_D("Host") = Host.Trim
-                                    row_D("Count") = Logged.ToString.Trim
+                                    row_D("Count") = Licenses.Trim
                                     row_D("DateAndTime") = DateAndTime
                                     Table_Denials.Rows.Add(row_D)
                             End Select
@@ -306,13 +306,13 @@ Public Class DSLSRptLog
                             ' emptiness check and is not returned.
                             Dim row_M As DataRow
                             row_M = Table_M.NewRow
-                            row_M("Server") = Nr.Trim
+                            row_M("Server") = Server.Trim
                             row_M("State") = Status.Trim
                             row_M("Why") = Why.Trim
                             row_M("Product") = Product.Trim
                             row_M("User") = User.Trim
                             row_M("Host") = Host.Trim
-                            row_M("Count") = Logged.ToString.Trim
+                            row_M("Count") = Licenses.Trim
                             row_M("DateAndTime") = DateAndTime
                             Table_M.Rows.Add(row_M)
 
@@ -345,16 +345,16 @@ Public Class DSLSRptLog
                 Throw New ApplicationException("The 'DSLS Report Log' is empty")
             End If
             'Create Detailed Table
-            Dim Denial_Row() As DataRow
+            Dim Matches() As DataRow
             If bOnlyDenials = False Then
                 For Each row As DataRow In Table_M.Rows
                     If row("State") = "IN" Or row("State") = "OUT" Then
                         ' Quotes are doubled so a product, user or host name containing an
                         ' apostrophe keeps the filter expression valid.
-                        Denial_Row = Table_M.Select("State='OUT' AND Product='" & row("Product").ToString.Replace("'", "''") & "' AND User='" & row("User").ToString.Replace("'", "''") & "' AND Host='" & row("Host").ToString.Replace("'", "''") & "' AND DateAndTime<='" & CDate(row("DateAndTime")).ToString("o") & "'", "DateAndTime")
+                        Matches = Table_M.Select("State='OUT' AND Product='" & row("Product").ToString.Replace("'", "''") & "' AND User='" & row("User").ToString.Replace("'", "''") & "' AND Host='" & row("Host").ToString.Replace("'", "''") & "' AND DateAndTime<='" & CDate(row("DateAndTime")).ToString("o") & "'", "DateAndTime")
                         ' And binds tighter than Or here. Every OUT makes a row, and an IN makes
                         ' one only when no earlier OUT matches it.
-                        If row("State") = "IN" And Denial_Row.Length = 0 Or row("State") = "OUT" Then
+                        If row("State") = "IN" And Matches.Length = 0 Or row("State") = "OUT" Then
                             Dim row_D As DataRow = Table_D.NewRow
                             row_D("Server") = row("Server").Trim
                             row_D("Product") = row("Product").Trim
@@ -369,9 +369,9 @@ Public Class DSLSRptLog
                                 ' The OUT takes the earliest IN at or after its own time. An IN is
                                 ' not marked as used, so two OUTs before the same IN both get its
                                 ' time. An OUT with no later IN leaves DateAndTimeIn empty.
-                                Denial_Row = Table_M.Select("State='IN' AND Product='" & row_D("Product").ToString.Replace("'", "''") & "' AND User='" & row_D("User").ToString.Replace("'", "''") & "' AND Host='" & row_D("Host").ToString.Replace("'", "''") & "' AND DateAndTime>='" & CDate(row("DateAndTime")).ToString("o") & "'", "DateAndTime")
-                                If Denial_Row.Length > 0 Then
-                                    row_D("DateAndTimeIn") = Denial_Row(0)("DateAndTime")
+                                Matches = Table_M.Select("State='IN' AND Product='" & row_D("Product").ToString.Replace("'", "''") & "' AND User='" & row_D("User").ToString.Replace("'", "''") & "' AND Host='" & row_D("Host").ToString.Replace("'", "''") & "' AND DateAndTime>='" & CDate(row("DateAndTime")).ToString("o") & "'", "DateAndTime")
+                                If Matches.Length > 0 Then
+                                    row_D("DateAndTimeIn") = Matches(0)("DateAndTime")
                                 End If
                             ElseIf row("State") = "IN" Then
                                 row_D("DateAndTimeIn") = row("DateAndTime")
@@ -442,7 +442,7 @@ Public Class DSLSRptLog
                 buf = buf & ActualChar
             End If
         Next
-        Return buf.Split(CChar(Chr(9)))
+        Return buf.Split(Chr(9))
     End Function
 
 End Class
