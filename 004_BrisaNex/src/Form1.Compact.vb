@@ -257,62 +257,62 @@ Partial Public Class Form1
 
             End Try
 
-            ' Pruning copies the non-zero rows to tblLogTemp, drops log, and copies them back. j
-            ' counts the steps that succeeded, and all four give j = 4; each step runs only when
-            ' the ones before it succeeded.
+            ' Pruning copies the non-zero rows to tblLogTemp, drops log, and copies them back.
+            ' stepsDone counts the steps that succeeded, and all four give stepsDone = 4; each step
+            ' runs only when the ones before it succeeded.
             Try
                 If CheckBoxDelete0.Checked = True Then
-                    Dim j As Integer = 0
+                    Dim stepsDone As Integer = 0
                     Try
                         ' SELECT INTO creates tblLogTemp, so this step fails if that table is left
                         ' over from an earlier run.
                         cmdSQL = New SqlClient.SqlCommand("select * into tblLogTemp from log where UsedLic <> 0", cnSQL)
                         cmdSQL.CommandTimeout = 0
                         cmdSQL.ExecuteNonQuery()
-                        j += 1
+                        stepsDone += 1
                     Catch ex As Exception
                     End Try
 
                     Try
                         ' log is kept unless its rows were copied to tblLogTemp just now.
-                        If j <> 1 Then Exit Try
+                        If stepsDone <> 1 Then Exit Try
                         cmdSQL = New SqlClient.SqlCommand("drop table log", cnSQL)
                         cmdSQL.ExecuteNonQuery()
-                        j += 1
+                        stepsDone += 1
                     Catch ex As Exception
                     End Try
 
                     ' At this point log may already be dropped, with its rows only in tblLogTemp.
                     ' A failure here therefore tells the user to restore the backup.
                     Try
-                        If j <> 2 Then Exit Try
+                        If stepsDone <> 2 Then Exit Try
                         ' SELECT INTO creates log again with the columns of tblLogTemp, without
                         ' the original table's indexes or keys.
                         cmdSQL = New SqlClient.SqlCommand("select * into log from tblLogTemp", cnSQL)
                         cmdSQL.CommandTimeout = 0
                         cmdSQL.ExecuteNonQuery()
-                        j += 1
+                        stepsDone += 1
                     Catch ex As Exception
                         MsgBox("Problem to optimize the log table. Restore the backup and contact FENROTOR World.")
                         cnSQL.Close()
                         Exit Sub
                     End Try
                     Try
-                        If j <> 3 Then Exit Try
+                        If stepsDone <> 3 Then Exit Try
                         cmdSQL = New SqlClient.SqlCommand("drop table tblLogTemp", cnSQL)
                         cmdSQL.ExecuteNonQuery()
-                        j += 1
+                        stepsDone += 1
                     Catch ex As Exception
                     End Try
 
                     ' If any copy step failed, this falls back to deleting the zero-usage rows in
                     ' place.
-                    If j <> 4 Then
+                    If stepsDone <> 4 Then
                         Try
                             cmdSQL = New SqlClient.SqlCommand("delete from log where UsedLic = 0", cnSQL)
                             cmdSQL.CommandTimeout = 0
                             cmdSQL.ExecuteNonQuery()
-                            j += 1
+                            stepsDone += 1
                         Catch ex As Exception
 
                         End Try
