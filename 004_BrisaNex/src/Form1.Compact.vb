@@ -31,7 +31,7 @@ Partial Public Class Form1
                 Exit Sub
             End If
 
-            Dim cnSQL As New SqlClient.SqlConnection
+            Dim cnSQL As SqlClient.SqlConnection
             Dim cmdSQL As SqlClient.SqlCommand
             Dim strSQLConQuery As String
             Dim strSQLBkpFilePath As String
@@ -1037,8 +1037,8 @@ Partial Public Class Form1
 
         ' The picker values are saved before refreshinfo and written back after it, so the user's
         ' selected range stays the same.
-        Dim currentDT1 As DateTime = Convert.ToDateTime(DateTimePicker1.Value)
-        Dim currentDT2 As DateTime = Convert.ToDateTime(DateTimePicker2.Value)
+        Dim currentDT1 As DateTime = DateTimePicker1.Value
+        Dim currentDT2 As DateTime = DateTimePicker2.Value
 
         refreshinfo(False)
 

@@ -7,8 +7,7 @@ Partial Public Class Form1
 
     Public Function MakeUSDate(ByVal DateIn As Date) As String
         ' Month comes first, and single-digit months and days are not zero-padded.
-        Dim USDate As String = DateIn.Month & "/" & DateIn.Day & "/" & DateIn.Year
-        Return USDate
+        Return DateIn.Month & "/" & DateIn.Day & "/" & DateIn.Year
     End Function
 
     

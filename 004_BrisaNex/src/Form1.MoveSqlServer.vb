@@ -21,7 +21,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub CreateAndCopyNewTables()
 
-        Dim conw As New SqlConnection
+        Dim conw As SqlConnection
         conw = SQL_OpenDB()
 
         Dim SQLwC As New SqlCommand("select getdate()", conw)
@@ -39,8 +39,8 @@ Partial Public Class Form1
         Dim DateStart As String = String.Empty
         Dim DateStop As String = String.Empty
 
-        Dim d1 As Date = Convert.ToDateTime(DateTimePicker1.Value)
-        Dim d2 As Date = Convert.ToDateTime(DateTimePicker2.Value)
+        Dim d1 As Date = DateTimePicker1.Value
+        Dim d2 As Date = DateTimePicker2.Value
 
         ' Only the date part is kept, at midnight at the start of that day, so the stop bound is the
         ' first instant of the stop day. The ISO form with "T" is read the same way whatever the
@@ -58,8 +58,6 @@ Partial Public Class Form1
         SQLwC.CommandTimeout = 0
 
         If CheckBoxDelete.Checked = False Then
-
-            Dim SQLs As String
 
             Try
 
@@ -520,8 +518,6 @@ Partial Public Class Form1
                 MsgBox(ex.ToString())
             End Try
 
-            SQLs = String.Empty
-
             Try
                 ' DISTINCT removes only rows that are identical in every column. Two rows that
                 ' share ServerName, DateTime and AppName but differ elsewhere still break the
@@ -566,11 +562,9 @@ Partial Public Class Form1
 
 
             Try
-                SQLs = String.Empty
                 ' GroupId is copied as it is (IDENTITY_INSERT), so tblUserNameGroup still points
                 ' at the same groups.
-                SQLs = " SET IDENTITY_INSERT " & NewDbName & "..[tblGroups] ON; INSERT INTO " & NewDbName & "..[tblGroups] (GroupId,GroupName,GroupDescription,MaxLic) SELECT GroupId,GroupName,GroupDescription,MaxLic FROM [tblGroups]; SET IDENTITY_INSERT " & NewDbName & "..[tblGroups] OFF "
-                SQLwC.CommandText = SQLs
+                SQLwC.CommandText = " SET IDENTITY_INSERT " & NewDbName & "..[tblGroups] ON; INSERT INTO " & NewDbName & "..[tblGroups] (GroupId,GroupName,GroupDescription,MaxLic) SELECT GroupId,GroupName,GroupDescription,MaxLic FROM [tblGroups]; SET IDENTITY_INSERT " & NewDbName & "..[tblGroups] OFF "
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -586,9 +580,7 @@ Partial Public Class Form1
 
 
             Try
-                SQLs = String.Empty
-                SQLs = SQLs & " SET IDENTITY_INSERT " & NewDbName & "..[tblHostGroups] ON; INSERT INTO " & NewDbName & "..[tblHostGroups] (HostGroupId,HostGroupName,HostGroupDescription,MaxLic) SELECT HostGroupId,HostGroupName,HostGroupDescription,MaxLic FROM [tblHostGroups]; SET IDENTITY_INSERT " & NewDbName & "..[tblHostGroups] OFF "
-                SQLwC.CommandText = SQLs
+                SQLwC.CommandText = " SET IDENTITY_INSERT " & NewDbName & "..[tblHostGroups] ON; INSERT INTO " & NewDbName & "..[tblHostGroups] (HostGroupId,HostGroupName,HostGroupDescription,MaxLic) SELECT HostGroupId,HostGroupName,HostGroupDescription,MaxLic FROM [tblHostGroups]; SET IDENTITY_INSERT " & NewDbName & "..[tblHostGroups] OFF "
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -605,11 +597,9 @@ Partial Public Class Form1
 
 
             Try
-                SQLs = String.Empty
                 ' Only Project and IsActive are supplied. Any other column in the copy must be one
                 ' that SQL Server fills itself, such as an identity.
-                SQLs = SQLs & " INSERT INTO " & NewDbName & "..[tblProjects] SELECT [Project], [IsActive] FROM " & DbName & "..[tblProjects] "
-                SQLwC.CommandText = SQLs
+                SQLwC.CommandText = " INSERT INTO " & NewDbName & "..[tblProjects] SELECT [Project], [IsActive] FROM " & DbName & "..[tblProjects] "
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
@@ -655,12 +645,10 @@ Partial Public Class Form1
 
 
             Try
-                SQLs = String.Empty
                 ' GROUP BY on every selected column collapses duplicate rows the same way DISTINCT
                 ' would. The insert has no column list on the target, so the copy must have
                 ' exactly these ten non-identity columns in this order.
-                SQLs = SQLs & " INSERT INTO " & NewDbName & "..[tblUserDetailedLog] SELECT ServerName,UserName,UserHost,AppName,DateField,LingerDate,CheckedOutDate,LicHandle,Licenses,ProjectID FROM [tblUserDetailedLog] WHERE [DateField] BETWEEN '" & DateStart & "' AND '" & DateStop & "' GROUP BY ServerName,UserName,UserHost,AppName,DateField,LingerDate,CheckedOutDate,LicHandle,Licenses,ProjectID"
-                SQLwC.CommandText = SQLs
+                SQLwC.CommandText = " INSERT INTO " & NewDbName & "..[tblUserDetailedLog] SELECT ServerName,UserName,UserHost,AppName,DateField,LingerDate,CheckedOutDate,LicHandle,Licenses,ProjectID FROM [tblUserDetailedLog] WHERE [DateField] BETWEEN '" & DateStart & "' AND '" & DateStop & "' GROUP BY ServerName,UserName,UserHost,AppName,DateField,LingerDate,CheckedOutDate,LicHandle,Licenses,ProjectID"
                 SQLwC.ExecuteNonQuery()
             Catch ex As Exception
                 MsgBox(ex.ToString())
