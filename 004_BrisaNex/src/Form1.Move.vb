@@ -5,7 +5,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub ButtonMove_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMove.Click
-        Dim sender1 As Button = CType(sender, Button)
+        Dim clickedButton As Button = CType(sender, Button)
         Dim strMove As String = "Move"
         Dim strDelete As String = "Delete"
         Dim targetdbname As String = String.Empty
@@ -21,7 +21,7 @@ Partial Public Class Form1
             ' One handler serves both buttons, told apart by their text with case ignored. With
             ' the SQL option selected, everything below is skipped. Move needs a target name, and
             ' Delete does not.
-            If sender1.Text.Equals(strMove, StringComparison.OrdinalIgnoreCase) Then
+            If clickedButton.Text.Equals(strMove, StringComparison.OrdinalIgnoreCase) Then
                 If Not String.IsNullOrEmpty(targetdbname) Then
                     Call CreateAndCopyNewTables()
                     Exit Sub
@@ -29,7 +29,7 @@ Partial Public Class Form1
                     MsgBox("Enter the New DB Name ")
                     Exit Sub
                 End If
-            ElseIf sender1.Text.Equals(strDelete, StringComparison.OrdinalIgnoreCase) Then
+            ElseIf clickedButton.Text.Equals(strDelete, StringComparison.OrdinalIgnoreCase) Then
                 Call CreateAndCopyNewTables()
                 Exit Sub
             End If
