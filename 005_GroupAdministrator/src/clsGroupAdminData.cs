@@ -528,9 +528,9 @@ namespace Group_Administrator
             // The cache must have been loaded first, or Tables[0] has no table to read. Only the
             // first row with a matching name is used.
             foreach (var row in dstblApp.Tables[0].AsEnumerable().Where(p => p.Field<string>("AppName") == strAppName).
-                          Select(p => new { AppName = p.Field<int>("AppID") }))
+                          Select(p => new { AppID = p.Field<int>("AppID") }))
             {
-                strAppID = row.AppName.ToString();
+                strAppID = row.AppID.ToString();
                 break;
             }
             // When the name is not in the cache, the raw name is kept and sent as @AppName. The
@@ -1045,9 +1045,9 @@ namespace Group_Administrator
             // Resolves ServerID from the dstblServer cache that GetServerNameList fills. That call
             // must have run first. Only the first matching row is used.
             foreach (var row in dstblServer.Tables[0].AsEnumerable().Where(p => p.Field<string>("ServerName") == strServerName).
-                          Select(p => new { ServerName = p.Field<int>("ServerID") }))
+                          Select(p => new { ServerID = p.Field<int>("ServerID") }))
             {
-                strServerID = row.ServerName.ToString();
+                strServerID = row.ServerID.ToString();
                 break;
             }
             // If the name is not cached, the name text itself is bound as @ServerName.
@@ -2203,9 +2203,9 @@ namespace Group_Administrator
             // run first. Only the first row with the name is used, even when several rows share
             // the name but have different addresses.
             foreach (var row in dstblHost.Tables[0].AsEnumerable().Where(p => p.Field<string>("HostName") == strHostName).
-                          Select(p => new { HostName = p.Field<int>("HostID") }))
+                          Select(p => new { HostID = p.Field<int>("HostID") }))
             {
-                strHostID = row.HostName.ToString();
+                strHostID = row.HostID.ToString();
                 break;
             }
             // If the name is not cached, the name text itself is bound as @HostName.
