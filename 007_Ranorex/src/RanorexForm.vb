@@ -564,13 +564,13 @@ Public Class RanorexForm
                 ' True when the table has no rows, because ExecuteScalar returns Nothing for an
                 ' empty result. Each flag is read once here and then passed to every detailed
                 ' insert.
-                bUDetails = CBool(sqlCmd.ExecuteScalar Is Nothing)
+                bUDetails = sqlCmd.ExecuteScalar Is Nothing
                 sqlCmd.CommandText = "SELECT TOP(1) * FROM tblHostDetails"
-                bHDetails = CBool(sqlCmd.ExecuteScalar Is Nothing)
+                bHDetails = sqlCmd.ExecuteScalar Is Nothing
                 sqlCmd.CommandText = "SELECT TOP(1) * FROM tblAppName"
-                bAppName = CBool(sqlCmd.ExecuteScalar Is Nothing)
+                bAppName = sqlCmd.ExecuteScalar Is Nothing
                 sqlCmd.CommandText = "SELECT TOP(1) * FROM tblServerNames"
-                bServerNames = CBool(sqlCmd.ExecuteScalar Is Nothing)
+                bServerNames = sqlCmd.ExecuteScalar Is Nothing
 
                 For Each drDetailedLogTableTmp In dvDetailedLogTableTmp
                     If IsDBNull(drDetailedLogTableTmp("Licenses")) Or drDetailedLogTableTmp("Licenses").ToString = "" Then drDetailedLogTableTmp("Licenses") = 0
