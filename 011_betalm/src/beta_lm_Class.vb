@@ -38,10 +38,10 @@ Public Class beta_lm_LogReader
       Dim currentRowString As String = " "
       Dim lastProcessedString As String = ""
       Dim lastProcessedId As Integer = 0
-      Dim Company As String = " "
-      Dim PartRev As String = " "
-      Dim PartRev1 As String = ""
-      Dim NameLetterFormat As String = " "
+      Dim sHost As String = " "
+      Dim sFeature As String = " "
+      Dim sPID As String = ""
+      Dim sUser As String = " "
 
       Dim AllDS As New DataSet
       Dim dTable1 As New DataTable
@@ -138,11 +138,11 @@ Public Class beta_lm_LogReader
                 i += 1
               Next
             Else
-              PartRev = arrCurrentLine(FEATURE).Trim
-              PartRev1 = arrCurrentLine(PID)
+              sFeature = arrCurrentLine(FEATURE).Trim
+              sPID = arrCurrentLine(PID)
               Dim sSTART As String = arrCurrentLine(START1).Trim
               Dim sEnd As String = arrCurrentLine(End1).Trim
-              NameLetterFormat = arrCurrentLine(USER).Trim
+              sUser = arrCurrentLine(USER).Trim
 
 
               'test de fecha
@@ -165,21 +165,21 @@ Public Class beta_lm_LogReader
                 'a) crear objecto UserHostFeature y crear objeto pID
                 If bCorrect Then
                   Try 'si string1 no tiene formato @ salta catch
-                    arrCurrentLine = NameLetterFormat.Split("@")
-                    NameLetterFormat = arrCurrentLine(0)
-                    Company = arrCurrentLine(1)
+                    arrCurrentLine = sUser.Split("@")
+                    sUser = arrCurrentLine(0)
+                    sHost = arrCurrentLine(1)
                     ' A user field without "@" or without "(" throws here, and the catch drops the
                     ' whole line.
-                    Company = Company.Substring(0, Company.IndexOf("("c))
+                    sHost = sHost.Substring(0, sHost.IndexOf("("c))
                     oActionType = cls_GenActions.ActionType.fCheckOut
                     ' The check-out is added before the end date is parsed, so a line whose end
                     ' date fails keeps its check-out without a check-in.
-                    oGActions.Add(PartRev1, NameLetterFormat, Company, PartRev, oActionType, dStart, "", iConfiguration)
+                    oGActions.Add(sPID, sUser, sHost, sFeature, oActionType, dStart, "", iConfiguration)
 
                     oActionType = cls_GenActions.ActionType.fCheckIn
                     dStart = parseDateText(sEnd.Replace("  ", " 0"))
 
-                    oGActions.Add(PartRev1, NameLetterFormat, Company, PartRev, oActionType, dStart, "", iConfiguration)
+                    oGActions.Add(sPID, sUser, sHost, sFeature, oActionType, dStart, "", iConfiguration)
                   Catch ex As Exception 'e.g. feature/user line ends with cmd: "END"
                       'skip this line
                   End Try
