@@ -9,7 +9,6 @@ Public Class beta_lm_LogReader
   ''' </summary>
   Public Function fillDataTable(ByVal CompleteLog As Boolean, ByVal FullPath As String, ByVal TimeZone As Double, ByVal LastRowId As Long, ByVal LastRowString As String, ByVal iFileSize As Long, ByVal FirstRowString As String, ByVal dtbInput As DataTable) As DataTable
     Dim dTable As New DataTable
-    Dim dtb As DataTable = dtbInput
     Dim dtr As DataRow = dtbInput.NewRow
     dtr("CompleteLog") = CompleteLog
     dtr("FullPath") = FullPath.Trim
@@ -18,8 +17,8 @@ Public Class beta_lm_LogReader
     dtr("LastRowString") = LastRowString.Trim.Replace(vbTab, " ")
     dtr("FileSize") = iFileSize
     dtr("FirstRowString") = FirstRowString.Replace(vbTab, " ")
-    dtb.Rows.Add(dtr)
-    Return dtb
+    dtbInput.Rows.Add(dtr)
+    Return dtbInput
   End Function
 
   Public Function RunLogReader(ByVal dtbInput As DataTable) As DataSet
