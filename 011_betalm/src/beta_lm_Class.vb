@@ -244,10 +244,10 @@ Public Class beta_lm_LogReader
     strFeature = aryFileContent(2)
     Dim sState As String = aryFileContent.Last.ToLower
     Try
-      Dim commmaSeparated() As String = aryFileContent(5).Split("=")
+      Dim keyAndValue() As String = aryFileContent(5).Split("=")
       ' Adds one to the number after "=" in the sixth token. If that fails, licenses keeps its old
       ' value.
-      licenses = commmaSeparated(1) + 1
+      licenses = keyAndValue(1) + 1
     Catch ex As Exception
 
     End Try
