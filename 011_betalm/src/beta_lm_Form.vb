@@ -294,7 +294,7 @@ Public Class beta_lm_Form
         Dim sqltran As SqlClient.SqlTransaction
 
         strShift_LastRowString = ""
-        Dim X As New beta_lm_LogReader
+        Dim logReader As New beta_lm_LogReader
 
         Dim dFM_OUT As New DataTable
         dFM_OUT.Columns.Add("Feature")
@@ -558,7 +558,7 @@ Public Class beta_lm_Form
                                 ' is read back below and written to the registry, and the next
                                 ' service run resumes from it. dtIn holds this entry only.
                                 dtIn.Clear()
-                                dtIn = X.fillDataTable(bReRead, tempPath, 0, lShift_LastRowID, strShift_LastRowString, 0, "", dtIn)
+                                dtIn = logReader.fillDataTable(bReRead, tempPath, 0, lShift_LastRowID, strShift_LastRowString, 0, "", dtIn)
 
                                 ' This marker string resets the position to the start of the log.
                                 ' The row id and row string are cleared before reading again, so
@@ -569,14 +569,14 @@ Public Class beta_lm_Form
                                     lShift_LastRowID = 0
                                     strShift_LastRowString = ""
 
-                                    dtIn = X.fillDataTable(bReRead, tempPath, 0, lShift_LastRowID, strShift_LastRowString, 0, "", dtIn)
+                                    dtIn = logReader.fillDataTable(bReRead, tempPath, 0, lShift_LastRowID, strShift_LastRowString, 0, "", dtIn)
 
                                 End If
 
                                 'Get NewData
                                 DS = Nothing
 
-                                DS = X.RunLogReader(dtIn)
+                                DS = logReader.RunLogReader(dtIn)
                                 If DS.Tables.Contains("Output3") Then DR = DS.Tables("Output3").Rows(dtIn.Rows.Count - 1) : lShift_LastRowID = DR("LastRowId") : strShift_LastRowString = DR("LastRowString")
 
                                 If Not DS Is Nothing Then
