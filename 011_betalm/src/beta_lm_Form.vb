@@ -288,7 +288,7 @@ Public Class beta_lm_Form
         Dim bReRead As Boolean
         Dim strFullPath As String
         Dim sUserName As String
-        Dim sHostname As String
+        Dim sLogPath As String
         Dim dShiftOffset As Double
         Dim tz As String
         Dim sqltran As SqlClient.SqlTransaction
@@ -441,7 +441,7 @@ Public Class beta_lm_Form
                             sUserName = aSplit(2).Trim 'used debug
                             ' Unlike the first three fields, the path is not trimmed. Surrounding
                             ' spaces stay part of the file name.
-                            sHostname = aSplit(3)
+                            sLogPath = aSplit(3)
                             If aSplit(4).ToUpper = "TRUE" Then
                                 bIgnore = True
                             Else
@@ -458,7 +458,7 @@ Public Class beta_lm_Form
 
                             DebugLog(Now() & " Debug log (Process BETALM) BETALM_Server=" & sServer)
                             DebugLog(Now() & " Debug log (Process BETALM) BETALM_Server_Alias=" & sServerAlias)
-                            DebugLog(Now() & " Debug log (Process BETALM) BETALM_FullPath=" & sHostname)
+                            DebugLog(Now() & " Debug log (Process BETALM) BETALM_FullPath=" & sLogPath)
                             DebugLog(Now() & " Debug log (Process BETALM) bBETALM_ignore=" & bIgnore.ToString)
                             DebugLog(Now() & " Debug log (Process BETALM) BETALM_LastRowID=" & lShift_LastRowID)
                             DebugLog(Now() & " Debug log (Process BETALM) strBETALM_LastRowString=" & strShift_LastRowString)
@@ -467,7 +467,7 @@ Public Class beta_lm_Form
                         Else 'in case of import
                             lShift_LastRowID = 0
                             bIgnore = False
-                            sHostname = sLogFileName
+                            sLogPath = sLogFileName
                             sServer = "beta_lm"
                             sServerAlias = ""
                             sUserName = ""
@@ -488,7 +488,7 @@ Public Class beta_lm_Form
                         End If
 
                         If bIgnore = False Then
-                            If System.IO.File.Exists(sHostname) Then
+                            If System.IO.File.Exists(sLogPath) Then
                                 ' The log is read from a copy in the temp folder. If the copy
                                 ' fails, the original file is read directly. An empty registry
                                 ' value equals Nothing in a VB string comparison, so the system
@@ -527,7 +527,7 @@ Public Class beta_lm_Form
                                 End Try
 
                                 Try
-                                    My.Computer.FileSystem.CopyFile(sHostname, tempPath, True)
+                                    My.Computer.FileSystem.CopyFile(sLogPath, tempPath, True)
                                 Catch ex As Exception
                                     DebugLog(Now() & " Debug log (Process BETALM) CopyFile error: " & ex.Message)
                                     ErrLog(Now() & " Error in ProcessBETALM_ CopyFile error: " & ex.Message)
@@ -546,7 +546,7 @@ Public Class beta_lm_Form
                                 ' If the copy is missing, the live file is read and bTempCopy
                                 ' stays False, so the cleanup never deletes the source.
                                 If System.IO.File.Exists(tempPath) = False Then
-                                    tempPath = sHostname
+                                    tempPath = sLogPath
                                     bTempCopy = False
                                 Else
                                     bTempCopy = True
@@ -659,8 +659,8 @@ Public Class beta_lm_Form
                                 End Try
 
                             Else
-                                DebugLog(Now() & " Error in Process BETALM: file not found: " & sHostname)
-                                ErrLog(Now() & " Error in Process BETALM: file not found: " & sHostname)
+                                DebugLog(Now() & " Error in Process BETALM: file not found: " & sLogPath)
+                                ErrLog(Now() & " Error in Process BETALM: file not found: " & sLogPath)
                             End If
 
                         End If
@@ -672,7 +672,7 @@ Public Class beta_lm_Form
                             ' fails. The ignore flag is stored as read, but an empty alias is
                             ' stored as the server name, since the alias was replaced with the
                             ' server above.
-                            sBETALMlicenses(i) = sServer & vbTab & sServerAlias & vbTab & sUserName & vbTab & sHostname & vbTab & aSplit(4) & vbTab & lShift_LastRowID.ToString & vbTab & strShift_LastRowString
+                            sBETALMlicenses(i) = sServer & vbTab & sServerAlias & vbTab & sUserName & vbTab & sLogPath & vbTab & aSplit(4) & vbTab & lShift_LastRowID.ToString & vbTab & strShift_LastRowString
                             Registry.SetValue(sRegLoc, "BETALMlicenses", sBETALMlicenses)
                         End If
 
