@@ -329,14 +329,14 @@ Public Class beta_lm_Form
         c.loadConfigDoc(doc)
         Dim nodes As XmlNode = doc.SelectSingleNode("configuration/connectionStrings")
 
-        Dim connectionStringX As String
+        Dim connectionName As String
         Dim connectionString As String
-        connectionStringX = c.ReadDefaultConnectionString
+        connectionName = c.ReadDefaultConnectionString
         connectionString = ""
         ' The default connection name picks the backend. For Access, the text after ";Data
         ' Source=" (13 characters) is kept and surrounding quotes are trimmed, e.g. ";Data
         ' Source="C:\db.mdb"" gives C:\db.mdb.
-        If connectionStringX = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
+        If connectionName = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
             For Each node As XmlNode In nodes
                 If node.Attributes("name").Value = "FENROTOR_FlexReport_Config.My.MySettings.FENROTORFlexReport_NET_ConnectionString" Then
                     sMDBpath = node.Attributes("connectionString").Value
@@ -345,7 +345,7 @@ Public Class beta_lm_Form
                     Exit For
                 End If
             Next
-        ElseIf connectionStringX = "ConnectionStringServer" Then
+        ElseIf connectionName = "ConnectionStringServer" Then
 
             For Each node As XmlNode In nodes
                 If node.Attributes("name").Value = "ConnectionStringServer" Then
@@ -370,7 +370,7 @@ Public Class beta_lm_Form
                 End If
             Next
 
-        ElseIf connectionStringX = "Connectionstring" Then
+        ElseIf connectionName = "Connectionstring" Then
 
             For Each node As XmlNode In nodes
                 If node.Attributes("name").Value = "Connectionstring" Then
