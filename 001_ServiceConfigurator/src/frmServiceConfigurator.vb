@@ -59,18 +59,18 @@ Public Class frmServiceConfigurator
             Me.RdbSQLServer.Checked = True
             Me.rdbSQL.Checked = True
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase.ToString
-            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId.ToString
-            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase
+            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId
+            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword
         ElseIf strDbType = "Connectionstring" Then
 
             Me.RdbSQLServer.Checked = True
             Me.rdbWindows.Checked = True
 
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
 
         End If
 
@@ -93,17 +93,17 @@ Public Class frmServiceConfigurator
             Me.txtUserID.Text = String.Empty
             Me.txtPswd.Text = String.Empty
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
         Else
             Me.txtUserID.Enabled = True
             Me.txtPswd.Enabled = True
             objServiceConfigurator.ReadConfigValue(Me.txtDBName.Text)
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase.ToString
-            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId.ToString
-            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase
+            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId
+            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword
         End If
     End Sub
 
@@ -120,18 +120,18 @@ Public Class frmServiceConfigurator
             Me.txtUserID.Text = String.Empty
             Me.txtPswd.Text = String.Empty
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
         Else
             Me.txtUserID.Enabled = True
             Me.txtPswd.Enabled = True
             objServiceConfigurator.ReadConfigValue(Me.txtDBName.Text)
             Me.txtDBName.Text = String.Empty
 
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase.ToString
-            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId.ToString
-            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase
+            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId
+            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword
         End If
 
     End Sub
@@ -151,10 +151,10 @@ Public Class frmServiceConfigurator
             Me.txtPswd.Enabled = True
             objServiceConfigurator.ReadConfigValue(Me.txtDBName.Text)
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase.ToString
-            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId.ToString
-            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlDatabase
+            Me.txtUserID.Text = objServiceConfigurator.strSqlUserId
+            Me.txtPswd.Text = objServiceConfigurator.strSqlPassword
         End If
 
         ' Comes after the block above so that, with Windows login selected, the user name and
@@ -167,8 +167,8 @@ Public Class frmServiceConfigurator
             Me.txtUserID.Text = String.Empty
             Me.txtPswd.Text = String.Empty
             Me.txtDBName.Text = String.Empty
-            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName.ToString
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse.ToString
+            Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
 
         End If
     End Sub
@@ -437,7 +437,7 @@ Public Class frmServiceConfigurator
             ' A failed read is only reported, and saving goes on.
             objServiceConfigurator.ReadConfigValue(Me.txtDBName.Text)
         Catch ex As Exception
-            MessageBox.Show(Me, ex.Message.ToString(), "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(Me, ex.Message, "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
 
         ' The enabled group decides what is saved, not the radio buttons. The database-type radio
@@ -462,14 +462,14 @@ Public Class frmServiceConfigurator
                     End If
                 End If
             Catch ex As Exception
-                MessageBox.Show(Me, ex.Message.ToString(), "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show(Me, ex.Message, "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End Try
             Try
                 ' A failure here is reported and ends Configure: nothing was saved to copy or flag.
                 objServiceConfigurator.UpdateInstancemdb(Me.txtDBName.Text, String.Empty)
             Catch ex As Exception
-                MessageBox.Show(Me, ex.Message.ToString(), "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show(Me, ex.Message, "FENROTOR FlexReport", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Exit Sub
             End Try
         Else
