@@ -14,9 +14,9 @@ Public Class clsServiceConfigurator
     Public strSqlUserId As String = String.Empty
     Public strSqlPassword As String = String.Empty
     Public strSqlWindowServerName As String = String.Empty
-    Public strSqlWindowDatabse As String = String.Empty
+    Public strSqlWindowDatabase As String = String.Empty
     ' The Access database path.
-    Public strThird As String = String.Empty
+    Public strAccessPath As String = String.Empty
 
     Private Function ConfigFile() As String
         Return System.AppDomain.CurrentDomain.BaseDirectory & "FENROTOR FlexReport Config.exe.config"
@@ -60,14 +60,14 @@ Public Class clsServiceConfigurator
         Dim windows As New System.Data.Common.DbConnectionStringBuilder()
         windows.ConnectionString = ReadConnectionString(doc, WindowsLoginName)
         strSqlWindowServerName = Value(windows, "Data Source")
-        strSqlWindowDatabse = Value(windows, "Initial Catalog")
+        strSqlWindowDatabase = Value(windows, "Initial Catalog")
 
         ' The importers read the path as everything after ";Data Source=", quotes trimmed.
         Dim access As String = ReadConnectionString(doc, AccessName)
         If access.Contains(";Data Source=") Then
-            strThird = access.Substring(access.IndexOf(";Data Source=") + 13).Trim(Chr(34))
+            strAccessPath = access.Substring(access.IndexOf(";Data Source=") + 13).Trim(Chr(34))
         Else
-            strThird = String.Empty
+            strAccessPath = String.Empty
         End If
     End Sub
 

@@ -70,7 +70,7 @@ Public Class frmServiceConfigurator
 
             Me.txtDBName.Text = String.Empty
             Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabase
 
         End If
 
@@ -94,7 +94,7 @@ Public Class frmServiceConfigurator
             Me.txtPswd.Text = String.Empty
             Me.txtDBName.Text = String.Empty
             Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabase
         Else
             Me.txtUserID.Enabled = True
             Me.txtPswd.Enabled = True
@@ -121,7 +121,7 @@ Public Class frmServiceConfigurator
             Me.txtPswd.Text = String.Empty
             Me.txtDBName.Text = String.Empty
             Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabase
         Else
             Me.txtUserID.Enabled = True
             Me.txtPswd.Enabled = True
@@ -168,7 +168,7 @@ Public Class frmServiceConfigurator
             Me.txtPswd.Text = String.Empty
             Me.txtDBName.Text = String.Empty
             Me.cmbDataServer.Text = objServiceConfigurator.strSqlWindowServerName
-            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabse
+            Me.CmbDBName.Text = objServiceConfigurator.strSqlWindowDatabase
 
         End If
     End Sub
@@ -177,7 +177,7 @@ Public Class frmServiceConfigurator
         GrpAccess.Enabled = True
         GrpSql.Enabled = False
         objServiceConfigurator.ReadConfigValue(Me.txtDBName.Text)
-        Me.txtDBName.Text = objServiceConfigurator.strThird
+        Me.txtDBName.Text = objServiceConfigurator.strAccessPath
         Me.cmbDataServer.Text = String.Empty
         Me.CmbDBName.Text = String.Empty
         Me.txtUserID.Text = String.Empty
@@ -379,15 +379,15 @@ Public Class frmServiceConfigurator
     ''' the path. A mapped network drive has type Network, so it is not local. Any DriveInfo error
     ''' gives False.
     ''' </summary>
-    Public Shared Function IsLocalDrive(ByVal s1 As String) As Boolean
+    Public Shared Function IsLocalDrive(ByVal strPath As String) As Boolean
         ' Check for a local drive
-        Dim u As New System.Uri(s1)
+        Dim u As New System.Uri(strPath)
         If String.Equals(u.Host, System.Net.Dns.GetHostName, StringComparison.OrdinalIgnoreCase) Then
             Return True
         End If
         If String.IsNullOrEmpty(u.Host) Then
             Try
-                Dim di As New IO.DriveInfo(s1)
+                Dim di As New IO.DriveInfo(strPath)
                 If di.DriveType = IO.DriveType.Fixed Then Return True
             Catch ex As Exception
 
@@ -399,9 +399,9 @@ Public Class frmServiceConfigurator
     ''' <summary>
     ''' Any host counts, including this machine's own name, so one path can be both local and UNC.
     ''' </summary>
-    Public Shared Function IsUNCDrive(ByVal s1 As String) As Boolean
+    Public Shared Function IsUNCDrive(ByVal strPath As String) As Boolean
         ' Check for a network directory
-        Dim u As New System.Uri(s1)
+        Dim u As New System.Uri(strPath)
         If Not String.IsNullOrEmpty(u.Host) Then
             Return True
         End If
@@ -411,11 +411,11 @@ Public Class frmServiceConfigurator
     ''' <summary>
     ''' Check fixed (hard disk) drives
     ''' </summary>
-    ''' <param name="s1">Path</param>
+    ''' <param name="strPath">Path</param>
     ''' <returns>If the path is on a fixed drive, true, else false.</returns>
-    Public Shared Function IsFixedDrive(ByVal s1 As String) As Boolean
+    Public Shared Function IsFixedDrive(ByVal strPath As String) As Boolean
         Try
-            Dim di As New IO.DriveInfo(s1)
+            Dim di As New IO.DriveInfo(strPath)
             If di.DriveType = IO.DriveType.Fixed Then Return True
         Catch ex As Exception
         End Try
