@@ -283,8 +283,8 @@ Public Class frmServiceConfigurator
         If Me.txtPswd.Text.Contains("'") AndAlso Not Me.txtPswd.Text.Contains("{") Then
             Me.txtPswd.Text = "{" + Me.txtPswd.Text + "}"
         ElseIf Not Me.txtPswd.Text.Contains("'") AndAlso Me.txtPswd.Text.Contains("{") Then
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(123))
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(125))
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("{"c)
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("}"c)
         End If
 
         ConnectToServer()
@@ -293,8 +293,8 @@ Public Class frmServiceConfigurator
         ' next click rebuilds them. Trim removes every leading or trailing brace, so {{x}} becomes
         ' x.
         If Me.txtPswd.Text.Contains("}") OrElse Me.txtPswd.Text.Contains("{") Then
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(123))
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(125))
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("{"c)
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("}"c)
         End If
 
 
@@ -429,8 +429,8 @@ Public Class frmServiceConfigurator
         If Me.txtPswd.Text.Contains("'") AndAlso Not Me.txtPswd.Text.Contains("{") Then
             Me.txtPswd.Text = "{" + Me.txtPswd.Text + "}"
         ElseIf Not Me.txtPswd.Text.Contains("'") AndAlso Me.txtPswd.Text.Contains("{") Then
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(123))
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(125))
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("{"c)
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("}"c)
         End If
 
         Try
@@ -498,8 +498,8 @@ Public Class frmServiceConfigurator
 
         ' The saved value keeps its braces; only the box shows the bare password.
         If Me.txtPswd.Text.Contains("}") OrElse Me.txtPswd.Text.Contains("{") Then
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(123))
-            Me.txtPswd.Text = Me.txtPswd.Text.Trim(Chr(125))
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("{"c)
+            Me.txtPswd.Text = Me.txtPswd.Text.Trim("}"c)
         End If
 
     End Sub
