@@ -240,9 +240,9 @@ Public Class FlexHTMLGen
         Dim fullfile As String = ""
         Dim imgname As String
         Dim fImage As String
-        Dim imgDest As String
+        Dim imgCaption As String
         Dim tImg As String = ""
-        Dim imgFile As String = mFolder & "\" & txFile.Text & ".htm"
+        Dim htmFile As String = mFolder & "\" & txFile.Text & ".htm"
         Dim rootTarget As String = mFolder & IO.Path.DirectorySeparatorChar
         Dim rootlink As String = My.Computer.FileSystem.GetParentPath(rootTarget) & IO.Path.DirectorySeparatorChar
 
@@ -250,9 +250,9 @@ Public Class FlexHTMLGen
         Dim lsize As Integer
         Dim hsize As Integer
 
-        ' check if head is different and the imgFile already exists
+        ' check if head is different and the htmFile already exists
         If minitFile.ToUpper <> txFile.Text.ToUpper & ".HTM" AndAlso
-            My.Computer.FileSystem.FileExists(imgFile) Then
+            My.Computer.FileSystem.FileExists(htmFile) Then
             If MsgBox("Overwrite existing " & txFile.Text & ".htm file?",
                       MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel Then
                 txFile.Focus()
@@ -275,7 +275,7 @@ Public Class FlexHTMLGen
         For Each dr As DataGridViewRow In dgImages.Rows
             fImage = dr.Tag.ToString
             imgname = dr.Cells(0).Value
-            imgDest = dr.Cells(1).Value
+            imgCaption = dr.Cells(1).Value
             x += 1
             Dim ti As Size
             Try
@@ -298,7 +298,7 @@ Public Class FlexHTMLGen
             tImg &= vbCrLf & "<img src=""" & fImage & """ width=""" & (lsize - 20).ToString &
                 """ height=""" & IIf(hsize = 0, "auto", hsize.ToString) & """ alt="""" border=""0.5"">"
             tImg &= vbCrLf & "</a>"
-            tImg &= vbCrLf & "<span class=""caption""><p>" & imgDest & "</p></span>"
+            tImg &= vbCrLf & "<span class=""caption""><p>" & imgCaption & "</p></span>"
             tImg &= vbCrLf & "</div>"
             ' Closes a row after every rColumns images. The break after the loop closes the last,
             ' possibly partial row.
@@ -313,10 +313,10 @@ Public Class FlexHTMLGen
         fullfile = Replace(fullfile, "<!-- ImageList -->", tImg)
         ' Write our page
         Try
-            My.Computer.FileSystem.WriteAllText(imgFile, fullfile, False)
+            My.Computer.FileSystem.WriteAllText(htmFile, fullfile, False)
         Catch ex As Exception
             Err.Clear()
-            MsgBox("Error occurs when writing to file: " & vbCrLf & imgFile)
+            MsgBox("Error occurs when writing to file: " & vbCrLf & htmFile)
             Return False
         End Try
         ' Copy style sheet if does not exist yet?
