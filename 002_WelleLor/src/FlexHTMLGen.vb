@@ -35,10 +35,10 @@ Public Class FlexHTMLGen
     Private Sub FlexHTMLGen_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' This local shadows the field, so the file found below never reaches the form.
         Dim minitFile As String = ""
-        Dim fileReader = My.Computer.FileSystem.GetFiles(
+        Dim htmFiles = My.Computer.FileSystem.GetFiles(
             mFolder,
             Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly, "*.htm")
-        If fileReader.Count > 0 Then minitFile = fileReader(0)
+        If htmFiles.Count > 0 Then minitFile = htmFiles(0)
         ' try the first htm fine find
         minitFile = "" ' always start from the scratch
         Call InitVariables(minitFile)
