@@ -7,7 +7,7 @@ namespace CyteVik
 {
     public class StyledInputDialog : DevComponents.DotNetBar.Office2007Form
     {
-        private IContainer components = (IContainer)null;
+        private IContainer components = null;
         private Label label1;
         private ComboBox dpTime;
         private DevComponents.DotNetBar.ButtonX btnSchedule;
@@ -24,21 +24,21 @@ namespace CyteVik
         {
             // Filled before the registry read, so the list stays usable when the key is absent.
             for (int index = 1; index < 169; ++index)
-                this.dpTime.Items.Add((object)(index.ToString() + " hour"));
+                this.dpTime.Items.Add(index.ToString() + " hour");
             try
             {
                 string name = "SOFTWARE\\WOW6432Node\\FENROTOR World\\FENROTOR FlexReport Core\\LDAP\\AzureAccessToken\\";
                 // The 64-bit view plus an explicit WOW6432Node path reads the 32-bit registry
                 // area.
-                using (Microsoft.Win32.RegistryKey registryKey1 = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64))
+                using (Microsoft.Win32.RegistryKey baseKey = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64))
                 {
-                    using (Microsoft.Win32.RegistryKey registryKey2 = registryKey1.OpenSubKey(name))
+                    using (Microsoft.Win32.RegistryKey key = baseKey.OpenSubKey(name))
                     {
-                        if (registryKey2 == null)
+                        if (key == null)
                             return;
                         // A missing or non-string value yields " hour", which then fails parsing
                         // on Schedule.
-                        this.dpTime.Text = registryKey2.GetValue("TimeInterval") as string + " hour";
+                        this.dpTime.Text = key.GetValue("TimeInterval") as string + " hour";
                     }
                 }
             }
@@ -56,18 +56,18 @@ namespace CyteVik
                 // is parsed ("24 hour" gives 24) and the 1 to 168 range is checked again here.
                 if (int.TryParse(this.dpTime.Text.Split(' ')[0], out result) && result >= 1 && result <= 168)
                 {
-                    this.UserInput = new int?(result);
+                    this.UserInput = result;
                     this.DialogResult = DialogResult.OK;
                     this.Close();
                 }
                 else
                 {
-                    int num = (int)MessageBox.Show("Please select valid time interval", "Valid Input Required", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                    MessageBox.Show("Please select valid time interval", "Valid Input Required", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 }
             }
             catch (Exception ex)
             {
-                int num = (int)MessageBox.Show("Please select valid time interval", "Valid Input Required", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                MessageBox.Show("Please select valid time interval", "Valid Input Required", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
             }
         }
 
@@ -125,10 +125,10 @@ namespace CyteVik
             this.AutoScaleMode = AutoScaleMode.Font;
             this.BackColor = Color.FromArgb(194, 217, 247);
             this.ClientSize = new Size(256, 137);
-            this.Controls.Add((Control)this.button2);
-            this.Controls.Add((Control)this.btnSchedule);
-            this.Controls.Add((Control)this.dpTime);
-            this.Controls.Add((Control)this.label1);
+            this.Controls.Add(this.button2);
+            this.Controls.Add(this.btnSchedule);
+            this.Controls.Add(this.dpTime);
+            this.Controls.Add(this.label1);
             this.DoubleBuffered = true;
             this.Icon = (Icon)componentResourceManager.GetObject("$this.Icon");
             this.Margin = new Padding(2, 2, 2, 2);
