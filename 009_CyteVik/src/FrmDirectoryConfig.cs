@@ -87,10 +87,10 @@ namespace CyteVik
             RetriveConfiguration();
             // On first load the grid shows the User list with Graph model choices, whichever
             // directory tab the saved configuration selected.
-            RetrivePropertieForGrideAsync("User", null);
+            LoadPropertiesGrid("User", null);
         }
 
-        private void RetrivePropertieForGrideAsync(string type, List<string> dpIteams)
+        private void LoadPropertiesGrid(string type, List<string> dpItems)
         {
             try
             {
@@ -127,7 +127,7 @@ namespace CyteVik
                 }
 
                 Xceed.Editors.WinComboBox combo = new Xceed.Editors.WinComboBox();
-                if (dpIteams == null)
+                if (dpItems == null)
                 {
                     if (type == "User")
                     {
@@ -157,7 +157,7 @@ namespace CyteVik
                 {
                     // A caller-supplied list, such as LDAP attribute names, replaces the Graph
                     // model names entirely.
-                    foreach (var dpitem in dpIteams)
+                    foreach (var dpitem in dpItems)
                     {
                         combo.Items.Add(new object[] { dpitem });
                     }
@@ -413,7 +413,7 @@ namespace CyteVik
                                         {
                                             dpItems.Add(property.Key.ToString());
                                         }
-                                        RetrivePropertieForGrideAsync(stcGroup.SelectedTab.Name, dpItems);
+                                        LoadPropertiesGrid(stcGroup.SelectedTab.Name, dpItems);
                                     }
                                     MessageBox.Show("Successfully Configured.", "FENROTOR Directory Configurator", MessageBoxButtons.OK, MessageBoxIcon.Information);
                                 }
@@ -717,7 +717,7 @@ namespace CyteVik
                     }
                     // The reload passes null, so the dropdown shows Graph model names even on the
                     // AD tab.
-                    RetrivePropertieForGrideAsync(stcGroup.SelectedTab.Name, null);
+                    LoadPropertiesGrid(stcGroup.SelectedTab.Name, null);
 
                     GroupAdminGridStyle();
 
@@ -762,15 +762,14 @@ namespace CyteVik
                 await LocalDbSync.SaveProperties(GetGroupNames(), e.OldValue.Name);
                 if (sTabConfig.SelectedTab.Name == "AzureAD")
                 {
-                    RetrivePropertieForGrideAsync(e.NewValue.Name, null);
+                    LoadPropertiesGrid(e.NewValue.Name, null);
                 }
                 else
                 {
-                    string newValue = e.NewValue.Name;
                     // On the AD tab the dropdown choices come from the live directory, which needs
                     // the LDAP fields filled in.
-                    var dpItems = await GetDPAttributesforLDSP(e.NewValue.Name);
-                    RetrivePropertieForGrideAsync(newValue, dpItems);
+                    var dpItems = await GetLdapAttributes(e.NewValue.Name);
+                    LoadPropertiesGrid(e.NewValue.Name, dpItems);
                 }
                 GroupAdminGridStyle();
             }
@@ -788,13 +787,12 @@ namespace CyteVik
                 {
                     // The grid is reloaded for the unchanged group tab; only the source of the
                     // dropdown choices changes with the directory tab.
-                    RetrivePropertieForGrideAsync(stcGroup.SelectedTab.Name, null);
+                    LoadPropertiesGrid(stcGroup.SelectedTab.Name, null);
                 }
                 else
                 {
-                    string newValue = stcGroup.SelectedTab.Name;
-                    var dpItems = await GetDPAttributesforLDSP(stcGroup.SelectedTab.Name);
-                    RetrivePropertieForGrideAsync(newValue, dpItems);
+                    var dpItems = await GetLdapAttributes(stcGroup.SelectedTab.Name);
+                    LoadPropertiesGrid(stcGroup.SelectedTab.Name, dpItems);
                 }
                 GroupAdminGridStyle();
             }
@@ -1003,7 +1001,7 @@ namespace CyteVik
         /// other type picks computers). Missing fields, no results or an error all give an empty
         /// list after a message.
         /// </summary>
-        private async Task<List<string>> GetDPAttributesforLDSP(string type)
+        private async Task<List<string>> GetLdapAttributes(string type)
         {
 
 
