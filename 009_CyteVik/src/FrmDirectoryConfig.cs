@@ -252,34 +252,34 @@ namespace CyteVik
                         // Width handlers are detached before widths are assigned so that setting
                         // Width does not re-enter column_WidthChangedGrid. They are reattached at
                         // the end.
-                        foreach (object obj in gridGroupAdmin.Columns)
+                        foreach (Xceed.Grid.Column col in gridGroupAdmin.Columns)
                         {
-                            ((Xceed.Grid.Column)obj).WidthChanged -= new EventHandler(column_WidthChangedGrid);
+                            col.WidthChanged -= new EventHandler(column_WidthChangedGrid);
                         }
 
                         int gridwidth = gridGroupAdmin.Size.Width;
                         // Example: a grid 361 wide gives 361 - 34 = 327, and each visible column
                         // is then set to 327 - 10 = 317.
                         gridwidth -= 34;
-                        int c2Width = 0;
-                        // If the last column is hidden, c2Width stays 0 and every visible column
-                        // is set to width 0.
+                        int columnWidth = 0;
+                        // If the last column is hidden, columnWidth stays 0 and every visible
+                        // column is set to width 0.
                         if (gridGroupAdmin.Columns[gridGroupAdmin.Columns.Count - 1].Visible)
                         {
-                            c2Width = Convert.ToInt32(gridwidth - 10);
+                            columnWidth = gridwidth - 10;
                         }
 
                         foreach (Xceed.Grid.Column column in gridGroupAdmin.Columns)
                         {
                             if (column.Visible)
                             {
-                                column.Width = c2Width;
+                                column.Width = columnWidth;
                             }
                         }
 
-                        foreach (object obj in gridGroupAdmin.Columns)
+                        foreach (Xceed.Grid.Column col in gridGroupAdmin.Columns)
                         {
-                            ((Xceed.Grid.Column)obj).WidthChanged += new EventHandler(column_WidthChangedGrid);
+                            col.WidthChanged += new EventHandler(column_WidthChangedGrid);
                         }
                     }
                 }
@@ -298,21 +298,21 @@ namespace CyteVik
                 {
                     if (gridGroupAdmin.Columns.Count > 0)
                     {
-                        foreach (object obj in gridGroupAdmin.Columns)
+                        foreach (Xceed.Grid.Column col in gridGroupAdmin.Columns)
                         {
-                            ((Xceed.Grid.Column)obj).WidthChanged -= new EventHandler(column_WidthChangedGrid);
+                            col.WidthChanged -= new EventHandler(column_WidthChangedGrid);
                         }
 
                         // Example: with a grid 361 wide and the resized column at 120, the result
                         // is 361 - 34 - 120 = 207, and the other visible columns get 207 - 10 =
                         // 197.
-                        int c2Width = gridGroupAdmin.Size.Width;
-                        c2Width -= 34;
-                        c2Width -= column.Width;
-                        int c1Width = 0;
+                        int remainingWidth = gridGroupAdmin.Size.Width;
+                        remainingWidth -= 34;
+                        remainingWidth -= column.Width;
+                        int otherWidth = 0;
                         if (gridGroupAdmin.Columns[gridGroupAdmin.Columns.Count - 1].Visible)
                         {
-                            c1Width = Convert.ToInt32(c2Width - 10);
+                            otherWidth = remainingWidth - 10;
                         }
 
                         foreach (Xceed.Grid.Column col in gridGroupAdmin.Columns)
@@ -323,14 +323,14 @@ namespace CyteVik
                             {
                                 if (col.Visible)
                                 {
-                                    col.Width = c1Width;
+                                    col.Width = otherWidth;
                                 }
                             }
                         }
 
-                        foreach (object obj in gridGroupAdmin.Columns)
+                        foreach (Xceed.Grid.Column col in gridGroupAdmin.Columns)
                         {
-                            ((Xceed.Grid.Column)obj).WidthChanged += new EventHandler(column_WidthChangedGrid);
+                            col.WidthChanged += new EventHandler(column_WidthChangedGrid);
                         }
                     }
                 }
@@ -368,7 +368,7 @@ namespace CyteVik
                             var graphClient = GraphHelper.CreateGraphClient(clientSecretCredential, AzureSetting("GraphBaseUrl"));
                             // Fetching users is only a credential check. The result is not used,
                             // and any failure reaches the user as the exception message below.
-                            var users = await graphClient.Users.GetAsync();
+                            await graphClient.Users.GetAsync();
 
                             MessageBox.Show("Successfully Configured.", "FENROTOR Directory Configurator", MessageBoxButtons.OK, MessageBoxIcon.Information);
 
@@ -555,7 +555,7 @@ namespace CyteVik
                             );
 
                             var graphClient = GraphHelper.CreateGraphClient(clientSecretCredential, AzureSetting("GraphBaseUrl"));
-                            var users = await graphClient.Users.GetAsync();
+                            await graphClient.Users.GetAsync();
 
                             // Azure values are written only after the Graph call succeeds; on
                             // failure nothing is saved but the sync below still starts.
