@@ -72,10 +72,9 @@ namespace MiroTo
             try
             {
                 var CustomProperties = await LocalDbSync.GetCustomProperties("User");
-                var userList = new List<Users>();
                 var GroupsAssociateUsers = new Dictionary<string, List<int>>();
 
-                userList = await LocalDbSync.GetUserList();
+                var userList = await LocalDbSync.GetUserList();
                 var propertiesToSelect = string.Join(",", CustomProperties);
                 if (graphClient != null)
                 {
@@ -93,26 +92,26 @@ namespace MiroTo
                                 var result = userData?.Value?.FirstOrDefault();
                                 if (result != null)
                                 {
-                                    foreach (var Properties in CustomProperties)
+                                    foreach (var CustomProperty in CustomProperties)
                                     {
-                                        var property = result.GetType().GetProperty(Properties);
+                                        var property = result.GetType().GetProperty(CustomProperty);
                                         if (property != null)
                                         {
                                             var Value = property.GetValue(result)?.ToString();
                                             if (Value != null)
                                             {
-                                                if(GroupsAssociateUsers.ContainsKey(Properties + "~" + Value))
+                                                if(GroupsAssociateUsers.ContainsKey(CustomProperty + "~" + Value))
                                                 {
-                                                    var list = GroupsAssociateUsers[Properties + "~" + Value];
-                                                    GroupsAssociateUsers.Remove(Properties + "~" + Value);
+                                                    var list = GroupsAssociateUsers[CustomProperty + "~" + Value];
+                                                    GroupsAssociateUsers.Remove(CustomProperty + "~" + Value);
                                                     list.Add(user.UserId);
-                                                    GroupsAssociateUsers.Add(Properties + "~" + Value, list);
+                                                    GroupsAssociateUsers.Add(CustomProperty + "~" + Value, list);
                                                 }
                                                 else
                                                 {
                                                     var list = new List<int>();
                                                     list.Add(user.UserId);
-                                                    GroupsAssociateUsers.Add(Properties + "~" + Value, list);
+                                                    GroupsAssociateUsers.Add(CustomProperty + "~" + Value, list);
                                                 }
                                             }
                                         }
@@ -150,9 +149,8 @@ namespace MiroTo
             try
             {
                 var CustomProperties = await LocalDbSync.GetCustomProperties("Host");
-                var deviceList = new List<Devices>();
                 var GroupsAssociateDevices = new Dictionary<string, List<int>>();
-                deviceList = await LocalDbSync.GetDeviceList();
+                var deviceList = await LocalDbSync.GetDeviceList();
                 var propertiesToSelect = string.Join(",", CustomProperties);
 
                 if (graphClient != null)
@@ -171,26 +169,26 @@ namespace MiroTo
                                 var result = deviceData?.Value?.FirstOrDefault();
                             if (result != null)
                             {
-                                foreach (var Properties in CustomProperties)
+                                foreach (var CustomProperty in CustomProperties)
                                 {
-                                    var property = result.GetType().GetProperty(Properties);
+                                    var property = result.GetType().GetProperty(CustomProperty);
                                     if (property != null)
                                     {
                                         var Value = property.GetValue(result)?.ToString();
                                         if (Value != null)
                                         {
-                                            if (GroupsAssociateDevices.ContainsKey(Properties + "~" + Value))
+                                            if (GroupsAssociateDevices.ContainsKey(CustomProperty + "~" + Value))
                                             {
-                                                var list = GroupsAssociateDevices[Properties + "~" + Value];
-                                                GroupsAssociateDevices.Remove(Properties + "~" + Value);
+                                                var list = GroupsAssociateDevices[CustomProperty + "~" + Value];
+                                                GroupsAssociateDevices.Remove(CustomProperty + "~" + Value);
                                                 list.Add(device.DevicesId);
-                                                GroupsAssociateDevices.Add(Properties + "~" + Value, list);
+                                                GroupsAssociateDevices.Add(CustomProperty + "~" + Value, list);
                                             }
                                             else
                                             {
                                                 var list = new List<int>();
                                                 list.Add(device.DevicesId);
-                                                GroupsAssociateDevices.Add(Properties + "~" + Value, list);
+                                                GroupsAssociateDevices.Add(CustomProperty + "~" + Value, list);
                                             }
                                         }
                                     }
