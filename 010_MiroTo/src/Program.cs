@@ -116,7 +116,7 @@ namespace MiroTo
                         {
                             // If the property is not in tblPropertiesList this yields 0 and the
                             // group is inserted with PropertiesID 0.
-                            int PropertiesID = await GetPropertiesIDdAsync(conn, groupDetails.Key.Split('~')[0]);
+                            int PropertiesID = await GetPropertiesIdAsync(conn, groupDetails.Key.Split('~')[0]);
 
                             string query = @"INSERT INTO tblGroups (GroupName,PropertiesID ) 
                                      VALUES(@GroupName ,@PropertiesID)";
@@ -214,7 +214,7 @@ namespace MiroTo
 
                         if (GroupId == 0)
                         {
-                            int PropertiesID = await GetPropertiesIDdAsync(conn, groupDetails.Key.Split('~')[0]);
+                            int PropertiesID = await GetPropertiesIdAsync(conn, groupDetails.Key.Split('~')[0]);
 
                             string query = @"INSERT INTO tblHostGroups (HostGroupName,PropertiesID ) 
                                      VALUES(@GroupName ,@PropertiesID)";
@@ -236,9 +236,9 @@ namespace MiroTo
                         }
 
                         // The ids here are device ids, stored in the HostName column.
-                        foreach (int usersID in groupDetails.Value)
+                        foreach (int hostID in groupDetails.Value)
                         {
-                            var result = await GetUserGroupIdAsync(conn, GroupId, usersID, "Host");
+                            var result = await GetUserGroupIdAsync(conn, GroupId, hostID, "Host");
 
                             if (result == 0)
                             {
@@ -248,12 +248,12 @@ namespace MiroTo
                                 {
                                     if (command is SqlCommand sqlCommand)
                                     {
-                                        sqlCommand.Parameters.AddWithValue("@UserName", usersID);
+                                        sqlCommand.Parameters.AddWithValue("@UserName", hostID);
                                         sqlCommand.Parameters.AddWithValue("@GroupId", GroupId);
                                     }
                                     else if (command is OleDbCommand oleDbCommand)
                                     {
-                                        oleDbCommand.Parameters.AddWithValue("@UserName", usersID);
+                                        oleDbCommand.Parameters.AddWithValue("@UserName", hostID);
                                         oleDbCommand.Parameters.AddWithValue("@GroupId", GroupId);
                                     }
                                     try
@@ -538,7 +538,7 @@ namespace MiroTo
         /// <summary>
         /// Returns 0 when the name is unknown or the lookup fails.
         /// </summary>
-        private static async Task<int> GetPropertiesIDdAsync(DbConnection conn, string PropertiesName)
+        private static async Task<int> GetPropertiesIdAsync(DbConnection conn, string PropertiesName)
         {
             string query = "select top 1 PropertiesID from tblPropertiesList where PropertiesName = @ParameterValue";
 
@@ -638,8 +638,7 @@ namespace MiroTo
                         oleDbCommand.Parameters.AddWithValue("@ParameterValue", ParameterValue);
                     }
 
-                    object result = await command.ExecuteScalarAsync();
-                    return result;
+                    return await command.ExecuteScalarAsync();
                 }
             }
             catch (Exception ex)
