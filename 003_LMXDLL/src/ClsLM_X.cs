@@ -86,47 +86,47 @@ namespace LM_X_DLL
                                 // feature adds nothing to the second table.
                                 featurecollection.UserInfo = new List<UserCollection>();
 
-                                foreach (XmlNode userlist in nodeList)
+                                foreach (XmlNode userNode in nodeList)
                                 {
                                     usercollection = new UserCollection();
 
                                     // Child nodes without attributes, such as text nodes, add no
                                     // user row.
-                                    if (userlist.Attributes != null)
+                                    if (userNode.Attributes != null)
                                     {
-                                        if (userlist.Attributes["NAME"] != null)
+                                        if (userNode.Attributes["NAME"] != null)
                                         {
-                                            usercollection.UserName = userlist.Attributes["NAME"].Value;
+                                            usercollection.UserName = userNode.Attributes["NAME"].Value;
                                         }
 
-                                        if (userlist.Attributes["HOST"] != null)
+                                        if (userNode.Attributes["HOST"] != null)
                                         {
-                                            usercollection.UserHost = userlist.Attributes["HOST"].Value;
+                                            usercollection.UserHost = userNode.Attributes["HOST"].Value;
                                         }
 
-                                        if (userlist.Attributes["IP"] != null)
+                                        if (userNode.Attributes["IP"] != null)
                                         {
-                                            usercollection.UserIP = userlist.Attributes["IP"].Value;
+                                            usercollection.UserIP = userNode.Attributes["IP"].Value;
                                         }
 
-                                        if (userlist.Attributes["USED_LICENSES"] != null)
+                                        if (userNode.Attributes["USED_LICENSES"] != null)
                                         {
-                                            usercollection.UsedLic = userlist.Attributes["USED_LICENSES"].Value;
+                                            usercollection.UsedLic = userNode.Attributes["USED_LICENSES"].Value;
                                         }
 
-                                        if (userlist.Attributes["LOGIN_TIME"] != null)
+                                        if (userNode.Attributes["LOGIN_TIME"] != null)
                                         {
-                                            usercollection.LoginTime = userlist.Attributes["LOGIN_TIME"].Value;
+                                            usercollection.LoginTime = userNode.Attributes["LOGIN_TIME"].Value;
                                         }
 
-                                        if (userlist.Attributes["CHECKOUT_TIME"] != null)
+                                        if (userNode.Attributes["CHECKOUT_TIME"] != null)
                                         {
-                                            usercollection.CheckOutTime = userlist.Attributes["CHECKOUT_TIME"].Value;
+                                            usercollection.CheckOutTime = userNode.Attributes["CHECKOUT_TIME"].Value;
                                         }
 
-                                        if (userlist.Attributes["BORROW_EXPIRE_TIME"] != null)
+                                        if (userNode.Attributes["BORROW_EXPIRE_TIME"] != null)
                                         {
-                                            usercollection.BorrowExpireTime = userlist.Attributes["BORROW_EXPIRE_TIME"].Value;
+                                            usercollection.BorrowExpireTime = userNode.Attributes["BORROW_EXPIRE_TIME"].Value;
                                         }
 
                                         featurecollection.UserInfo.Add(usercollection);
